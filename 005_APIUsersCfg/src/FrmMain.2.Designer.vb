@@ -1,0 +1,65 @@
+Partial Class FrmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents BtnChangePass As Button
+    Friend WithEvents LblLast As Label
+    Friend WithEvents BtnResetPass As Button
+    Friend WithEvents LblCountR As Label
+    Friend WithEvents Label7 As Label
+    Friend WithEvents TxbEmail As TextBox
+    Friend WithEvents Label6 As Label
+    Friend WithEvents TxbName As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents TxbUserName As TextBox
+    Friend WithEvents BtnDel As Button
+    Friend WithEvents BtnSaveUsr As Button
+    Friend WithEvents BtnClear As Button
+    Friend WithEvents BtnUpdate As Button
+    Friend WithEvents BtnAddNew As Button
+    Friend WithEvents DgvUsers As DataGridView
+    Friend WithEvents TxbPath As TextBox
+    Friend WithEvents BtnGetPath As Button
+    Friend WithEvents GrpBoxUsers As GroupBox
+    Friend WithEvents GrpBoxWebConfig As GroupBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents TxbExpireMinutes As TextBox
+    Friend WithEvents Label8 As Label
+    Friend WithEvents TxbSQLServer As TextBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents TxbIssuerToken As TextBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents TxbAudienceToken As TextBox
+    Friend WithEvents Label3 As Label
+    Friend WithEvents TxbSecretKey As TextBox
+    Friend WithEvents BtnSaveJwt As Button
+    Friend WithEvents TxbSQLitePassword As TextBox
+    Friend WithEvents Label9 As Label
+    Friend WithEvents ChkWebCfg As CheckBox
+    Friend WithEvents BtnDefaultJWT As Button
+    Friend WithEvents ErrorProvider1 As ErrorProvider
+    Friend WithEvents Label10 As Label
+    Friend WithEvents CboRoles As ComboBox
+    Friend WithEvents ChkStatus As CheckBox
+    Friend WithEvents BtnTokens As Button
+    Friend WithEvents BtnMainPassword As Button
+    Friend WithEvents Label11 As Label
+    Friend WithEvents TxbUserID As TextBox
+    Friend WithEvents BtnValidations As Button
+    Friend WithEvents BtnTokensAll As Button
+    Friend WithEvents LblIpAddr As Label
+    Friend WithEvents LblStatus As Label
+    Friend WithEvents BtnSwagger As Button
+    Friend WithEvents GrpBoxSwagger As GroupBox
+    Friend WithEvents LblIpAddrSwagger As Label
+    Friend WithEvents LblStatusSwagger As Label
+    Friend WithEvents Label14 As Label
+    Friend WithEvents TxbUserIDSwagger As TextBox
+    Friend WithEvents ChkStatusSwagger As CheckBox
+    Friend WithEvents DgvUsersSw As DataGridView
+    Friend WithEvents BtnAddNewSwagger As Button
+    Friend WithEvents BtnChangePassSwagger As Button
+    Friend WithEvents BtnClearSwagger As Button
+    Friend WithEvents LblLastSwagger As Label
+    Friend WithEvents BtnSaveSwagger As Button
+
+End Class

@@ -1,0 +1,55 @@
+Imports System.ComponentModel
+
+''' <summary>
+''' Cancellation reasons with Spanish display text in Description; the explicit values keep each
+''' code fixed even if members are reordered.
+''' </summary>
+Public Enum Rappi_cancel_type
+    <Description("Precio incorrecto en un producto.")>
+    ITEM_WRONG_PRICE = 0
+    <Description("Producto no encontrado.")>
+    ITEM_NOT_FOUND = 1
+    <Description("Producto no disponible.")>
+    ITEM_OUT_OF_STOCK = 2
+    <Description("Falta informacion en orden.")>
+    ORDER_MISSING_INFORMATION = 3
+    <Description("Falta informacion en direccion de orden.")>
+    ORDER_MISSING_ADDRESS_INFORMATION = 4
+    <Description("Total de orden incorrecto.")>
+    ORDER_TOTAL_INCORRECT = 5
+End Enum
+
+''' <summary>
+''' GET needs brackets because Get is a Visual Basic keyword; each Description holds the verb
+''' text exactly.
+''' </summary>
+Public Enum Requests
+    <Description("GET")>
+    [GET] = 0
+    <Description("POST")>
+    POST = 1
+    <Description("PUT")>
+    PUT = 2
+    <Description("DELETE")>
+    DELETE = 3
+End Enum
+
+''' <summary>
+''' Explicit codes 0 to 6; the descriptions are Spanish display text, not the event names.
+''' </summary>
+Public Enum WebHook_Events
+    <Description("Evento de creación de la orden")>
+    NEW_ORDER = 0
+    <Description("Eventos de cancelación de pedidos")>
+    ORDER_EVENT_CANCEL = 1
+    <Description("Otros eventos del pedido")>
+    ORDER_OTHER_EVENT = 2
+    <Description("Eventos de aprobación del menú")>
+    MENU_APPROVED = 3
+    <Description("Eventos de rechazo del menú")>
+    MENU_REJECTED = 4
+    <Description("ste evento habilita el proceso de health check")>
+    PING = 5
+    <Description("Este evento habilita el proceso información de conectividad de las tiendas. (Cuando deja o vuelve a estar disponible para operar)")>
+    STORE_CONNECTIVITY = 6
+End Enum
