@@ -3,7 +3,7 @@ Imports System.Windows
 ''' <summary>
 ''' Shared session state used across forms.
 ''' </summary>
-Module Vars
+Public Module Vars
     Public mStrSqlBDWeb As String
     Public mStrSucursal As String
     Public mStrSqlBDPdv As String

@@ -1,4 +1,4 @@
-Imports System.Drawing.Drawing2D
+﻿Imports System.Drawing.Drawing2D
 Imports System.Drawing.Text
 Imports System.Threading.Thread
 Imports System.Reflection
@@ -24,6 +24,7 @@ Public Class FrmBdPdv
 
     Private Sub FrmBdPdv_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.CboCode.SelectedIndex = 0
+        RegOp.read_regs()
         TxbSucursal.Text = mStrSucursal
         BdActual = "BdPdv"
         leersql(BdActual)
@@ -57,7 +58,7 @@ Public Class FrmBdPdv
 
             End Try
             ' mStrTicket must be set before UpdateFrmPlus, which requires it to be numeric.
-            Vars.mStrTicket = ticket
+            mStrTicket = ticket
             UpdateFrmPlus("p")
         Else
             Me.TxbCode.Clear()
@@ -148,7 +149,7 @@ Public Class FrmBdPdv
             Dim openForms As FormCollection = Application.OpenForms
             If openForms.OfType(Of FrmPlus).Any Then
                 openForms.Item("FrmPlus").Activate()
-                FrmPlus.loadDTPlusPagos()
+                CType(openForms.Item("FrmPlus"), FrmPlus).loadDTPlusPagos()
             Else
                 Dim frm As New FrmPlus
                 frm.Show()

@@ -1,4 +1,4 @@
-Imports System.Data.SqlClient
+﻿Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports System.IO
 Imports System.IO.Compression
@@ -8,18 +8,8 @@ Imports ZXing
 ''' tables and binding sources.
 ''' </summary>
 Module Vars
-    Public uid As String = "sa"
-    Public pwd As String = "YOUR_SA_PASSWORD"
     Public RegOp As Reg_Class = New Reg_Class()
-    Public dtPlus As DataTable = New DataTable
-    Public dtPagos As DataTable = New DataTable
-    Public bsPlus As BindingSource = New BindingSource()
-    Public bsPagos As BindingSource = New BindingSource()
     Public lstBd As List(Of String) = New List(Of String)
-    Public bolCnt As Boolean = False
-    Public mStrSqlBDWeb, mStrSucursal, mStrSqlBDPdv, mStrSqlBDRfc, mStrRfcLic, mStrRfcAño As String
-    Public mStrTicket As String
-    Public mQrCode As Boolean = False
 
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
     ''' <summary>
@@ -169,9 +159,9 @@ Module Vars
     End Function
 
     ''' <summary>
-    ''' CodeBase is a file: URI, so Uri.LocalPath turns the folder back into a normal Windows path.
+    ''' CodeBase is a file: URI, so Uri.LocalPath turns it back into a normal path before the folder is taken.
     ''' </summary>
-    Public CurrentDir As String = New Uri(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)).LocalPath
+    Public CurrentDir As String = IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
 
 
     Public Function Extract7zLocal(strZipname As String, strTargetDir As String, Optional strFiles As String = "") As Boolean
