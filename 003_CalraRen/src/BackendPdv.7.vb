@@ -97,7 +97,7 @@ Partial Public Class BackendPdv
                 WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Error ReadBackEndCFGJSONFILE.", 3, Nothing)
                 Return response
             End If
-            Await SubsFunc_Generic.foo()
+            Await Sft_Version.foo()
             ' Logs the default payload built above, because the awaited call returns nothing.
             WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Request: & " & value & " Response: " & response, 0, Nothing)
         Catch ex As Exception

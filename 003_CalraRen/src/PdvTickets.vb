@@ -140,7 +140,7 @@ Public Class PdvTickets
 
         ' The checksum over the 12 folio and date digits must equal the final character of the
         ' number.
-        Dim lchk As Integer = ChecksumEAN13(strFolio & strnFolio)
+        Dim lchk As Integer = Rfc_Facturar.ChecksumEAN13(strFolio & strnFolio)
         ' Checa Digito de control del Ticket
         Dim chkDgt As Integer = CInt(strId.Substring(strId.Length - 1, 1))
         If lchk <> chkDgt Then

@@ -139,7 +139,7 @@ Public Class Pdv_Ordenar
         objRes.nota = strNotaOrden
         objRes.time = mDatFecOrdenarNota
 
-        PostOrder = JsonConvert.SerializeObject(objRes, Formatting.Indented).ToString()
+        Return JsonConvert.SerializeObject(objRes, Formatting.Indented).ToString()
         Exit Function
 
     End Function

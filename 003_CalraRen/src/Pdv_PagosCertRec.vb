@@ -1109,7 +1109,7 @@ WHERE
         End If
 
         ''< Llenar la DB
-        Await SubsFunc_Generic.foo()
+        Await Sft_Version.foo()
 
         Dim dtFormasdePago As New DataTable
         Dim dtImp As New DataTable

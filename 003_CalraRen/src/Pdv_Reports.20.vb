@@ -88,7 +88,7 @@ Partial Public Class Pdv_Reports
                     ' A failed cache write does not change the response already built. The
                     ' previous Rep98.json may remain.
                     Try
-                        FJsonRsp = JsonConvert.SerializeObject(oResponse, Formatting.Indented).ToString
+                        FJsonRsp = JsonConvert.SerializeObject(oResponse, Newtonsoft.Json.Formatting.Indented).ToString
                         ' False overwrites any earlier copy instead of appending to it.
                         Dim objWriter As New System.IO.StreamWriter(Vars.mPathDocsPdv & "Reps\Pdf\000\Rep98.json", False)
                         objWriter.WriteLine(FJsonRsp)

@@ -1,6 +1,7 @@
 Option Compare Text
 
 Public Class RfcClients
+    Private ReadOnly mFacturar As New Rfc_Facturar
 
     Function GetRFCClientes_Cli_Num(stRfc As String) As String
 
@@ -190,8 +191,8 @@ Public Class RfcClients
             Return _RFCResponse
         End If
 
-        Call GetUsoCFDI()
-        Call GetRegimenFiscal()
+        Call mFacturar.GetUsoCFDI()
+        Call mFacturar.GetRegimenFiscal()
 
         Try
             dtRFCClients = New DataTable
@@ -236,7 +237,7 @@ Public Class RfcClients
 
                 Try
 
-                    If idxRegimenFiscal.TryGetValue(_RegimenFiscal, rwPlu) Then
+                    If mFacturar.idxRegimenFiscal.TryGetValue(_RegimenFiscal, rwPlu) Then
                         regimenFiscal.Descripcion = rwPlu(2)
                     End If
                 Catch ex As Exception
@@ -297,7 +298,7 @@ Public Class RfcClients
             Return _RFCResponse
         End If
 
-        Call GetRegimenFiscal()
+        Call mFacturar.GetRegimenFiscal()
 
         'Validamos la longitud del RFC para el tipo
         If robj.rfc.Length = 12 Then

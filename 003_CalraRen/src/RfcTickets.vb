@@ -171,7 +171,7 @@ Public Class RfcTickets
                     ' Ticket code = folio + MMddyy + check digit. With a six-character folio this
                     ' is the 13-character form that TicketSearch accepts as branch "000".
                     fecha = CDate(row(2)).ToString("MMddyy").Trim
-                    folioFecha = CStr(ChecksumEAN13(folio & fecha))
+                    folioFecha = CStr(Rfc_Facturar.ChecksumEAN13(folio & fecha))
                     ' Amounts are right-aligned to 12 characters and the register number is
                     ' zero-padded to 5, so the columns line up.
                     sub1 = CStr(row(3).ToString.PadLeft(12, " "))
@@ -254,7 +254,7 @@ Public Class RfcTickets
                     Dim ter As New TicketInfoMin With {
                     .Folio = folio,
                     .Fecha = fechaTkt,
-                    .Ticket = folio & fechaTkt & ChecksumEAN13(folio & fechaTkt),
+                    .Ticket = folio & fechaTkt & Rfc_Facturar.ChecksumEAN13(folio & fechaTkt),
                     .SubTotal = CDec(row(3)),
                     .Descuento = CDec(row(4)),
                     .Neto = CDec(row(5)),
@@ -426,7 +426,7 @@ Public Class RfcTickets
         Dim intVecTemp As Integer
 
         ' Aqui se valida Long. Total de ticket validar completo 13 digitos su Checksum
-        intVecTemp = ChecksumEAN13(stTickCaja.Substring(3, 6) & stTickCaja.Substring(9, 6))
+        intVecTemp = Rfc_Facturar.ChecksumEAN13(stTickCaja.Substring(3, 6) & stTickCaja.Substring(9, 6))
 
         Dim intCveFac As Integer
 

@@ -15,7 +15,6 @@ Partial Public Class Rfc_Facturar
 #Region "Genera Factura"
 
     ' Variables para crear pdf del sat
-    Private intSsl As Integer
 
     ' Fin variables para crear pdf    
 

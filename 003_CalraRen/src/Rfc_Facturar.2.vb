@@ -20,7 +20,6 @@ Imports System.Drawing.Imaging
 
 Partial Public Class Rfc_Facturar
 
-    Private mBolProcessError As Boolean
 
     ''' <summary>
     ''' Checks the RFC's shape, then looks it up. Every failure sets mDllMsg, logs it with the

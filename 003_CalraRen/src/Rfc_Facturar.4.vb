@@ -24,7 +24,7 @@ Imports log4net
 Imports log4net.Appender
 Imports log4net.Config
 
-Imports System.IO.File
+Imports File = System.IO.File
 
 Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
@@ -365,7 +365,7 @@ Partial Public Class Rfc_Facturar
     ''' 0. For "400638133393" the sum is 89, so (10 - 9) Mod 10 = 1. The outer Mod 10 turns a sum
     ''' ending in 0 into 0 instead of 10.
     ''' </summary>
-    Function ChecksumEAN13(ByVal barcode As String) As Integer
+    Shared Function ChecksumEAN13(ByVal barcode As String) As Integer
         Dim sum As Integer = 0
         Dim factor As Integer = 3
         Dim digit As Char

@@ -3,9 +3,6 @@ Option Compare Text
 Imports System.Data.SqlClient
 
 Partial Public Class Rfc_Facturar
-    Private strUniX As String
-    Private decPorcIva As Decimal
-    Private bolCxc As Boolean
 
     ''' <summary>
     ''' Reads the ticket header for folio mFolX: totals, discount rate, payment method and location.

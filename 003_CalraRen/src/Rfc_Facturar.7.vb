@@ -6,9 +6,6 @@ Imports System.Xml
 Partial Public Class Rfc_Facturar
 
 
-    Private CfdiXML As XmlDocument
-    Private CFDITimbrado As XmlDocument
-    Private CFDICompleto As XmlDocument
 
     Public Sub Crear_Factura_y_Timbrar()
 

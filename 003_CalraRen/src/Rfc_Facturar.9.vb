@@ -26,8 +26,6 @@ Partial Public Class Rfc_Facturar
 
     'Variables que permiten asignar valores a las etiquetas del cfdi.
 
-    Private validSchema As Boolean
-    Private ReadOnly test_endpoint As String
     'Implementación para poder obtener el porcentaje de iva de la base de datos.
 
     'Declaración de variables para el metodo de 2016.

@@ -247,7 +247,7 @@ Partial Public Class Rfc_Facturar
     Dim idxUsoCFDI As Dictionary(Of String, DataRow)
 
     Private dtRegimenFiscal As New DataTable
-    Private idxRegimenFiscal As Dictionary(Of String, DataRow)
+    Friend idxRegimenFiscal As Dictionary(Of String, DataRow)
 
     Private lstUsoCFDI As New List(Of String)
     Private mIntCfdiVer As Integer

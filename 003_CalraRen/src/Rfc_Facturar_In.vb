@@ -6,7 +6,6 @@ Imports CrystalDecisions.CrystalReports.Engine
 Imports System.Net
 
 Partial Public Class Rfc_Facturar
-    Private strDesc As String
 
     ''' <summary>
     ''' The INSERT names no columns, so its 43 values fill RfcFacturas by position. Their count and

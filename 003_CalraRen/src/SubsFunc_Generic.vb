@@ -67,7 +67,7 @@ Partial Module SubsFunc_Generic
                                       .APISvrUrl = AesEncryption.Encrypt_CBC(mStrAppVtaUri),
                                       .APIUsername = AesEncryption.Encrypt_CBC(mStrAppVtaUsr),
                                       .APIPassword = AesEncryption.Encrypt_CBC(mStrReportsPasswordRead)
-               }, Formatting.Indented).ToString()
+               }, Newtonsoft.Json.Formatting.Indented).ToString()
 
                 Try
                     ' False overwrites any existing file. A failed write is only logged, and the

@@ -1,5 +1,6 @@
-Module dataReaderExtensions
+Public Module dataReaderExtensions
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadNullAsEmptyString(ByVal reader As IDataReader, ByVal fieldName As String) As String
         Try
             If IsDBNull(reader.Item(fieldName)) Then
@@ -16,6 +17,7 @@ Module dataReaderExtensions
     ''' The default fallback is 1, not 0, so a null or unreadable field gives 1 unless the caller
     ''' passes another value.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadNullAsZeroInteger(ByVal reader As IDataReader, ByVal fieldName As String, Optional ByVal returnData As Integer = 1) As Integer
         Try
             If IsDBNull(reader.Item(fieldName)) Then
@@ -32,6 +34,7 @@ Module dataReaderExtensions
     ''' Returns Integer, so CInt rounds any fraction to the nearest whole number, with halves going
     ''' to the even one: 2.5 gives 2 and 3.5 gives 4.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadNullAsZeroDecimal(ByVal reader As IDataReader, ByVal fieldName As String, Optional ByVal returnData As Integer = 0) As Integer
         Try
             If IsDBNull(reader.Item(fieldName)) Then
@@ -44,6 +47,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadStringOrEmpty(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer, Optional ByVal returndata As String = "") As String
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then
@@ -56,6 +60,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadIntegerOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer, Optional ByVal returndata As Integer = 0) As Integer
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then
@@ -68,6 +73,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadDecimalOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer, Optional ByVal returnData As Decimal = 0) As Decimal
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then
@@ -83,6 +89,7 @@ Module dataReaderExtensions
     ''' <summary>
     ''' The default of Nothing gives Date.MinValue when the field is null or unreadable.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ReadDateTimeOr19000101(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer, Optional ByVal returndata As Date = Nothing) As Date
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then
@@ -95,6 +102,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function PrepMySQLString(ByVal str As String) As Object
         ' The input is returned as is, with no quoting; only Nothing becomes String.Empty.
         If String.IsNullOrEmpty(str) Then
@@ -103,6 +111,7 @@ Module dataReaderExtensions
         Return str
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function PreparaStr(ByVal str As String) As Object
         If String.IsNullOrEmpty(str) Then
             str = String.Empty

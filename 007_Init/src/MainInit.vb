@@ -20,11 +20,11 @@ Module MainInit
 
         ' The root of the system folder is the system drive, for example "C:\". CreateDirectory
         ' does nothing when the folder already exists.
-        Directory.CreateDirectory(Path.GetPathRoot(Environment.SystemDirectory) & "SierraWebApi\")
+        Directory.CreateDirectory(Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraWebApi\")
         ' The shortcut is made only when it is missing, so an existing one is never overwritten.
         ' Its target is a fixed path and does not depend on CurrentDir.
-        If Not File.Exists(Path.GetPathRoot(Environment.SystemDirectory) & "SierraWebApi\WebApi_Pdv_Cfg.lnk") Then
-            CreateShortCut("C:\inetpub\wwwroot\api\bin\WebApi_Pdv_Cfg.exe", Path.GetPathRoot(Environment.SystemDirectory) & "SierraWebApi\", "WebApi_Pdv_Cfg")
+        If Not File.Exists(Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraWebApi\WebApi_Pdv_Cfg.lnk") Then
+            CreateShortCut("C:\inetpub\wwwroot\api\bin\WebApi_Pdv_Cfg.exe", Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraWebApi\", "WebApi_Pdv_Cfg")
         End If
     End Sub
 

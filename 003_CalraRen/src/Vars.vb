@@ -7,12 +7,12 @@ Imports Newtonsoft.Json
 ''' These fields live for the whole process, so every caller and thread reads and writes the same
 ''' values.
 ''' </summary>
-Module Vars
+Public Module Vars
     Public strGenRepsFileName As String
 
     Public logger As log4net.ILog
     Public RappiLoggerDll As log4net.ILog
-    Public SSierra_ErrorToSendLogger As log4net.ILog
+    Public LordaTec_ErrorToSendLogger As log4net.ILog
     Public CurrentDir As String
     Public mStrBDRfcConn As String
     Public mStrBDWebConn As String
@@ -356,7 +356,7 @@ Module Vars
     ''' moving a line above the one it uses leaves that path built from Nothing. For example, on
     ''' drive C: the data file resolves to "C:\SierraDocs\WebApi_Pdv\Data\PdvData.db".
     ''' </summary>
-    Public mPathDocs As String = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\"
+    Public mPathDocs As String = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\"
     Public mPathDocsPdv As String = mPathDocs & "WebApi_Pdv\"
     Public mPathCfgFile As String = mPathDocs & "WebApi_Pdv\Cfg\BDPdvCfg.json"
     Public mStrSQLiteDataDBFile As String = mPathDocsPdv & "Data\PdvData.db"
@@ -399,7 +399,7 @@ Module Vars
     ''' <summary>
     ''' One shared instance is built once, when the module is first used.
     ''' </summary>
-    Public AesEncryption As New AES_Encryption(mStrReportsPasswordRead)
+    Public AesEncryption As New AES_Encryption(mStrReportsPasswordRead, mStrReportsPasswordRead)
 
     Public mIntPuertoTcp As Int32 = 9500
 
@@ -408,13 +408,13 @@ Module Vars
     ''' </summary>
     Public rwRow As DataRow = Nothing
 
-    Public mPathVenta As String = Path.GetPathRoot(Environment.SystemDirectory) & "BDrive\ZBack"
+    Public mPathVenta As String = Path.GetPathRoot(Environment.SystemDirectory & "/") & "BDrive\ZBack"
     Public mStaFac As String = "1"
     Public modDataView As New DataView
-    Public modPathBmp As String = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\BitMaps\"
+    Public modPathBmp As String = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\BitMaps\"
     Public modQrCodeTxt As String = "QRCode.txt"
     Public modQrCodeBmp As String = "QRCode.bmp"
-    Public mStrSierraBDBakPath As String = Path.GetPathRoot(Environment.SystemDirectory) & "SierraBDBak\Pdv\"
+    Public mStrSierraBDBakPath As String = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraBDBak\Pdv\"
 
     ''' <summary>
     ''' The adapter, command, view and data set objects are shared by every caller of this module.
@@ -453,7 +453,7 @@ Module Vars
 
     Public mDicGeneratedReportsInt As Dictionary(Of Integer, String()) = New Dictionary(Of Integer, String())
 
-    Public mstrPathRfc As String = Path.GetPathRoot(Environment.SystemDirectory) & "TrfRfc"
+    Public mstrPathRfc As String = Path.GetPathRoot(Environment.SystemDirectory & "/") & "TrfRfc"
 
     Public dapCardex As New SqlDataAdapter
     Public dasCardex As New DataSet
@@ -502,6 +502,54 @@ Module Vars
     ''' 0.1 reads as 0.1D rather than the nearest Double, so money totals do not drift.
     ''' </summary>
     Public JSONDecimalSettings = New JsonSerializerSettings() With {
+        .FloatParseHandling = FloatParseHandling.Decimal
+    }
+
+    Public mMethod As String
+    Public mStrNomL As String
+    Public mStrNomC As String
+    Public mStrTerminal As String
+    Public mStrNumLorvoLor As String
+    Public mBolPdvApiServerSignOn As Int32
+    Public mStrBDStatCon As String
+    Public mStrBDCerConn As String
+    Public mStrBDAppConn As String
+    Public mIntTimesRunning As Int32
+    Public idxSQLiteLoc As Dictionary(Of String, DataRow)
+    Public lstUsoCFDI As New List(Of String)
+    Public lstRegimenFiscal As New List(Of String)
+    Public mStrAppVtaUri As String = "https://reports-api.example:11200/api"
+    Public mStrAppVtaUsr As String = "upload"
+    Public BackendPdvLoggerDebugDll As log4net.ILog
+    Public uid As String = "sa"
+    Public pwd As String = "YOUR_SA_PASSWORD"
+    Public mStrHoraCie As String
+    Public mDtSaleCloseDate As DateTime
+    Public mStrSaleDateUtc As DateTime
+    Public mBolAppStats As Int32
+    Public mBolLocReports As Int32
+    Public mBolShowLocReports As Int32
+    Public mStrTimbradoError As String
+    Public mBolRfcOnlyErrorCode As Int32
+    Public mStrImpresorRfc As String
+    Public mBNFecha As DateTime
+    Public mIntCfdiVer As Int32
+    Public mStrAppSvrSQL As String
+    Public mStrWebSvrSQL As String
+    Public mStrSegSvrSQL As String
+    Public mStrOpeSvrSQL As String
+    Public mStrOpeLic As String
+    Public mStrRappiPdvMesero As String
+    Public mStrRappiPdvCajero As String
+    Public mStrRappiPdvTerminal As String
+    Public mStrRappiPdvPrefNomCta As String
+    Public mStrRappiPdvTipoVta As String
+    Public mIntRappiTermPuertoTcp As Int32
+    Public mBolWebOrdersDemo As Int32
+    Public mBolSaveUploadRepsFiles As Int32
+    Public mBolSaveDailyStats As Int32
+    Public mBolRappiPagarCta As Int32
+    Public JSONDecimalRenameSettings As New JsonSerializerSettings() With {
         .FloatParseHandling = FloatParseHandling.Decimal
     }
 
