@@ -26,13 +26,16 @@ Public Class Startup
 
         End If
 
-        ' The host identity is dropped. Controllers only see identities the "Bearer" filter asks
-        ' the JWT middleware for.
-        config.SuppressDefaultHostAuthentication()
-        config.Filters.Add(New HostAuthenticationFilter("Bearer"))
-        config.MapHttpAttributeRoutes()
-        config.Routes.MapHttpRoute(name:="DefaultApi", routeTemplate:="{controller}/{id}", defaults:=New With {.id = RouteParameter.Optional})
-        Global.IxmeLin.IxmeLin.SwaggerConfig.Register(config)
+        ' WebApiConfig drops the host identity: controllers only see identities the "Bearer"
+        ' filter asks the JWT middleware for.
+        WebApiConfig.Register(config)
+        SwaggerConfig.Register(config)
+
+        '---IP DEL CLIENTE PARA GetIpAddress (FUERA DE IIS NO HAY HttpContext)
+        AppBuilderUseExtensions.Use(appBuilder, Function(ctx As Microsoft.Owin.IOwinContext, nxt As Func(Of Task))
+                                                    Runtime.Remoting.Messaging.CallContext.LogicalSetData("RemoteIpAddress", ctx.Request.RemoteIpAddress)
+                                                    Return nxt()
+                                                End Function)
 
         '---PARA HABILITAR POST DESDE CLASES ASP.NET WEBFORMS
         appBuilder.UseCors(CorsOptions.AllowAll)
@@ -48,6 +51,7 @@ Public Class Startup
                 .ValidateIssuerSigningKey = True,
                 .ValidIssuer = mStrIssuerURL,
                 .ValidAudience = mStrAudience,
+                .ValidAudiences = {"https://localhost/api/v2"},
                 .IssuerSigningKey = New SymmetricSecurityKey(Encoding.UTF8.GetBytes(mStrSecretKey)),
                 .ValidateLifetime = True,
                 .LifetimeValidator = AddressOf LifetimeValidator

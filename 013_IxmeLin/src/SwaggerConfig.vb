@@ -228,7 +228,7 @@ Public Class SwaggerConfig
     ''' As an Async Sub, the caller resumes at the first Await that does not finish at once. The
     ''' Swagger setup below may finish after startup continues.
     ''' </summary>
-    Public Shared Async Sub Register()
+    Public Shared Async Sub Register(config As HttpConfiguration)
 
         Try
 
@@ -272,10 +272,10 @@ Public Class SwaggerConfig
             If mBolSwagAuth Then
                 ' The handler is added only when Swagger access control is enabled, and before the
                 ' Swagger routes are set up.
-                GlobalConfiguration.Configuration.MessageHandlers.Add(New SwaggerAccessMessageHandler2())
+                config.MessageHandlers.Add(New SwaggerAccessMessageHandler2())
             End If
 
-            GlobalConfiguration.Configuration _
+            config _
                                 .EnableSwagger(Sub(c)
 
                                                    ' Generated URLs use the host the client requested,

@@ -8,6 +8,8 @@ Module WebApi_GetIpAddress
         ' Any failure is logged and returns a fixed marker instead of throwing.
         Try
 
+            ' Self-hosted (no HttpContext): the address the OWIN pipeline stored for this request.
+            If System.Web.HttpContext.Current Is Nothing Then mIpaddr = CStr(Runtime.Remoting.Messaging.CallContext.LogicalGetData("RemoteIpAddress")).PadLeft(15) : Return mIpaddr
             Dim ipAddress As String = System.Web.HttpContext.Current.Request.ServerVariables("HTTP_X_FORWARDED_FOR")
             Dim ipAddres2 As String = System.Web.HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")
             Dim ipAddres3 As String = System.Web.HttpContext.Current.Request.UserHostAddress

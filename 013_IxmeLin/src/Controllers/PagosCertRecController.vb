@@ -17,7 +17,7 @@ Namespace Controllers
         <Route("pagocert/{certificado}/{qrdata}")>
         <HttpPost>
         <ResponseType(GetType(PagoCertResponse))>
-        <Global.IxmeLin.IxmeLin.SwaggerProduces("application/json")>
+        <SwaggerProduces("application/json")>
         Async Function PostPagoCer(qrdata As String) As Task(Of IHttpActionResult)
 
             ' The same id goes into the activity log and the backend call, so both can be matched.
@@ -31,7 +31,7 @@ Namespace Controllers
 
             ' The user is checked before anything is logged or charged. On failure, the response
             ' built by the validation is returned as it is.
-            Dim validate As UserValidation = ValidateUser(Me.User, Request, requestId, localIP, False)
+            Dim validate As UserValidation = Await ValidateUser(Me.User, Request, requestId, localIP, False)
             If validate.status = False Then Return ResponseMessage(validate.response)
             Dim usr As User_Data = validate.user
 

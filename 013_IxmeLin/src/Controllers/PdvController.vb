@@ -34,7 +34,6 @@ Namespace Controllers
         ''' Envia una orden
         ''' </summary>
         ''' <remarks>Requiere autenticacion JWT</remarks>
-        <Route("ordenar")>
         <ResponseType(GetType(OrdenarResponse))>
         <HttpPost>
         Function PostOrdenar(<FromBody> value As OrdenarNota) As IHttpActionResult
@@ -54,7 +53,7 @@ Namespace Controllers
             Dim ip As String = GetIpAddress()
 
             ' Autenticar
-            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False)
+            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False).Result
             ' A failed validation returns the validation's own response before anything is logged
             ' or the back end is called, so rejected requests leave no activity line from this
             ' action.
@@ -120,7 +119,6 @@ Namespace Controllers
         ''' <returns>Tabla de iva</returns>
         ''' <remarks>Requiere autenticacion JWT</remarks>
         <Route("gettabiva")>
-        <Route("tablasiva")>
         <ResponseType(GetType(TablaIvaResponse))>
         <HttpGet>
         Public Function GetTabIva() As IHttpActionResult
@@ -135,7 +133,7 @@ Namespace Controllers
             Dim ip As String = GetIpAddress()
 
             ' Autenticar
-            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False)
+            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False).Result
             ' Same early return as the order action: no log line and no back-end call for a
             ' rejected caller.
             If validation.status = False Then
@@ -196,7 +194,6 @@ Namespace Controllers
         ''' <returns>Tabla de tipos de venta</returns>
         ''' <remarks>Requiere autenticacion JWT</remarks>
         <Route("gettpovta")>
-        <Route("tiposdeventa")>
         <ResponseType(GetType(TiposVentaResponse))>
         <HttpGet>
         Public Function GetTpoVta() As IHttpActionResult
@@ -211,7 +208,7 @@ Namespace Controllers
             Dim ip As String = GetIpAddress()
 
             ' Autenticar
-            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False)
+            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False).Result
             ' A rejected caller gets the validation response unchanged, with no log line and no
             ' back-end call.
             If validation.status = False Then
@@ -269,7 +266,6 @@ Namespace Controllers
         ''' <returns>Tabla de precios</returns>
         ''' <remarks>Requiere autenticacion JWT</remarks>
         <Route("getplus")>
-        <Route("plus")>
         <ResponseType(GetType(PlusResponse))>
         <HttpGet>
         Function GetAll(Optional cat As String = "0", Optional noNull As String = "0") As IHttpActionResult
@@ -284,7 +280,7 @@ Namespace Controllers
             Dim ip As String = GetIpAddress()
 
             ' Autenticar
-            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False)
+            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False).Result
             ' Validation runs before the query values cat and noNull are used, so a rejected
             ' caller never reaches the back end with them.
             If validation.status = False Then
@@ -344,7 +340,6 @@ Namespace Controllers
         ''' <returns>Precio</returns>
         ''' <remarks>Requiere autenticacion JWT</remarks>
         <Route("getplus/{plu}")>
-        <Route("plus/{plu}")>
         <ResponseType(GetType(PlusResponse))>
         <HttpGet>
         Public Function [Get](plu As String, Optional cat As String = "0", Optional NoNull As String = "0") As IHttpActionResult
@@ -359,7 +354,7 @@ Namespace Controllers
             Dim ip As String = GetIpAddress()
 
             ' Autenticar
-            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False)
+            Dim validation As UserValidation = UserAuthorization.ValidateUser(User, Request, sessionid, ip, False).Result
             ' Same early return: a rejected caller's plu is neither logged nor sent to the back
             ' end.
             If validation.status = False Then

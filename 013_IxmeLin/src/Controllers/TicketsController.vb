@@ -30,7 +30,7 @@ Namespace Controllers
 
 
             '--- Validar permisos de usuario con JWT
-            Dim validate As UserValidation = ValidateUser(Me.User, Request, requestID, localIP, False)
+            Dim validate As UserValidation = ValidateUser(Me.User, Request, requestID, localIP, False).Result
             ' On failure, the response built by the validation is returned as it is.
             If validate.status = False Then Return ResponseMessage(validate.response)
             Dim usr As User_Data = validate.user
