@@ -291,14 +291,31 @@ Public Partial Module SubsFunc_Generic
                                 mStrDelSvrSQL = sQLiteDataReader.ReadStringOrEmpty(55).Trim
                                 mStrRappiStoreId = sQLiteDataReader.ReadStringOrEmpty(56).Trim
                                 mStrRappiPagoPlu = sQLiteDataReader.ReadStringOrEmpty(57).Trim
-                                mBolRappiPago = sQLiteDataReader.ReadIntegerOrZero(58)
-                                mStrPdvMeseroRappi = sQLiteDataReader.ReadStringOrEmpty(59).Trim
-                                mStrPdvCajeroRappi = sQLiteDataReader.ReadStringOrEmpty(60).Trim
-                                mStrPdvTerminalRappi = sQLiteDataReader.ReadStringOrEmpty(61).Trim
-                                mStrPdvPrefNomCtaRappi = sQLiteDataReader.ReadStringOrEmpty(62).Trim
-                                mStrPdvTipoVtaRappi = sQLiteDataReader.ReadStringOrEmpty(63).Trim
+                                mBolRappiPagarCta = sQLiteDataReader.ReadIntegerOrZero(58)
+                                mStrRappiPdvMesero = sQLiteDataReader.ReadStringOrEmpty(59).Trim
+                                mStrRappiPdvCajero = sQLiteDataReader.ReadStringOrEmpty(60).Trim
+                                mStrRappiPdvTerminal = sQLiteDataReader.ReadStringOrEmpty(61).Trim
+                                mStrRappiPdvPrefNomCta = sQLiteDataReader.ReadStringOrEmpty(62).Trim
+                                mStrRappiPdvTipoVta = sQLiteDataReader.ReadStringOrEmpty(63).Trim
 
-                                mBolUseOTPPass = sQLiteDataReader.ReadIntegerOrZero(64)
+                                mIntRappiTermPuertoTcp = sQLiteDataReader.ReadIntegerOrZero(64)
+                                mBolUseOTPPass = sQLiteDataReader.ReadIntegerOrZero(65)
+                                mIntCfdiVer = sQLiteDataReader.ReadIntegerOrZero(67)
+                                mStrImpresorRfc = sQLiteDataReader.ReadStringOrEmpty(68).Trim
+                                mStrOpeSvrSQL = sQLiteDataReader.ReadStringOrEmpty(69).Trim
+                                mStrOpeLic = sQLiteDataReader.ReadStringOrEmpty(70).Trim
+                                mStrSegSvrSQL = sQLiteDataReader.ReadStringOrEmpty(71).Trim
+                                mStrWebSvrSQL = sQLiteDataReader.ReadStringOrEmpty(72).Trim
+                                mBolSaveUploadRepsFiles = sQLiteDataReader.ReadIntegerOrZero(73)
+                                mStrAppSvrSQL = sQLiteDataReader.ReadStringOrEmpty(74).Trim
+                                mBolWebOrdersDemo = sQLiteDataReader.ReadIntegerOrZero(75)
+                                mBolPdvApiServerSignOn = sQLiteDataReader.ReadIntegerOrZero(76)
+                                mBolLocReports = sQLiteDataReader.ReadIntegerOrZero(77)
+                                mBolShowLocReports = sQLiteDataReader.ReadIntegerOrZero(78)
+                                mBolSaveDailyStats = sQLiteDataReader.ReadIntegerOrZero(79)
+                                mBolAppStats = sQLiteDataReader.ReadIntegerOrZero(82)
+                                mIntTimesRunning = sQLiteDataReader.ReadIntegerOrZero(86)
+                                mBolRfcOnlyErrorCode = sQLiteDataReader.ReadIntegerOrZero(88)
 
                             End While
 

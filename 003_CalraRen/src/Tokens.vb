@@ -44,7 +44,7 @@ Public Class TokenResponse
     Public Property JSONResponse As String
 End Class
 
-Module Tokens
+Public Module Tokens
 
 Public Function GetNewToken(TokenSrv As String, username As String, password As String, Optional uploadData As Boolean = False, Optional type As Integer = 0, Optional terminal As String = "") As TokenResponse
     Dim row As New TokenResponse

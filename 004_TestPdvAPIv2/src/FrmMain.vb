@@ -51,7 +51,7 @@ Public Class FrmMain
         ' CreateDirectory does nothing if the folder already exists.
         System.IO.Directory.CreateDirectory(mPathDocsPdv)
         mStrWebApiSvr = "https://localhost/api/v2"
-        mStrWebApiSvr = "https://pdvtest.example:11500/api/v2"
+        mStrWebApiSvr = "http://127.0.0.1:9000/v2"
 
         mStrAPIUser = "1070"
         mStrAPIPass = ""
@@ -136,7 +136,7 @@ Public Class FrmMain
                             Dim strJson As String = Await response.Content.ReadAsStringAsync()
                             mStrTpoVtaJSON = strJson
                             Dim lstTpoVta As List(Of TiposDeVenta) = JsonConvert.DeserializeObject(Of List(Of TiposDeVenta))(strJson, JSONDecimalSettingsIndented)
-                            dtTpoVta = ListOf_To_Datatable(lstTpoVta)
+                            dtTpoVta = ListOfToDatatable(lstTpoVta)
                             idxTpoVta = BuildIndex(dtTpoVta, 0)
                             LstAddText("Se Recibieron " & lstTpoVta.Count & " Tpos Vta!!")
                             intCount += 1
@@ -191,10 +191,10 @@ Public Class FrmMain
                             mStrCatPluJSON = strJson
                             Dim dtCat As New DataTable
                             dtCatalogoPlus = New DataTable
-                            dtCat = ListOf_To_Datatable(lstPlus)
+                            dtCat = ListOfToDatatable(lstPlus)
                             ' dtCatalogoPlus holds the full, unfiltered list, separate from the
                             ' filtered tables below.
-                            dtCatalogoPlus = ListOf_To_Datatable(lstPlus)
+                            dtCatalogoPlus = ListOfToDatatable(lstPlus)
                             ' The sale catalog keeps five-character PLUs that start with neither
                             ' 9, 88 nor 89, sorted by Plu. The filter works on the text, so a PLU
                             ' like "00123" is kept as it is.
@@ -258,7 +258,7 @@ Public Class FrmMain
                             Dim strJson As String = Await response.Content.ReadAsStringAsync()
                             Dim lstIva As List(Of Iva) = JsonConvert.DeserializeObject(Of List(Of Iva))(strJson, JSONDecimalSettingsIndented)
                             mStrTabIvaJSON = strJson
-                            dtIVA = ListOf_To_Datatable(lstIva)
+                            dtIVA = ListOfToDatatable(lstIva)
                             idxIVA = BuildIndex(dtIVA, 0)
                             LstAddText("Se Recibieron " & lstIva.Count & " TiposIva!!")
                             ' Either the tax load or the employee load alone enables adding
@@ -307,7 +307,7 @@ Public Class FrmMain
                             Dim strJson As String = Await response.Content.ReadAsStringAsync()
                             Dim lstEmp As List(Of Server) = JsonConvert.DeserializeObject(Of List(Of Server))(strJson, JSONDecimalSettingsIndented)
                             mStrCatEmpJSON = strJson
-                            dtEmployee = ListOf_To_Datatable(lstEmp)
+                            dtEmployee = ListOfToDatatable(lstEmp)
                             idxEmployee = BuildIndex(dtEmployee, 0)
                             LstAddText("Se Recibieron " & lstEmp.Count & " Empleados!!")
                             BtnAdd.Enabled = True
@@ -787,7 +787,7 @@ Public Class FrmMain
             GetValidationTokens()
 
             Dim client As New HttpClient
-            client.BaseAddress = New Uri(mStrWebApiSvr + "/ordenar")
+            client.BaseAddress = New Uri(mStrWebApiSvr + "/order")
             client.DefaultRequestHeaders.Accept.Clear()
             client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
             client.Timeout = New TimeSpan(0, 0, 160)

@@ -22,9 +22,9 @@ Partial Public Class FrmCfg
     End Sub
 
     Private Sub FrmCfg_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        ' CodeBase is a file URI, so GetDirectoryName returns a form like "file:\C:\App".
-        CurrentDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
-        ' LocalPath turns "file:\C:\App" into "C:\App" and resolves escapes such as %20.
+        ' CodeBase is a file URI; LocalPath turns it into a plain path and resolves escapes such as
+        ' %20, so GetDirectoryName returns a form like "C:\App".
+        CurrentDir = Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
         CurrentDir = New Uri(CurrentDir).LocalPath 'incase you want local path
         Vars.mBolOwin = True
         BtnSaveData.Enabled = False
@@ -54,12 +54,12 @@ Partial Public Class FrmCfg
         TxbUserId.Text = 1
     End Sub
 
-    Private Sub BtnCardex_Click(sender As Object, e As EventArgs)
+    Private Sub BtnCardex_Click(sender As Object, e As EventArgs) Handles BtnCardex.Click
         Dim mFrmCardex As FrmCardex = New FrmCardex(0)
         mFrmCardex.Show()
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim mFrmCardex As FrmCardex = New FrmCardex(1)
         mFrmCardex.Show()
     End Sub
@@ -254,10 +254,10 @@ Partial Public Class FrmCfg
                         .Parameters("@GiftCardCashier").Value = Vars.mStrGiftCardCashier
                         .Parameters.Add("@GiftCardPayPlu", DbType.String)
                         .Parameters("@GiftCardPayPlu").Value = Vars.mStrGiftCardPayPlu
-                        .Parameters.Add("@GiftCardFolioPaypal", DbType.Int32)
-                        .Parameters("@GiftCardFolioPaypal").Value = Vars.mIntGiftCardFolioPaypal
-                        .Parameters.Add("@GiftCardPOS", DbType.String)
-                        .Parameters("@GiftCardPOS").Value = Vars.mStrGiftCardPos
+                        .Parameters.Add("@GiftCardFolioPayPal", DbType.Int32)
+                        .Parameters("@GiftCardFolioPayPal").Value = Vars.mIntGiftCardFolioPaypal
+                        .Parameters.Add("@GiftCardPos", DbType.String)
+                        .Parameters("@GiftCardPos").Value = Vars.mStrGiftCardPos
                         .Parameters.Add("@GiftCardPrefix", DbType.String)
                         .Parameters("@GiftCardPrefix").Value = Vars.mStrGiftCardPrefix
                         .Parameters.Add("@GiftCardCertPlu", DbType.String)

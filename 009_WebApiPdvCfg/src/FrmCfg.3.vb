@@ -118,10 +118,10 @@ Partial Public Class FrmCfg
         End Try
     End Sub
 
-    Private Sub DGVSucursales_ColumnWidthChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewColumnEventArgs)
+    Private Sub DGVSucursales_ColumnWidthChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewColumnEventArgs) Handles DGVSucursales.ColumnWidthChanged
     End Sub
 
-    Private Sub DGVSucursales_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub DGVSucursales_SelectionChanged(sender As Object, e As EventArgs) Handles DGVSucursales.SelectionChanged
         ' With no selected row, the grid turns read-only and edit and delete are off. Otherwise
         ' LblId shows the "id" cell of the selected row.
         If DGVSucursales.SelectedRows.Count = 0 Then
@@ -139,7 +139,7 @@ Partial Public Class FrmCfg
     End Sub
 
 
-    Private Sub BtnModSuc_Click(sender As Object, e As EventArgs)
+    Private Sub BtnModSuc_Click(sender As Object, e As EventArgs) Handles BtnModSuc.Click
         SaveSucursales()
     End Sub
 
@@ -149,7 +149,7 @@ Partial Public Class FrmCfg
         TxbGCPref.Text = TxbGCPref.Text.PadRight(6, "0")
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim vent As FrmPdvData
         vent = New FrmPdvData(0)
         vent.Show()
@@ -271,11 +271,11 @@ Partial Public Class FrmCfg
     End Sub
 
 
-    Private Sub Label29_DoubleClick(sender As Object, e As EventArgs)
+    Private Sub Label29_DoubleClick(sender As Object, e As EventArgs) Handles Label29.DoubleClick
         ts.StartSystemTaskSchedulerManager()
     End Sub
 
-    Private Sub Label30_DoubleClick(sender As Object, e As EventArgs)
+    Private Sub Label30_DoubleClick(sender As Object, e As EventArgs) Handles Label30.DoubleClick
         ' Opens this folder in the shell's default handler.
         Process.Start("C:\SierraDocs\WebApi_Pdv\Reps\Pdf\0001")
     End Sub
@@ -327,7 +327,7 @@ Partial Public Class FrmCfg
 
     End Sub
 
-    Private Sub TabPage4_Leave(sender As Object, e As EventArgs)
+    Private Sub TabPage4_Leave(sender As Object, e As EventArgs) Handles TabPage4.Leave
 
     End Sub
 
@@ -467,7 +467,7 @@ Partial Public Class FrmCfg
         Else
             Dim resp As DialogResult = MessageBox.Show("No se encuentra la base de datos BDApp en la instancia indicada, desea crear una nueva?", "", MessageBoxButtons.YesNo)
             If resp = DialogResult.Yes Then
-                If SubsFunc_Generic.CreateBDApp() Then
+                If CreateBDApp() Then
                     MsgBox("Base de datos creada correctamente.", MsgBoxStyle.Information)
                 Else
                     MsgBox("Error en creacion de BDApp", MsgBoxStyle.Critical)
@@ -557,7 +557,7 @@ Partial Public Class FrmCfg
 
 #Enable Warning IDE1006 ' Naming Styles
 
-    Private Sub BtnApp_Cer_Click(sender As Object, e As EventArgs)
+    Private Sub BtnApp_Cer_Click(sender As Object, e As EventArgs) Handles BtnApp_Cer.Click
 
 
         Dim vent As FrmPdvData
@@ -565,7 +565,7 @@ Partial Public Class FrmCfg
         vent.Show()
     End Sub
 
-    Private Sub ChkUsuario_Rec_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub ChkUsuario_Rec_CheckedChanged(sender As Object, e As EventArgs) Handles ChkUsuario_Rec.CheckedChanged
         If Me.ChkUsuario_Rec.Checked Then
             Me.TxbUserId.Visible = True
         Else
@@ -573,19 +573,19 @@ Partial Public Class FrmCfg
         End If
     End Sub
 
-    Private Sub BtnApp_Click(sender As Object, e As EventArgs)
+    Private Sub BtnApp_Click(sender As Object, e As EventArgs) Handles BtnApp.Click
         Dim vent As FrmPdvData
         vent = New FrmPdvData(1)
         vent.Show()
     End Sub
 
-    Private Sub BtnPdv_PdvApi_Click(sender As Object, e As EventArgs)
+    Private Sub BtnPdv_PdvApi_Click(sender As Object, e As EventArgs) Handles BtnPdv_PdvApi.Click
         Dim vent As FrmPdvData
         vent = New FrmPdvData(0)
         vent.Show()
     End Sub
 
-    Private Sub TxbSQLTimeout_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub TxbSQLTimeout_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TxbSQLTimeout.KeyPress
         ' Only digit keys and Backspace are accepted.
         If Not IsNumeric(e.KeyChar) And e.KeyChar <> ChrW(Keys.Back) Then
             e.Handled = True

@@ -117,7 +117,7 @@ Partial Public Class FrmCfg
 
     End Function
 
-    Private Async Sub BtnDelSuc_Click(sender As Object, e As EventArgs)
+    Private Async Sub BtnDelSuc_Click(sender As Object, e As EventArgs) Handles BtnDelSuc.Click
         Try
             ' Throws if no row is selected. The Catch shows the message and nothing is deleted.
             Dim sucursal As String = DGVSucursales.SelectedRows(0).Cells("sucursal").Value
@@ -145,7 +145,7 @@ Partial Public Class FrmCfg
     ''' Inserts a blank branch with sistema 1. Its empty code turns into the padded id on the next
     ''' save.
     ''' </summary>
-    Private Async Sub BtnAddSuc_Click(sender As Object, e As EventArgs)
+    Private Async Sub BtnAddSuc_Click(sender As Object, e As EventArgs) Handles BtnAddSuc.Click
         Try
             strSQLQuery = "INSERT INTO sucursales(sucursal, descripcion, url, sistema) VALUES (@sucursal, @descripcion, @url, @sistema);"
 

@@ -91,7 +91,7 @@ Module SubsVars
                 Dim objStreamWriter As System.IO.StreamWriter
 
                 objStreamWriter = New System.IO.StreamWriter(mStrDatFile, False)
-                objStreamWriter.WriteLine("http://pdv-test.example:10500/api")
+                objStreamWriter.WriteLine("http://127.0.0.1:9000")
                 objStreamWriter.WriteLine("usuario_demo")
                 objStreamWriter.WriteLine("PASSWORD_PLACEHOLDER")
                 objStreamWriter.WriteLine("")
