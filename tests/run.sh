@@ -5,14 +5,19 @@ set -u
 cd "$(dirname "$0")/.."
 root=$(pwd)
 export MONO_IOMAP=all
+export PATH="$root/stubs/bin/iisreset:$root/stubs/bin/cmd:$PATH"
 dotnet build Backend.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48)/xunit.console.exe
 out=$(mktemp -d)
 status=0
 for dll in tests/*.Tests/bin/Debug/net48/*.Tests.dll; do
   name=$(basename "$dll" .dll)
-  (cd "$(dirname "$dll")" && xvfb-run -a -s "-screen 0 1280x1024x24" \
-      mono "$runner" "$name.dll" -noshadow -xml "$out/$name.xml") || status=1
+  for try in 1 2; do  # a second try only when Mono itself crashed and left no results
+    (cd "$(dirname "$dll")" && xvfb-run -a -s "-screen 0 1280x1024x24" \
+        mono "$runner" "$name.dll" -noshadow -xml "$out/$name.xml") && break
+    [ -s "$out/$name.xml" ] && { status=1; break; }
+    [ $try = 2 ] && status=1
+  done
 done
 python3 - "$out" <<'PY'
 import glob, sys, xml.etree.ElementTree as ET

@@ -782,7 +782,7 @@ Public Partial Module SubsFunc_Generic
             Dim sourceFiles As List(Of String) = System.IO.Directory.GetFiles(_mPathTmpA, "*.*", System.IO.SearchOption.AllDirectories).ToList()
 
             For Each strFile In sourceFiles
-                Dim strNewFileName As String = strFile.Replace(_mPathTmpA & "\", "")
+                Dim strNewFileName As String = strFile.Substring(_mPathTmpA.Length + 1)
                 Try
                     If Not File.Exists(mPathDocsPdv & strNewFileName) Then File.Copy(strFile, mPathDocsPdv & strNewFileName, False)
                 Catch ex As Exception

@@ -6,7 +6,7 @@ Module MainInit
         mBolOwin = True
         mBolOwinWebApi = True
 
-        CurrentDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
+        CurrentDir = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         CurrentDir = New System.Uri(CurrentDir).LocalPath
 
         ' Both folder variables are set before any of the load steps below run.

@@ -343,8 +343,8 @@ Public Class SwaggerConfig
 
                                                End Sub) _
                                 .EnableSwaggerUi(Sub(c)
-                                                     ' A value of -1 hides the models section in the UI.
-                                                     c.DefaultModelsExpandDepth(-1)
+                                                     ' The store's swagModel: -1 hides the models section in the UI, 1 shows it.
+                                                     c.DefaultModelsExpandDepth(mIntSwagModel)
                                                      c.DocumentTitle(mStrSwaggerDocumentTitle)
                                                      c.DisableValidator()
                                                      c.EnableOAuth2Support("PdvApi", "clientSecret", "Swagger UI", "Swagger UI", " ", True)

@@ -15,7 +15,7 @@ Namespace Controllers
             ' Trailing slash is removed first so that appending the UI path never produces a
             ' double slash.
             Dim host As String = Me.ActionContext.Request.RequestUri.AbsolutePath.TrimEnd("/"c)
-            response.Headers.Location = New Uri(host & "/swagger/ui/index", UriKind.RelativeOrAbsolute)
+            response.Headers.Location = New Uri(host & "/swagger/ui/index", UriKind.Relative)
 
             Return response
         End Function
