@@ -38,9 +38,9 @@ Public Class FrmRappi
 
         bolNoSuc = False
         bolRestart = False
-        ' CodeBase is a file URI. LocalPath turns it into a Windows path, and the trailing
+        ' Location is the assembly's file path. LocalPath keeps it a local path, and the trailing
         ' backslash lets file names be appended directly.
-        CurrentDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
+        CurrentDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         CurrentDir = (New Uri(CurrentDir)).LocalPath & "\"
         ' The handler is attached before InitLoad shows FrmPlus, so every PLU it sends reaches
         ' FillPluData.
@@ -385,7 +385,7 @@ Public Class FrmRappi
             mStrMenuJSON = JsonConvert.SerializeObject(RappiMenu, Formatting.Indented)
             AddToDT(RappiMenuItem)
             ' The grid uses the same order as the list, with item.id as the final tiebreaker.
-            bsRappiMenuItems.Sort = "Sp ASC, item.sortingPosition ASC, item.id ASC"
+            bsRappiMenuItems.Sort = "SP ASC, item.sortingPosition ASC, item.id ASC"
 
             DgvMenuRappi.Update()
             DgvMenuRappi.RefreshEdit()
@@ -896,7 +896,7 @@ Public Class FrmRappi
             Next
 
             FillCboCategories()
-            bsRappiMenuItems.Sort = "Sp ASC, item.sortingPosition ASC, item.id ASC"
+            bsRappiMenuItems.Sort = "SP ASC, item.sortingPosition ASC, item.id ASC"
             DgvMenuRappi.Update()
             DgvMenuRappi.RefreshEdit()
             DgvMenuRappi.Refresh()

@@ -73,7 +73,7 @@ Public Class FrmWebHook
                 If DR("storeId") = storeId Then
                     ' Uses the stored eventId as the row index into dtWebhookEvents, and 0 is the
                     ' "s" column.
-                    dtWebhookEvents(DR("eventId"))(0) = True
+                    dtWebhookEvents.Rows(DR("eventId"))(0) = True
                 End If
             Next
             DGVWebhookEvents.ClearSelection()
@@ -298,7 +298,7 @@ Public Class FrmWebHook
             Case 5
                 lstr = "ping"
             Case 6
-                lstr = "store-conectivity"
+                lstr = "store-connectivity"
             Case Else
                 lstr = String.Empty
         End Select

@@ -39,3 +39,11 @@ Public Enum WebHook_Events As Integer
     <Description("Este evento habilita el proceso información de conectividad de las tiendas. (Cuando deja o vuelve a estar disponible para operar)")>
     STORE_CONNECTIVITY = 6
 End Enum
+
+''' <summary>
+''' Log levels as WriteLog numbers them.
+''' </summary>
+Public Enum dmsgType As Integer
+    Informativo = 1
+    [Error] = 3
+End Enum

@@ -38,7 +38,7 @@ Module Rappi_API_v2
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
             ServicePointManager.Expect100Continue = True
             ServicePointManager.DefaultConnectionLimit = 9999
-            ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+            ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
             Dim response As HttpResponseMessage = New HttpResponseMessage()
             response = client.GetAsync("").Result
@@ -93,7 +93,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -187,7 +187,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -279,7 +279,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -360,7 +360,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -448,7 +448,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -565,7 +565,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -641,7 +641,7 @@ Module Rappi_API_v2
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
             ServicePointManager.Expect100Continue = True
             ServicePointManager.DefaultConnectionLimit = 9999
-            ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+            ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
             Dim response As HttpResponseMessage = New HttpResponseMessage()
 
@@ -704,7 +704,7 @@ Module Rappi_API_v2
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 ServicePointManager.Expect100Continue = True
                 ServicePointManager.DefaultConnectionLimit = 9999
-                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                 Dim client As HttpClient = New HttpClient()
                 client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
@@ -764,7 +764,7 @@ Module Rappi_API_v2
                     ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                     ServicePointManager.Expect100Continue = True
                     ServicePointManager.DefaultConnectionLimit = 9999
-                    ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As Security.Cryptography.X509Certificates.X509Certificate, chain As Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+                    ServicePointManager.ServerCertificateValidationCallback = Function(s As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
                     Dim client As HttpClient = New HttpClient()
                     client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))

@@ -42,12 +42,12 @@ rappiAccessTokenJSON = @rappiAccessTokenJSON, storeId = @storeId WHERE storeId =
                     End Using
                 End Using
 
-                UpdateTokenMSSQL = True
+                Return True
 
             Else
 
                 WriteLog("Database BDDel not found.", 2, Nothing)
-                UpdateTokenMSSQL = False
+                Return False
 
             End If
 
@@ -100,7 +100,7 @@ WHERE storeId = " & storeId
                                     mClientSecret = sqlDataReader.ReadStringOrEmpty(4).Trim()
                                     mAudience = sqlDataReader.ReadStringOrEmpty(5).Trim()
                                 End While
-                                ReadTokenDataMSSQL = True
+                                Return True
                             End If
 
                         End Using
@@ -113,12 +113,12 @@ WHERE storeId = " & storeId
 
                 ' This is also reached when no row matched, so True does not mean a token was
                 ' found.
-                ReadTokenDataMSSQL = True
+                Return True
 
             Else
 
                 WriteLog("Database BDDel not found.", 2, Nothing)
-                ReadTokenDataMSSQL = False
+                Return False
 
             End If
 
@@ -207,10 +207,10 @@ END
                         sqlConnection.Close()
                     End Using
                 End Using
-                UpdateWebhookMSSQL = True
+                Return True
             Else
                 WriteLog("Database BDDel not found.", 2, Nothing)
-                UpdateWebhookMSSQL = False
+                Return False
             End If
         Catch ex As Exception
             WriteLog("Error UpdateWebhookMSSQL.", 3, ex)

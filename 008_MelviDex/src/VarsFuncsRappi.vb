@@ -17,8 +17,8 @@ Partial Module VarsFuncsRappi
     ''' Example: with Windows on C:, this is "C:\SierraBD\". Module fields initialise in declaration
     ''' order, so the paths built from this one must stay declared below it.
     ''' </summary>
-    Public mPathBD As String = IO.Path.GetPathRoot(Environment.SystemDirectory) & "SierraBD\"
-    Public mPathDocs As String = IO.Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\"
+    Public mPathBD As String = IO.Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraBD\"
+    Public mPathDocs As String = IO.Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\"
     ''' <summary>
     ''' Derived paths chain, for example "C:\SierraDocs\" becomes
     ''' "C:\SierraDocs\GallaDex_Deliveries\". Moving these lines above the fields they use would
@@ -33,7 +33,7 @@ Partial Module VarsFuncsRappi
     ''' </summary>
     Public mSQLiteDataDBFile As String = mPathDocsPdv & "Data\GallaDexDeliveries.db"
     Public mPathCfgFile As String = mPathDocsPdv & "Data\GallaDexDeliveries.json"
-    Public mSQLiteDataDBConnString As String = "Data Source=" & mSQLiteDataDBFile & ";Version=3;New=False;Compress=True;"
+    Public mSQLiteDataDBConnString As String = "Data Source=" & mSQLiteDataDBFile.Replace("\", IO.Path.DirectorySeparatorChar) & ";Version=3;New=False;Compress=True;"
     Public mDefaultPasswordRead = "<AES_PASSWORD>"
     Public AesEncryption As New AES_Encryption(mDefaultPasswordRead)
     

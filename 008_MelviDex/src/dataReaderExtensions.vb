@@ -1,7 +1,7 @@
 Module dataReaderExtensions
 
 
-    Public Function ReadNullAsEmptyString(ByVal reader As IDataReader, ByVal fieldName As String) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadNullAsEmptyString(ByVal reader As IDataReader, ByVal fieldName As String) As String
         Try
             If IsDBNull(reader.Item(fieldName)) Then Return String.Empty
             Return CType(reader.Item(fieldName), String)
@@ -10,7 +10,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
-    Public Function ReadStringOrEmpty(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadStringOrEmpty(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As String
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then Return ""
             Return CType(reader.Item(fieldOrdinal), String)
@@ -19,7 +19,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
-    Public Function ReadIntegerOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Integer
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadIntegerOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Integer
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then Return 0
             Return CType(reader.Item(fieldOrdinal), Integer)
@@ -28,7 +28,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
-    Public Function ReadDecimalOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Decimal
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadDecimalOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Decimal
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then Return 0D
             Return CType(reader.Item(fieldOrdinal), Decimal)
@@ -37,7 +37,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
-    Public Function ReadDateTimeOr19000101(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Date
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadDateTimeOr19000101(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Date
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then Return DateSerial(1900, 1, 1)
             Return CDate(reader.Item(fieldOrdinal))
@@ -46,7 +46,7 @@ Module dataReaderExtensions
         End Try
     End Function
 
-    Public Function ReadDoubleOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Double
+    <System.Runtime.CompilerServices.Extension()> Public Function ReadDoubleOrZero(ByVal reader As IDataReader, ByVal fieldOrdinal As Integer) As Double
         Try
             If IsDBNull(reader.Item(fieldOrdinal)) Then Return 0
             Return CType(reader.Item(fieldOrdinal), Double)
