@@ -421,7 +421,8 @@ CREATE TABLE PdvPunPor (
 )
 GO
 
--- Boards of the tablet back end ('config' and 'aspecto' hold one character per button).
+-- Boards of the tablet back end: _Pos (button configuration, 'e' = empty) and _Aspecto (tile size
+-- '0'-'3') hold one character per button.
 CREATE TABLE PdvTableros (
     PdvTablero_Cve char(3) NOT NULL PRIMARY KEY,
     PdvTablero_Img varchar(255) NULL,
@@ -435,17 +436,19 @@ GO
 -- Board buttons of the tablet back end.
 CREATE TABLE Tableros (
     ID_tabitem varchar(10) NOT NULL PRIMARY KEY,
-    ID_folio int NULL DEFAULT 0,
     ID_tablero char(3) NULL,
     ID_orden int NULL DEFAULT 0,
     Nom_fac_des_plu varchar(5) NULL,
-    Id_fam varchar(5) NULL,
-    Tex_tab_item varchar(40) NULL,
+    Tex_tab_item varchar(100) NULL,
+    ID_tab_nomC varchar(40) NULL,
     CLR_tab_item varchar(40) NULL,
     ID_tab_des varchar(100) NULL,
     ID_tab_table varchar(3) NULL,
-    dVer varchar(10) NULL,
-    ID_tab_image varchar(255) NULL
+    ID_tab_image varchar(255) NULL,
+    ID_tab_letBla int NOT NULL DEFAULT 0,
+    ID_tab_letNeg int NOT NULL DEFAULT 0,
+    ID_tab_tamLet int NOT NULL DEFAULT 0,
+    ID_tab_imagen bit NOT NULL DEFAULT 0
 )
 GO
 
@@ -471,125 +474,6 @@ CREATE TABLE Plu (
     MultiID_9B varchar(5) NULL,
     MultiID_10A varchar(5) NULL,
     MultiID_10B varchar(5) NULL
-)
-GO
-
--- Waiters of the tablet back end.
-CREATE TABLE Empleados (
-    cveMesero varchar(10) NOT NULL PRIMARY KEY,
-    cvePlantilla varchar(10) NULL,
-    nombre varchar(100) NULL,
-    rfc varchar(13) NULL,
-    calleNumero varchar(100) NULL,
-    colonia varchar(60) NULL,
-    codigoPostal varchar(10) NULL,
-    municipioDlegacion varchar(60) NULL,
-    curp varchar(18) NULL,
-    fechaIngreso datetime NULL,
-    fechaBaja datetime NULL,
-    motivoBaja varchar(100) NULL,
-    operandoLunes bit NULL DEFAULT 0,
-    operandoMartes bit NULL DEFAULT 0,
-    operandoMiercoles bit NULL DEFAULT 0,
-    operandoJueves bit NULL DEFAULT 0,
-    operandoViernes bit NULL DEFAULT 0,
-    operandoSabado bit NULL DEFAULT 0,
-    operandoDomingo bit NULL DEFAULT 0,
-    puesto varchar(40) NULL,
-    status int NULL DEFAULT 0,
-    password varchar(50) NULL,
-    proveedor varchar(40) NULL
-)
-GO
-
--- Accounts of the tablet back end.
-CREATE TABLE Cuentas (
-    PdvCta_Cve int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    PdvCta_Cto_Hora char(5) NULL,
-    PdvCta_Cto_Fecha varchar(10) NULL,
-    PdvCta_Pos char(2) NULL,
-    PdvCta_Cuenta char(6) NULL,
-    PdvCta_Num_Personas int NULL DEFAULT 0,
-    PdvCta_Num_Notas int NULL DEFAULT 0,
-    PdvCta_Empleado_Cve varchar(10) NULL,
-    PdvCta_Des varchar(100) NULL,
-    PdvCta_Tipo_Cuenta varchar(2) NULL,
-    PdvCta_Cliente varchar(100) NULL,
-    PdvCta_Sub decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Iva decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Credito decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Cambio decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Caja varchar(10) NULL,
-    PDVCta_Folio int NULL DEFAULT 0,
-    PDVCta_Locacion char(1) NULL,
-    PdvCta_FechaCta varchar(20) NULL,
-    PdvCta_Status char(1) NULL DEFAULT '0',
-    PdvCta_Enviado int NULL DEFAULT 0,
-    PdvCta_Nombre_Cuenta varchar(40) NULL,
-    PdvCta_Numero_Impreso int NULL DEFAULT 0,
-    PdvCta_Tip_Vxt varchar(20) NULL,
-    PdvCta_proveedor varchar(40) NULL,
-    PdvCta_Pago1 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago2 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago3 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago4 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago5 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago6 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago7 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago8 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Pago9 decimal(18,4) NULL DEFAULT 0,
-    PdvCta_Folio_TMP char(6) NULL,
-    PdvCta_Dia int NULL DEFAULT 0,
-    PdvCta_Tipo int NULL DEFAULT 0,
-    PdvCta_Hom int NULL DEFAULT 0,
-    PdvCta_FWD char(1) NULL DEFAULT '0',
-    PdvCta_Nota char(1) NULL DEFAULT '0',
-    PdvCta_Acumula_Efectivo char(1) NULL DEFAULT '0',
-    PdvCta_NumeroProducto varchar(10) NULL,
-    PdvCta_SubTotalCal decimal(18,4) NULL DEFAULT 0,
-    PdvCta_IvaCal decimal(18,4) NULL DEFAULT 0,
-    PdvCta_enWeb int NULL DEFAULT 0,
-    PdvCta_WaitUsed char(1) NULL DEFAULT '0',
-    PDVCta_Num_Cta int NULL DEFAULT 0,
-    PDVCta_Per int NULL DEFAULT 0,
-    PDVCta_Importe decimal(18,4) NULL DEFAULT 0
-)
-GO
-
--- Account movements of the tablet back end (PdvCardex_Id_cta = Cuentas.PdvCta_Cve).
-CREATE TABLE PDvCardex (
-    PdvCardex_Cve int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    PdvCardex_Id_cta int NULL,
-    PdvCardex_Tme char(5) NULL,
-    PdvCardex_Fch varchar(10) NULL,
-    PdvCardex_Vta char(2) NULL,
-    PdvCardex_Cta char(6) NULL,
-    PdvCardex_Per int NULL DEFAULT 0,
-    PdvCardex_Not int NULL DEFAULT 0,
-    PdvCardex_Op varchar(10) NULL,
-    PdvCardex_Des varchar(100) NULL,
-    PdvCardex_TipoCta varchar(2) NULL,
-    PdvCardex_Cte varchar(100) NULL,
-    PdvCardex_Sub decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Iva decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Cre decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Cam decimal(18,4) NULL DEFAULT 0,
-    PDVCardex_Caja varchar(10) NULL,
-    PdvCardex_Fol int NULL DEFAULT 0,
-    PdvCardex_Loc char(1) NULL,
-    PdvCardex_Imp int NULL DEFAULT 0,
-    PdvCardex_TipVxt varchar(20) NULL,
-    PdvCardex_Sta char(1) NULL DEFAULT '0',
-    PdvCardex_Env int NULL DEFAULT 0,
-    PdvCardex_Pago1 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago2 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago3 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago4 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago5 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago6 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago7 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago8 decimal(18,4) NULL DEFAULT 0,
-    PdvCardex_Pago9 decimal(18,4) NULL DEFAULT 0
 )
 GO
 

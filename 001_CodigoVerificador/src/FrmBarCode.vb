@@ -205,7 +205,7 @@ Public Class FrmBarCode
                             frms.Item("FrmPlus").Activate()
                             FrmPlus.loadDTPlusPagos()
                         Else
-                            Dim p As New FrmPlus
+                            Dim p As FrmPlus = My.Forms.FrmPlus
                             p.Show()
                         End If
                     End If

@@ -225,13 +225,13 @@ Public Class FrmMain
         ' This runs even if the query failed; the file then holds only the lines collected so far.
         Try
             ' The folder sits at the root of the system drive, e.g. C:\SybeDex.
-            Directory.CreateDirectory(Path.GetPathRoot(Environment.SystemDirectory) & "SybeDex")
+            Directory.CreateDirectory(Path.GetPathRoot(Environment.SystemDirectory & "/") & "SybeDex")
             Dim mstrArch As String
 
             If ChkTot.Checked Then
-                mstrArch = Path.GetPathRoot(Environment.SystemDirectory) & "SybeDex\Tickets+Totales+Reg.txt"
+                mstrArch = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SybeDex\Tickets+Totales+Reg.txt"
             Else
-                mstrArch = Path.GetPathRoot(Environment.SystemDirectory) & "SybeDex\Tickets.txt"
+                mstrArch = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SybeDex\Tickets.txt"
             End If
 
             ' False overwrites any earlier export.

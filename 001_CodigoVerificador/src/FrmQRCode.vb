@@ -191,7 +191,7 @@ Public Class FrmQRCode
                             collection("FrmPlus").Activate()
                             FrmPlus.loadDTPlusPagos()
                         Else
-                            Dim FrmPlus_1 As New FrmPlus
+                            Dim FrmPlus_1 As FrmPlus = My.Forms.FrmPlus
                             FrmPlus_1.Show()
                         End If
                     End If

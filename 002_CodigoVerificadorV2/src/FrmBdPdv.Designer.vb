@@ -327,6 +327,7 @@ Partial Class FrmBdPdv
         Me.Controls.Add(Me.LblSubTotal)
         Me.Controls.Add(Me.DataGridView1)
         Me.Font = New System.Drawing.Font("Consolas", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.KeyPreview = True
         Me.Name = "FrmBdPdv"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "FrmBdPdv"

@@ -57,7 +57,7 @@ Partial Public Class BackendPdv
                 Return ret
             End If
 
-            Me.dtEmpleados = Await GetEmpleadosAsync(empNumero).ContinueWith(Function(task) task).Result
+            Me.dtEmpleados = Await Task.Run(Function() New az With {.mstrPdvEmp_Cve_ = empNumero}.GetEmployee())
 
             If Me.dtEmpleados.Rows.Count > 0 Then
                 For Each dr As DataRow In Me.dtEmpleados.Rows
@@ -99,7 +99,7 @@ Partial Public Class BackendPdv
                             If PosAuth(rtn.vec_emp_pos, pos) Then
                                 rtn.status = 1
 
-                                Dim setStatus = Await SetEmpleadoStatusAsync(rtn.id, 1)
+                                Dim setStatus = Await Task.Run(Function() New ba With {.mstrPdvEmp_Cve_ = rtn.id, .mintPdvEmp_Sta_ = 1}.InsEmpleado())
                                 If setStatus Then
                                     values = JsonConvert.SerializeObject(rtn).ToString
                                 Else
@@ -119,7 +119,7 @@ Partial Public Class BackendPdv
                     End If
                 Else
                     rtn.status = 0
-                    Dim setStatus = Await SetEmpleadoStatusAsync(rtn.id, 0)
+                    Dim setStatus = Await Task.Run(Function() New ba With {.mstrPdvEmp_Cve_ = rtn.id, .mintPdvEmp_Sta_ = 0}.InsEmpleado())
                     If setStatus Then
                         values = JsonConvert.SerializeObject(rtn).ToString
                     Else

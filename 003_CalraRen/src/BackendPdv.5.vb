@@ -55,7 +55,7 @@ Partial Public Class BackendPdv
             idxPlu = BuildIndex(dtPlu, 0)
 
             ' A non-numeric cuentaId makes CInt throw, which ends in the fallback response.
-            dtCardex = Await GetCardexCuentaIdAsync(CInt(cuentaId)).ContinueWith(Function(task) task).Result
+            dtCardex = Await Task.Run(Function() New bb With {.mintPdvEmp_Sta_ = CInt(cuentaId)}.GetCuentasByEmpleado())
 
             Dim obDR As DataRow
 
@@ -191,7 +191,7 @@ Partial Public Class BackendPdv
                 ' Field(Of Integer/Decimal/Date) throws on DBNull, so one null in those columns
                 ' aborts the whole request and the fallback body is returned. Field(Of String)
                 ' yields Nothing instead. Indexes 0 to 33 must match the column order of
-                ' GetCardexCuentaIdAsync.
+                ' GetCuentasByEmpleado.
                 Dim dvPLUVista As New CardexVista With {
                         .id = obDR.Field(Of Integer)(0),
                         .cuenta_perteneciente = obDR.Field(Of Integer)(1),
@@ -274,7 +274,7 @@ Partial Public Class BackendPdv
             End If
 
 
-            dtCuenta = Await GetCuentaByTypeAsync(employeId, type, "0", "0").ContinueWith(Function(task) task).Result
+            dtCuenta = Await Task.Run(Function() New bc With {.mintPdvCta_Sta_ = type, .mstrPdvCta_Abr_ = employeId, .mstrPdvCta_StaAbi_ = "0", .mstrPdvCta_Sta_ = "0"}.GetCuentaByType())
 
             ' Type 3 returns a single account object; every other type returns the whole table as
             ' a JSON array.

@@ -345,10 +345,8 @@ skipreturn:
                 GoTo skipreturn
             End If
 
-            ' Awaiting the continuation yields the finished inner task, and .Result takes its
-            ' table. A fault in CambiarStatusAsync surfaces here as an exception and is caught
-            ' below.
-            dtCuenta = Await CambiarStatusAsync(cuentaid, rawCambiarStatus).ContinueWith(Function(task) task).Result
+            ' UpdCuentaEstado logs its own failures and then returns an empty table.
+            dtCuenta = Await Task.Run(Function() New be With {.mintPdvCta_Con_ = cuentaid, .mstrPdvCta_Sta_ = rawCambiarStatus}.UpdCuentaEstado())
 
             If dtCuenta.Rows.Count > 0 Then
 

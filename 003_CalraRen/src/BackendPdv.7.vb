@@ -35,7 +35,7 @@ Partial Public Class BackendPdv
                 WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Error ReadBackEndCFGJSONFILE.", 3, Nothing)
                 Return response
             End If
-            Dim res = Await GetCuentaCountAllCuentasEmpleadoAsync(employeId, "0")
+            Dim res = Await Task.Run(Function() New bd With {.mstrPdvCta_Abr_ = employeId, .mstrPdvCta_StaAbi = "0"}.GetCuentCountAllCuentasEmpleado())
             ' The async result is passed through as a string, with no extra serialization.
             response = CStr(res)
             WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Response: " & response, 0, Nothing)
@@ -88,8 +88,7 @@ Partial Public Class BackendPdv
         Vars.mMethod = method
 
         Dim oResult As DateTime = DateTime.Now
-        ' message and error are Nothing here, so a successful request returns this payload as it
-        ' stands.
+        ' message and error are Nothing here; the controller answers this payload with 500.
         response = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.timestamp = oResult.ToString("yyyy-MM-dd HH:mm:ss"), .message = Nothing, .details = "uri=" & Vars.mStrUri & ";client=" & Vars.mIp.Trim(), .error = Nothing})
 
         Try
@@ -97,8 +96,15 @@ Partial Public Class BackendPdv
                 WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Error ReadBackEndCFGJSONFILE.", 3, Nothing)
                 Return response
             End If
-            Await Sft_Version.foo()
-            ' Logs the default payload built above, because the awaited call returns nothing.
+            ' The posted order's products go to the open account whose PdvCta_Con is accountId.
+            ' A failure keeps the payload above with its error set: "no fue encontrado" for an
+            ' account that is not open.
+            Dim objRes = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OrdenarResponse)(Await New Pdv_Ordenar().PostOrder(value, stguid, stip, uri, "", "", method, False, CInt(accountId)))
+            If objRes.status = "200" Then
+                response = Newtonsoft.Json.JsonConvert.SerializeObject(objRes)
+            Else
+                response = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.timestamp = oResult.ToString("yyyy-MM-dd HH:mm:ss"), .message = Nothing, .details = "uri=" & Vars.mStrUri & ";client=" & Vars.mIp.Trim(), .error = objRes.msg})
+            End If
             WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "Request: & " & value & " Response: " & response, 0, Nothing)
         Catch ex As Exception
             WriteBackendLog(Vars.mStrGUID & " -- " & Vars.mIp & " -- " & Vars.mMethod & " -- " & Vars.mStrUri & " -- " & "ERROR Request: " & value, 3, ex)
@@ -200,7 +206,7 @@ Partial Public Class BackendPdv
                     ' A missing name is sent to the rename as an empty string, never as Nothing.
                     ModCuenta.name = ""
                 End If
-                dtCuenta = Await PutCuentaCuentaIdAsync(num_cuenta, ModCuenta.name).ContinueWith(Function(task) task).Result
+                dtCuenta = Await Task.Run(Function() New bf With {.mintPdvCta_Con_ = num_cuenta, .mstrPdvCta_NomCta_ = ModCuenta.name}.UpdCuentaName())
                 If Me.dtCuenta.Rows.Count > 0 Then
                     ' Only the first returned row is used. Any extra rows are ignored.
                     Dim result = CType(RowToObject(Me.dtCuenta.Rows(0), 1, Nothing), CuentaVista)

@@ -123,6 +123,7 @@ SELECT TOP 1 1
                                                      Using da As SqlDataAdapter = New SqlDataAdapter(cmd)
                                                          da.Fill(dt)
                                                      End Using
+                                                     strResp = CStr(dt.Rows.Count)
                                                  End Using
                                              End Using
                                          Catch ex As Exception
@@ -232,11 +233,11 @@ SELECT RTRIM([PdvTpo_Cve]) as id
                                          Dim dt As DataTable = New DataTable
                                          Dim strSql As String = "
 SELECT [PdvTablero_Cve] AS id
-    ,[PdvTablero_Img] AS img
     ,[PdvTablero_Des] AS descripcion
-    ,[PdvTablero_Aspecto] AS aspecto
-    ,[PdvTablero_Nva] AS nueva
     ,[PdvTablero_Pos] AS pos
+    ,[PdvTablero_Aspecto] AS aspecto
+    ,[PdvTablero_Img] AS img
+    ,[PdvTablero_Nva] AS nueva
   FROM [BDPdv].[dbo].[PdvTableros]"
 
                                          If String.IsNullOrEmpty(tableroId) = False Then
@@ -272,17 +273,19 @@ SELECT [PdvTablero_Cve] AS id
 
                                          Dim strSql As String = "
 SELECT [ID_tabitem] AS id
-    ,[ID_folio] AS folio
-    ,[ID_tablero] AS id_tablero
-    ,[ID_orden] AS orden
-    ,[Nom_fac_des_plu] AS id_prd
-    ,[Id_fam] AS id_dep
-    ,[Tex_tab_item] AS letra
-    ,[CLR_tab_item] AS clr
-    ,[ID_tab_des] AS item
+    ,[ID_tablero] AS tablero_id
     ,[ID_tab_table] AS boton
-    ,[dVer] AS pos
+    ,[Nom_fac_des_plu] AS plu_id
+    ,[ID_tab_des] AS nombre
     ,[ID_tab_image] AS img
+    ,[Tex_tab_item] AS nombre_largo
+    ,[ID_tab_nomC] AS nombre_corto
+    ,[ID_tab_letBla] AS letra_blanca
+    ,[ID_tab_letNeg] AS letra_negrita
+    ,[ID_tab_tamLet] AS tamanio_letra
+    ,[CLR_tab_item] AS clr
+    ,[ID_orden] AS orden
+    ,[ID_tab_imagen] AS imagen
 FROM [BDPdv].[dbo].[Tableros] 
     WHERE [ID_tablero] = @tableroId ORDER BY [ID_orden]"
 
@@ -865,7 +868,7 @@ SELECT [PdvCta_Cve] AS id
     End Function
 
     ''' <summary>
-    ''' The column positions read here must match the SELECT order in GetCuentaByTypeAsync. Column 8
+    ''' The column positions read here must match the SELECT order in GetCuentaByType. Column 8
     ''' (empleado_abridor) is never read, because obj1 supplies the EmpleadoVista instead. Any read
     ''' that fails is logged, and the method returns Nothing. This covers a DBNull in an Integer or
     ''' Decimal column, a type mismatch, or an obj1 that is not an EmpleadoVista. Only type 1 builds

@@ -319,7 +319,7 @@ Partial Public Class BackendPdv
 
             ' A failed load surfaces through .Result, is logged in the Catch, and leaves plu0
             ' empty.
-            dtEmpleados = Await GetEmpleadosAsync("").ContinueWith(Function(task) task).Result
+            dtEmpleados = Await Task.Run(Function() New az().GetEmployee())
 
             'dos.-procesamos
             plu0 = JsonConvert.SerializeObject(dtEmpleados, Formatting.Indented).ToString

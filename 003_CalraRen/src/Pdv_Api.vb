@@ -116,6 +116,7 @@ Public Class Pdv_Api
             If serverStatus = 0 Then
                 Return JsonConvert.SerializeObject(New ApiResponse(Of Integer)(405), Newtonsoft.Json.Formatting.Indented).ToString
             End If
+            Return New Pdv_Ordenar().PostOrder(strJSON, stGUID, stip, uri, userid, username, method, True).Result
 
         Catch ex As Exception
         End Try

@@ -27,13 +27,12 @@ Partial Public Class Pdv_CertRec
             queryResponse = New List(Of GiftCard)
 
 
+            cardinfo = Await QueryGiftCardsInfo(cardNumber, strIP, strGUID)
+
             ' Status stays 204 unless a card matches, its pin is updated and the re-query returns
             ' rows. Only that path sets 200.
             mDllStatus = 204
             mDllMsg = "NoContent"
-
-
-            cardinfo = Await QueryGiftCardsInfo(cardNumber, strIP, strGUID)
 
             Dim giftcard As GiftCard
 
@@ -95,8 +94,8 @@ Partial Public Class Pdv_CertRec
                     sqlCommand.Parameters.AddWithValue("@cardnumber", DbType.String)
                     sqlCommand.Parameters("@cardnumber").Value = cardnumber
                     sqlCommand.Parameters.AddWithValue("@pin", DbType.String)
-                    ' newPin is written exactly as given; no encryption happens here.
-                    sqlCommand.Parameters("@pin").Value = newPin
+                    ' Stored encrypted, the form ChangeGiftcardPin decrypts the stored nip from.
+                    sqlCommand.Parameters("@pin").Value = AesEncryption.Encrypt_CBC(newPin)
                     Await _connection.OpenAsync
                     Await sqlCommand.ExecuteNonQueryAsync
                     _connection.Close()

@@ -243,8 +243,8 @@ SELECT 0"
                             .Parameters.Add("@VipCli_Cat", SqlDbType.Char).Value = objClient.categoria
                             .Parameters.Add("@VipCli_Nom", SqlDbType.Char).Value = objClient.nombre
                             .Parameters.Add("@VipCli_Dom", SqlDbType.Char).Value = objClient.domicilio
-                            .Parameters.Add("@VipCli_Col", SqlDbType.Char).Value = objClient.categoria
-                            .Parameters.Add("@VipCli_Cp", SqlDbType.Char).Value = objClient.colonia
+                            .Parameters.Add("@VipCli_Col", SqlDbType.Char).Value = objClient.colonia
+                            .Parameters.Add("@VipCli_Cp", SqlDbType.Char).Value = objClient.codigoPostal
                             .Parameters.Add("@VipCli_Ciu", SqlDbType.Char).Value = objClient.ciudad
                             .Parameters.Add("@VipCli_Edo", SqlDbType.Char).Value = objClient.estado
                             .Parameters.Add("@VipCli_Tel", SqlDbType.Char).Value = objClient.telefono

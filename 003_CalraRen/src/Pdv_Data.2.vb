@@ -60,7 +60,7 @@ Partial Public Class Pdv_Data
 
         Try
             'Descarga la ultima base de datos de la sucursal y la adjunta para consultar la informacion 
-            If salesDate = "now" Or repNum = "99" Then
+            If salesDate = "now" Or salesDate = "" Or repNum = "99" Then
                 DescDBSuc = "BDPdv"
                 mStrBDRepConn = "Server=" & mStrPdvSvrSQL & ";uid=" & uid & ";pwd=" & pwd & ";database=BDPdv;Connection Timeout=" & mIntSQLTimeOut
             Else

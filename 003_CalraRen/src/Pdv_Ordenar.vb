@@ -29,6 +29,7 @@ Public Class Pdv_Ordenar
     Dim lstClientes As New List(Of ClienteOrden)
 
     Dim strPdvCta As String
+    Dim intPdvCtaPtr As Integer
 
     Dim webOrderDate As DateTime
 #End Region
@@ -40,13 +41,15 @@ Public Class Pdv_Ordenar
     ''' Always answers with a JSON status built from mDllStatus and mDllMsg, not from the Boolean
     ''' that InsertOrder returns. The codes are 5000 for config, 4042 for clients, 4043 for an
     ''' exception thrown out of InsertOrder and 4044 for any other error. Otherwise the code is
-    ''' whatever InsertOrder set.
+    ''' whatever InsertOrder set; for apiPdv (v2) its "200" is answered as "201". With ptrCta the
+    ''' products go to that open account (its PdvCta_Con) instead of a new one.
     ''' </summary>
     Public Async Function PostOrder(strJSON As String, strGUID As String, ip As String,
                                     uri As String, userid As String, username As String,
-                                    method As String, Optional apiPdv As Boolean = False) As Task(Of String)
+                                    method As String, Optional apiPdv As Boolean = False, Optional ptrCta As Integer = 0) As Task(Of String)
 
         bolRegPago = False
+        intPdvCtaPtr = ptrCta
         Dim objRes As New OrdenarResponse
 
         mStrGUID = strGUID
@@ -130,7 +133,7 @@ Public Class Pdv_Ordenar
         'add to log
         AddToCardex(mStrUri, method, mDllStatus, mDllMsg, mStrUserid, mStrUsername, strJSON)
 
-        objRes.status = mDllStatus
+        objRes.status = If(apiPdv AndAlso mDllStatus = "200", "201", mDllStatus)
         objRes.msg = mDllMsg
 
         ' strPdvCta is not cleared per call. If the failure comes before the account number is
@@ -146,6 +149,7 @@ Public Class Pdv_Ordenar
 
     ''' <summary>
     ''' Writes one order as PdvCta, then PdvCdx, PdvPag, the ticket number, PdvCdxTab and PdvCtaTab.
+    ''' PdvPag rows and the account's amounts are written only when the order carries payments.
     ''' Each step opens its own connection with no transaction, so rows from earlier steps stay when
     ''' a later step fails. On the first failure it sets mDllStatus and mDllMsg and returns False.
     ''' On success the status is "200". strData must hold an OrdenarNota, or the assignment below
@@ -187,6 +191,7 @@ Public Class Pdv_Ordenar
         dtPlus = ListOfToDatatable(lstPlus)
         dtPagos = ListOfToDatatable(lstPagos)
         dtClientes = ListOfToDatatable(lstClientes)
+        bolRegPago = dtPagos.Rows.Count > 0
 
         Dim datHorNota As DateTime
         Dim pdvCta_Hor As String
@@ -299,11 +304,15 @@ Public Class Pdv_Ordenar
                 Dim strSql As String
                 ' Only failures inside this block, including a DBNull result, report 4400. A
                 ' Nothing result passes here and then fails at PadLeft below, coming out as 441.
+                ' An order for an existing open account (intPdvCtaPtr, its PdvCta_Con) takes that
+                ' account's number instead of a new one.
                 strSql = "EXEC dbo.sp_FolioCta"
+                If intPdvCtaPtr > 0 Then strSql = "SELECT PdvCta_Cta FROM PdvCta WHERE PdvCta_Con = @Con AND PdvCta_StaAbi = '0'"
                 Using sqlCon As New SqlConnection(mStrBDPdvConn)
 
                     Using sqlCmd As New SqlCommand(strSql, sqlCon)
                         sqlCmd.CommandType = CommandType.Text
+                        If intPdvCtaPtr > 0 Then sqlCmd.Parameters.AddWithValue("@Con", intPdvCtaPtr)
 
                         sqlCon.Open()
                         strPdvCta = sqlCmd.ExecuteScalar()
@@ -316,6 +325,12 @@ Public Class Pdv_Ordenar
                 WriteErrorLog(mDllStatus & " - " & mDllMsg, False, Nothing)
                 Return False
             End Try
+            If intPdvCtaPtr > 0 AndAlso IsNothing(strPdvCta) Then
+                mDllMsg = "El registro de cuenta abierta " & intPdvCtaPtr & " no fue encontrado"
+                mDllStatus = "404"
+                WriteErrorLog(mDllStatus & " - " & mDllMsg, False, Nothing)
+                Return False
+            End If
 
             ' Left-padded to six digits, so 42 becomes "000042". A longer number is kept whole.
             pdvCta_Cta = strPdvCta.PadLeft(6, "0")
@@ -593,7 +608,7 @@ SELECT SCOPE_IDENTITY()
                         ' SCOPE_IDENTITY returns the identity of the new PdvCta row. It is kept as
                         ' text and sent as Int for PdvCdx_Ptr and PdvPag_Ptr, which tie the lines
                         ' and payments to this account.
-                        pdvCta_Ptr = sqlCmd.ExecuteScalar()
+                        If intPdvCtaPtr > 0 Then pdvCta_Ptr = intPdvCtaPtr Else pdvCta_Ptr = sqlCmd.ExecuteScalar()
                         sqlCmd.Parameters.Clear()
 
                         mDllMsg = "Cuenta Actualizada Correctamente"

@@ -4,8 +4,9 @@ Partial Public Class Rfc_Facturar
 
     ''' <summary>
     ''' Records the stamped invoice in RfcFacturas with the same 43-value layout as
-    ''' Registrar_FolioNoTimbrado: folio, receiver RFC, date, subtotal, VAT and total, the series
-    ''' in place of "Z", the client and the ticket date.
+    ''' Registrar_FolioNoTimbrado: folio, receiver RFC, date, subtotal, VAT and total, type "F", the
+    ''' stamp's UUID, the series in place of "Z", the client, the ticket's folio and its date, as
+    ''' vwRfcFacturas and vwTkt find an invoiced ticket.
     ''' </summary>
     Private Sub Grabar_factura()
         ' SQL Server reads yyyyMMdd the same way under any language or date format setting.
@@ -20,9 +21,9 @@ Partial Public Class Rfc_Facturar
         & PreparaStr(0) & "," _
         & PreparaStr(0) & "," _
         & PreparaStr(0) & "," _
-        & PreparaStr("0") & "," _
+        & PreparaStr("F") & "," _
         & PreparaStr(0) & "," _
-        & PreparaStr("") & "," _
+        & PreparaStr(mUuid) & "," _
         & PreparaStr("") & "," _
         & PreparaStr("") & "," _
         & PreparaStr("") & "," _
@@ -50,7 +51,7 @@ Partial Public Class Rfc_Facturar
         & PreparaStr("") & "," _
         & PreparaStr("") & "," _
         & PreparaStr("2") & "," _
-        & PreparaStr(0) & "," _
+        & PreparaStr(Me.intTkt) & "," _
         & PreparaStr(Format(Me.mDatFecTkt.Date, "yyyyMMdd HH:mm:ss").ToString()) & "," _
         & PreparaStr(0) & "," _
         & PreparaStr(0) _

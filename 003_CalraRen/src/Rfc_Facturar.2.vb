@@ -233,50 +233,50 @@ Partial Public Class Rfc_Facturar
     ''' </summary>
     Private Sub Verificar_carpeta()
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "BDrive"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "BDrive"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "BDrive\Zback"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "BDrive\Zback"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas\Cer"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas\Cer"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas\Cfd"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas\Cfd"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas\Pdf"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas\Pdf"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas\Cfd\" & modAno
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas\Cfd\" & modAno
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\FE\Ventas\Pdf\" & modAno
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\FE\Ventas\Pdf\" & modAno
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\WSDL_Pdv"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\WSDL_Pdv"
         strDestino = mPathDocsPdv
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\WSDL_Pdv\TEMP"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\WSDL_Pdv\TEMP"
         ' mPathDocsPdv must end with a path separator, because "Rfc\TEMP" is appended directly.
         strDestino = mPathDocsPdv & "Rfc\TEMP"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\WSDL_Pdv\LOGS"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\WSDL_Pdv\LOGS"
         strDestino = mPathDocsPdv & "Logs"
         System.IO.Directory.CreateDirectory(strDestino)
 
-        strDestino = Path.GetPathRoot(Environment.SystemDirectory) & "SierraDocs\WSDL_Pdv\Docs"
+        strDestino = Path.GetPathRoot(Environment.SystemDirectory & "/") & "SierraDocs\WSDL_Pdv\Docs"
         strDestino = mPathDocsPdv & "Rfc\Docs"
         System.IO.Directory.CreateDirectory(strDestino)
 

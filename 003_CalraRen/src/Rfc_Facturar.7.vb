@@ -24,7 +24,11 @@ Partial Public Class Rfc_Facturar
         mDoc = mFeSer & mFac & " " & mFec & " " & mCli
 
         cfdiXmlTemp = mPathDocsPdv & "Rfc\TEMP\" & StrGUID & "\Rfc\TEMP\" & mFac & ".nt.xml"
-        cfdiXmlTimb = mPathCfd & mFac & ".xml"
+        ' The stamped XML takes the document's name, as the PDF, the mail and the already-invoiced
+        ' lookup expect it.
+        cfdiXmlTimb = mPathCfd & mDoc & ".xml"
+        ' The stamped file is also the one the tax analysis reads back after saving.
+        strDocXml = cfdiXmlTimb
 
         okValida = False
 

@@ -156,10 +156,8 @@ Partial Public Class Rfc_Facturar
         Dim fileName As String
         Try
             If String.IsNullOrEmpty(CurrentDir) Then
-                CurrentDir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
-                ' CodeBase is a file URI, so the directory still carries the file scheme;
-                ' LocalPath turns it into a plain Windows path.
-                CurrentDir = New Uri(CurrentDir).LocalPath
+                ' CodeBase is a file URI; LocalPath turns it into a plain path before its folder is taken.
+                CurrentDir = System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
             End If
         Catch ex As Exception
             SubsFunc_Generic.WriteErrorLog("SessionID: " & Me.StrGUID & " -- " & Me.Ip & " -- " & "CheckBaseFiles CurentDir - " & ex.Message, False, Nothing)
@@ -196,10 +194,9 @@ Partial Public Class Rfc_Facturar
             Dim strArchOri As String
             Dim strArchTrg As String
             Try
-                ' The pfx path is the certificate path lowercased, with ".cer" replaced by ".pfx".
-                ' For example, "C:\Certs\Emisor.CER" becomes "c:\certs\emisor.pfx". Lowercasing
-                ' lets the swap match any casing of the extension.
-                strArchOri = Replace(mStrCertiPath.ToString.ToLower(), ".cer", ".pfx")
+                ' The pfx path is the certificate path with ".cer" replaced by ".pfx", matching the
+                ' extension in any casing: "C:\Certs\Emisor.CER" becomes "C:\Certs\Emisor.pfx".
+                strArchOri = Replace(mStrCertiPath.ToString, ".cer", ".pfx", 1, -1, CompareMethod.Text)
             Catch ex As Exception
                 SubsFunc_Generic.WriteErrorLog("SessionID: " & Me.StrGUID & " -- " & Me.Ip & " -- " & "CheckBaseFiles Cer - " + ex.Message, False, Nothing)
                 ' With an empty path, File.Exists returns False and the copy below throws. The
@@ -207,7 +204,7 @@ Partial Public Class Rfc_Facturar
                 strArchOri = String.Empty
             End Try
             Try
-                strArchTrg = Replace(Me.mFeRutCer.ToString.ToLower(), ".cer", ".pfx")
+                strArchTrg = Replace(Me.mFeRutCer.ToString, ".cer", ".pfx", 1, -1, CompareMethod.Text)
             Catch ex As Exception
                 SubsFunc_Generic.WriteErrorLog("SessionID: " & Me.StrGUID & " -- " & Me.Ip & " -- " & "CheckBaseFiles Cer 2 - " + ex.Message, False, Nothing)
                 strArchTrg = String.Empty

@@ -39,6 +39,8 @@ Public Class Sft_Version
         Try
 
             If Vars.mBolOwin Then
+                ' The web service sets no CurrentDir of its own: the folder of this library.
+                If String.IsNullOrEmpty(Vars.CurrentDir) Then Vars.CurrentDir = Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
                 filename = Vars.CurrentDir & "\Install\versft.dat"
             Else
                 ' HttpContext.Current exists only during a web request; without one this throws

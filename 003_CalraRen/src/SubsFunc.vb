@@ -244,9 +244,11 @@ Public Module SubsFunc
     End Function
 
     ''' <summary>
-    ''' Extracts an archive with the bundled 7-Zip (see Extract7zLocal).
+    ''' Extracts an archive with the bundled 7-Zip (see Extract7zLocal), which sits beside this
+    ''' library: the web service sets no CurrentDir of its own.
     ''' </summary>
     Public Function Extract7z(ByVal strZipname As String, ByVal strTargetDir As String, Optional strFiles As String = "") As Boolean
+        If String.IsNullOrEmpty(CurrentDir) Then CurrentDir = System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
         Return Extract7zLocal(strZipname, strTargetDir, strFiles)
     End Function
 

@@ -205,8 +205,8 @@ Partial Public Class FrmMain
                     CmdSql.Parameters.Add("@auth", DbType.Int32)
                     CmdSql.Parameters("@auth").Value = mBolAuthUsers
 
-                    CmdSql.Parameters.Add("@debuglog", DbType.Int32)
-                    CmdSql.Parameters("@debuglog").Value = mBolDebugLog
+                    CmdSql.Parameters.Add("@debugLog", DbType.Int32)
+                    CmdSql.Parameters("@debugLog").Value = mBolDebugLog
 
                     CmdSql.Parameters.Add("@BDSvcSQL", DbType.String)
                     CmdSql.Parameters("@BDSvcSQL").Value = mStrSvcSQL

@@ -80,10 +80,10 @@ Partial Public Class FrmMain
 
     Private Sub FrmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        ' CodeBase is a file URI, so its directory is turned back into a local path through
-        ' Uri.LocalPath.
-        CurrentDir = Path.GetDirectoryName(GetExecutingAssembly().CodeBase)
-        CurrentDir = New Uri(CurrentDir).LocalPath
+        ' CodeBase is a file URI, so it is turned back into a local path through Uri.LocalPath
+        ' before its directory is taken.
+        CurrentDir = New Uri(GetExecutingAssembly().CodeBase).LocalPath
+        CurrentDir = Path.GetDirectoryName(CurrentDir)
         CurrentDirApi = CurrentDir
         ' CreateDirectory does nothing when the folder already exists, so this is safe on every
         ' start.

@@ -127,9 +127,9 @@ Partial Public Class FrmCfg
             End Using
             Using SqlConn As New SqlConnection(Vars.mStrBDAppConn)
                 Using SqlCmd As New SqlCommand("
-CREATE TABLE [dbo].[users]([id] [int] IDENTITY(1,1) NOT NULL, [email] [varchar](256) NULL, CONSTRAINT [PK_users] PRIMARY KEY CLUSTERED ([id] ASC));
-CREATE TABLE [dbo].[giftcard]([id] [int] IDENTITY(1,1) NOT NULL, [card_number] [varchar](50) NULL, CONSTRAINT [PK_giftcard] PRIMARY KEY CLUSTERED ([id] ASC));
-CREATE TABLE [dbo].[rewards_card]([id] [int] IDENTITY(1,1) NOT NULL, [card_number] [varchar](50) NULL, CONSTRAINT [PK_rewards_card] PRIMARY KEY CLUSTERED ([id] ASC));
+CREATE TABLE [dbo].[users]([id] [int] IDENTITY(1,1) NOT NULL, [email] [nvarchar](256) NULL, CONSTRAINT [PK_users] PRIMARY KEY CLUSTERED ([id] ASC));
+CREATE TABLE [dbo].[giftcard]([card_number] [nvarchar](30) NOT NULL, CONSTRAINT [PK_giftcard] PRIMARY KEY CLUSTERED ([card_number] ASC));
+CREATE TABLE [dbo].[rewards_card]([card_number] [nvarchar](30) NOT NULL, CONSTRAINT [PK_rewards_card] PRIMARY KEY CLUSTERED ([card_number] ASC));
 INSERT INTO [dbo].[users] ([email]) VALUES ('admin');", SqlConn)
                     SqlConn.Open()
                     SqlCmd.ExecuteNonQuery()

@@ -31,9 +31,10 @@ Public Class Startup
         WebApiConfig.Register(config)
         SwaggerConfig.Register(config)
 
-        '---IP DEL CLIENTE PARA GetIpAddress (FUERA DE IIS NO HAY HttpContext)
+        '---IP DEL CLIENTE PARA GetIpAddress Y CUERPO RELEIBLE (FUERA DE IIS NO HAY HttpContext)
         AppBuilderUseExtensions.Use(appBuilder, Function(ctx As Microsoft.Owin.IOwinContext, nxt As Func(Of Task))
                                                     Runtime.Remoting.Messaging.CallContext.LogicalSetData("RemoteIpAddress", ctx.Request.RemoteIpAddress)
+                                                    Dim body As New IO.MemoryStream() : ctx.Request.Body.CopyTo(body) : body.Position = 0 : ctx.Request.Body = body
                                                     Return nxt()
                                                 End Function)
 

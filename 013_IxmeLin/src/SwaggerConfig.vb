@@ -247,7 +247,10 @@ Public Class SwaggerConfig
                 ' Example: virtual path "/Serv_Auxiliar" with the default URL gives
                 ' "/Serv_Auxiliar/api/authenticate". A path ending in "/" would give "//api",
                 ' which Replace folds back. At the site root the URL stays as is.
-                mStrBasePath = Web.HttpRuntime.AppDomainAppVirtualPath
+                ' Self-hosted (mBolOwin) there is no IIS application path; touching HttpRuntime there
+                ' would also swap the configuration system for System.Web's, which outside IIS reads
+                ' only an entry program's file (none in a test runner's domain).
+                If Not mBolOwin Then mStrBasePath = Web.HttpRuntime.AppDomainAppVirtualPath
                 Dim tokenUrl As String = If(String.IsNullOrEmpty(mStrSwaggerTokenUrl), "/api/authenticate", mStrSwaggerTokenUrl)
                 If Not String.IsNullOrEmpty(mStrBasePath) AndAlso mStrBasePath <> "/" Then
                     ' This overwrites the shared setting with the prefixed value, so Register must

@@ -184,10 +184,10 @@ Public Module WebApi_VarsSubsFunc
     ''' </summary>
     Public Function Create_db(Optional Sp As Boolean = False) As Task(Of Boolean)
         Dim strSQL As String = "
-CREATE TABLE IF NOT EXISTS users (id INTEGER PRIMARY KEY AUTOINCREMENT, username TEXT NOT NULL, name TEXT, password TEXT, email TEXT,
+CREATE TABLE IF NOT EXISTS users (id INTEGER PRIMARY KEY AUTOINCREMENT, username TEXT NOT NULL CHECK (username <> ''), name TEXT, password TEXT, email TEXT,
  role TEXT, status INTEGER DEFAULT 1, lastaccess DATETIME DEFAULT CURRENT_TIMESTAMP, laststatus TEXT DEFAULT '', lastipaddr TEXT DEFAULT '',
  roleId INTEGER DEFAULT 1, emailConfirmed INTEGER DEFAULT 0, clientsList TEXT DEFAULT '');
-CREATE TABLE IF NOT EXISTS swagger (id INTEGER PRIMARY KEY AUTOINCREMENT, username TEXT NOT NULL, password TEXT, status INTEGER DEFAULT 1,
+CREATE TABLE IF NOT EXISTS swagger (id INTEGER PRIMARY KEY AUTOINCREMENT, username TEXT NOT NULL CHECK (username <> ''), password TEXT, status INTEGER DEFAULT 1,
  lastaccess DATETIME DEFAULT CURRENT_TIMESTAMP, laststatus TEXT DEFAULT '', lastipaddr TEXT DEFAULT '');
 CREATE TABLE IF NOT EXISTS params (id INTEGER PRIMARY KEY, swagAuth INTEGER DEFAULT 0, swagModel INTEGER DEFAULT -1, debug INTEGER DEFAULT 0,
  userAuth INTEGER DEFAULT 1, debugLog INTEGER DEFAULT 0, BDSvcSQL TEXT DEFAULT '', BDPdvSQL TEXT DEFAULT '', SqlTimeOut INTEGER DEFAULT 30,

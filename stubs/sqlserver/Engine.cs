@@ -262,6 +262,13 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
                     var tx = new Tx(this, cv) { Root = cv.SelectStatement.QueryExpression as QuerySpecification };
                     var r = tx.Resolve(cv.SchemaObjectName);
                     Ddl($"CREATE VIEW {Tx.Format(r)} AS {tx.Expr(cv.SelectStatement)}");
+                    // SQLite declares no type for a view's computed columns (CAST, CASE, ...): keep the T-SQL ones.
+                    Run($"CREATE TABLE IF NOT EXISTS {Tx.Q(r.Schema)}.__viewcols(name TEXT COLLATE NOCASE, ord INTEGER, decl TEXT)", out _, out _);
+                    Run($"DELETE FROM {Tx.Q(r.Schema)}.__viewcols WHERE name = @n", out _, out _, new() { ["@n"] = r.Table });
+                    if (tx.RootTypes != null && !tx.RootStars.Any(x => x))
+                        for (int i = 0; i < tx.RootTypes.Count; i++)
+                            if (tx.RootTypes[i] != null)
+                                Run($"INSERT INTO {Tx.Q(r.Schema)}.__viewcols VALUES (@n, @o, @d)", out _, out _, new() { ["@n"] = r.Table, ["@o"] = (long)i, ["@d"] = tx.RootTypes[i].ToDecl() });
                     break;
                 }
             case CreateTriggerStatement tr: CreateTrigger(tr); break;
@@ -338,7 +345,9 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
         {
             int stars = tx.RootStars.Count(x => x), per = stars > 0 ? (n - (tx.RootTypes.Count - stars)) / stars : 0, k = 0;
             for (int e = 0; e < tx.RootTypes.Count && k < n; e++)
-                if (tx.RootStars[e]) k += per; else st[k++] = tx.RootTypes[e];
+                if (!tx.RootStars[e]) st[k++] = tx.RootTypes[e];
+                else if (tx.RootStarTypes[e] is { } sts && sts.Count == per) foreach (var x in sts) st[k++] = x;
+                else k += per;
         }
         var cols = new List<Column>();
         for (int i = 0; i < n; i++)
@@ -365,6 +374,8 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
     }
 
     static string Wrap(string e, ColInfo c) => c?.Type.IsDate == true ? $"tsql_dt({e}, {(c.Type.Kind == 'D' ? 0 : 1)})" : e;
+    // A number stored in a character column takes SQL Server's text (71, not SQLite's 71.0).
+    static string Store(string e, ColInfo c) => c?.Type.IsString == true ? $"tsql_text({e})" : Wrap(e, c);
 
     string Insert(InsertStatement i, out bool ident)
     {
@@ -391,7 +402,7 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
         string src = spec.InsertSource switch
         {
             ValuesInsertSource v when v.IsDefaultValues => "DEFAULT VALUES",
-            ValuesInsertSource v => "VALUES " + string.Join(", ", v.RowValues.Select((row, n) => "(" + Id(n) + string.Join(", ", row.ColumnValues.Select((e, k) => Wrap(tx.Expr(e), Col(k + skip)))) + ")")),
+            ValuesInsertSource v => "VALUES " + string.Join(", ", v.RowValues.Select((row, n) => "(" + Id(n) + string.Join(", ", row.ColumnValues.Select((e, k) => Store(tx.Expr(e), Col(k + skip)))) + ")")),
             SelectInsertSource s => tx.Expr(s.Select),
             _ => throw new SqlError(40000, "INSERT ... EXEC is not run by the SQL Server stand-in."),
         };
@@ -414,7 +425,7 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
         {
             if (sc is not AssignmentSetClause a || a.Column == null) throw new SqlError(40000, "Assigning variables in UPDATE is not run by the SQL Server stand-in.");
             string c = a.Column.MultiPartIdentifier.Identifiers[^1].Value;
-            sets.Add(Tx.Q(c) + " = " + Wrap(tx.Expr(a.NewValue), cols.FirstOrDefault(x => x.Name.Equals(c, StringComparison.OrdinalIgnoreCase))));
+            sets.Add(Tx.Q(c) + " = " + Store(tx.Expr(a.NewValue), cols.FirstOrDefault(x => x.Name.Equals(c, StringComparison.OrdinalIgnoreCase))));
         }
         string sql = $"UPDATE {Tx.Format(r)}{(aliased != null ? " AS " + Tx.Q(aliased.Alias) : "")} SET {string.Join(", ", sets)}";
         if (spec.FromClause != null)
@@ -635,7 +646,8 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
     {
         string key = schema + "." + table;
         if (cat.TryGetValue(key, out var l)) return l;
-        l = Run($"PRAGMA {Tx.Q(schema ?? "main")}.table_info({Tx.Q(table)})", out _, out _)
+        var info = Run($"PRAGMA {Tx.Q(schema ?? "main")}.table_info({Tx.Q(table)})", out _, out _);
+        l = info
             .Select(r => new ColInfo
             {
                 Name = (string)r[1],
@@ -643,6 +655,13 @@ ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, ORDINAL_POSITION";
                 NotNull = Convert.ToInt64(r[3]) != 0,
                 Identity = "INTEGER".Equals(r[2] as string, StringComparison.OrdinalIgnoreCase) && Convert.ToInt64(r[5]) > 0,
             }).ToList();
+        if (info.Any(r => string.IsNullOrEmpty(r[2] as string)))
+            try
+            {
+                foreach (var r in Run($"SELECT ord, decl FROM {Tx.Q(schema ?? "main")}.__viewcols WHERE name = @n", out _, out _, new() { ["@n"] = table }))
+                    if (Convert.ToInt32(r[0]) < l.Count && string.IsNullOrEmpty(info[Convert.ToInt32(r[0])][2] as string)) l[Convert.ToInt32(r[0])].Type = SqlType.FromDecl((string)r[1]);
+            }
+            catch (SqlError) { }
         if (l.Count > 0) cat[key] = l;
         return l;
     }

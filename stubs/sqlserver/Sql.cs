@@ -211,6 +211,7 @@ static class Functions
         cn.CreateFunction("tsql_like", (object v, object p) => Conv.IsNull(v) || Conv.IsNull(p) ? null : (object)(Like(Conv.Text(v), Conv.Text(p)) ? 1L : 0L));
         cn.CreateFunction("tsql_len", (object v) => Conv.IsNull(v) ? null : (object)(long)Conv.Text(v).TrimEnd(' ').Length);
         cn.CreateFunction("tsql_num", (object v) => Conv.IsNull(v) ? null : Conv.Num(v) ?? v);
+        cn.CreateFunction("tsql_text", (object v) => v is double ? Conv.Text(v) : v);
         cn.CreateFunction("tsql_dt", (object v, long full) => Conv.Date(v) is DateTime d ? Conv.DateText(d, full != 0) : Conv.IsNull(v) ? null : v);
         cn.CreateFunction("tsql_now", (long utc) => Conv.DateText(utc != 0 ? DateTime.UtcNow : DateTime.Now, true), false);
         cn.CreateFunction("tsql_dateadd", (string part, object n, object d) => DateAdd(part, n, d));

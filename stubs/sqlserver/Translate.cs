@@ -19,6 +19,8 @@ class Tx
     public QuerySpecification Root;
     public List<SqlType> RootTypes;
     public List<bool> RootStars;
+    /// <summary>The declared types of the columns each star of the root query stands for (null: unknown).</summary>
+    public List<List<SqlType>> RootStarTypes;
     public string TriggerSchema, TriggerTable;
     bool xmlPath;
 
@@ -242,6 +244,7 @@ class Tx
             {
                 RootTypes = q.SelectElements.Select(e => e is SelectScalarExpression se ? TypeOf(se.Expression) : e is SelectSetVariable sv ? TypeOf(sv.Expression) : null).ToList();
                 RootStars = q.SelectElements.Select(e => e is SelectStarExpression).ToList();
+                RootStarTypes = q.SelectElements.Select(e => e is SelectStarExpression ss ? StarTypes(ss, scope) : null).ToList();
             }
             var skip = new List<(int First, int Last)>();
             if (q.TopRowFilter != null) skip.Add((q.TopRowFilter.FirstTokenIndex, q.TopRowFilter.LastTokenIndex));
@@ -282,6 +285,20 @@ class Tx
             case JoinParenthesisTableReference p: Collect(p.Join, into); break;
             case TableReferenceWithAlias a: into.Add(new TRef(a.Alias?.Value, null, null)); break;
         }
+    }
+
+    /// <summary>The column types a star expands to, table by table in FROM order (a qualified star: that table only).</summary>
+    List<SqlType> StarTypes(SelectStarExpression ss, List<TRef> scope)
+    {
+        var ids = ss.Qualifier?.Identifiers;
+        var types = new List<SqlType>();
+        foreach (var r in scope)
+        {
+            if (ids != null && !ids[^1].Value.Equals(r.Alias, StringComparison.OrdinalIgnoreCase) && !ids[^1].Value.Equals(r.Table, StringComparison.OrdinalIgnoreCase)) continue;
+            if (r.Table == null || r.Schema is "new" or "old" or "temp") return null;
+            types.AddRange(S.Columns(r.Schema, r.Table).Select(c => c.Type));
+        }
+        return types;
     }
 
     public static string Format(TRef r) => r.Schema == null || r.Schema == "main" ? Q(r.Table) : Q(r.Schema) + "." + Q(r.Table);
@@ -377,7 +394,8 @@ class Tx
                             }
                         case "MIN": case "MAX": case "ISNULL": case "ABS": case "ROUND": case "FLOOR": case "CEILING": return TypeOf(a0);
                         case "SUBSTRING": case "RTRIM": case "LTRIM": case "LOWER": case "UPPER": case "REPLACE": case "TRIM": case "DB_NAME": case "NEWID":
-                            return TypeOf(a0) is { IsString: true } st ? st : new SqlType("varchar", 8000);
+                            // They answer varchar/nvarchar, so a char argument loses its padding.
+                            return TypeOf(a0) is { IsString: true } st ? (st.Name is "char" or "nchar" ? new SqlType(st.Name == "char" ? "varchar" : "nvarchar", st.Len) : st) : new SqlType("varchar", 8000);
                     }
                     return null;
                 }

@@ -236,7 +236,7 @@ Public Class FrmRappiTests
 
     ' Webhooks: create one for NEW_ORDER, then change its URL; the Rappi stand-in holds it and
     ' rappiStoresWebhooks agrees.
-    <Fact(Skip:="FrmWebHook_Load does not finish against the SQL Server stand-in yet (rappiStoresWebhooks load); being looked into")>
+    <Fact>
     Public Sub Webhook_CreateAndChangeUrl()
         StartUp()
         AddStore(901, "secret-900")
@@ -246,6 +246,8 @@ Public Class FrmRappiTests
             Using frm As New FrmWebHook
                 frm.Show()
                 Pump(Function() frm.Text.StartsWith("Rappi WebHook") AndAlso dtRappiWebhooks.Columns.Contains("secretKey"))
+                ' The create sends the URL box's text, as typed by the user.
+                Ctl(frm, "TxbURL").Text = "http://127.0.0.1:9/api/rappi/webhook/new-order"
                 frm.PostWebhookToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/new-order", 0)
                 Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = 0").Length > 0 AndAlso
                          dtRappiWebhooks.Select("storeId = 901 AND eventId = 0")(0)("secretKey").ToString() <> "")
@@ -263,7 +265,7 @@ Public Class FrmRappiTests
             Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
             req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
             Dim hooks = JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result)
-            Dim st = hooks.First(Function(h) h("event").ToString() = "NEW_ORDER")("stores").First(Function(x) x("store_id").ToString() = "901")
+            Dim st = hooks.Children().First(Function(h) h("event").ToString() = "NEW_ORDER")("stores").Children().First(Function(x) x("store_id").ToString() = "901")
             Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/new-order", st("url").ToString())
         End Using
     End Sub

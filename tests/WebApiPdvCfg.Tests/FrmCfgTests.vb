@@ -1,5 +1,7 @@
 Imports System.Data.SQLite
 Imports System.IO
+Imports System.Net
+Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 Imports CalraRen
@@ -10,13 +12,18 @@ Imports Xunit
 ' FrmCfg through its own buttons, on a settings folder of its own (Cfg\BDPdvCfg.json and
 ' Data\PdvData.db, created by the first "Leer Datos" as the web service creates them).
 Public Class FrmCfgTests
-    Implements IDisposable
+    Implements IDisposable, IClassFixture(Of SqlStandIn)
 
+    Private ReadOnly sql As SqlStandIn
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "WebApiPdvCfg.Tests." & Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
-    ' Closes the message boxes the form shows (e.g. "Tarea Creada Correctamente!!").
+    ' Answers the message boxes the form shows (e.g. "Tarea Creada Correctamente!!") with OK or
+    ' Yes, keeping their text, and types tomcatUrl into the "URL Servicio Tomcat" input box.
     Private WithEvents closer As New System.Windows.Forms.Timer With {.Interval = 200}
+    Private ReadOnly messages As New List(Of String)
+    Private tomcatUrl As String
 
-    Public Sub New()
+    Public Sub New(standIn As SqlStandIn)
+        sql = standIn
         Vars.mPathDocsPdv = dir
         Vars.mPathCfgFile = dir & "Cfg" & Path.DirectorySeparatorChar & "BDPdvCfg.json"
         Vars.mStrSQLiteDataDBFile = dir & "Data" & Path.DirectorySeparatorChar & "PdvData.db"
@@ -34,7 +41,19 @@ Public Class FrmCfgTests
 
     Private Sub closer_Tick(sender As Object, e As EventArgs) Handles closer.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If TypeOf f IsNot FrmCfg Then f.Close()
+            If TypeOf f Is FrmCfg Then Continue For
+            ' Mono's message box keeps its text in this field and adds its buttons once shown.
+            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim answer = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = "Yes" OrElse b.Text = "OK")
+            If answer Is Nothing Then
+                If text Is Nothing Then f.Close()
+                Continue For
+            End If
+            If text IsNot Nothing Then messages.Add(CStr(text.GetValue(f)))
+            For Each t In f.Controls.OfType(Of TextBox)
+                t.Text = tomcatUrl
+            Next
+            answer.PerformClick()
         Next
     End Sub
 
@@ -135,5 +154,63 @@ Public Class FrmCfgTests
             Dim task = ts.RootFolder.Tasks.Single(Function(t) t.Name = "VtaxSuc")
             Assert.Equal(TimeSpan.FromMinutes(15), task.Definition.Triggers(0).Repetition.Interval)
         End Using
+    End Sub
+
+    ' Verificar BDApp: on a server without BDApp the user agrees to create it, and the default user
+    ' is then found; a second check finds the database and only verifies it.
+    <Fact>
+    Public Sub BDAppCheck_AbsentThenPresent()
+        Using frm = OpenAndRead()
+            Ctl(Of TextBox)(frm, "TxbBDAppCer").Text = sql.Server
+            Ctl(Of Button)(frm, "BtnSaveData").PerformClick()
+            WaitFor(Function() Vars.mStrAppSvrSQL = sql.Server AndAlso Vars.mStrBDAppConn.Contains(sql.Server))
+            Assert.False(SubsFunc_Generic.CheckDatabaseExists(sql.Server, "BDApp"))
+
+            frm.TabControl1.SelectedTab = frm.TabPage3
+            frm.BtnBDAppCer.PerformClick()
+            WaitFor(Function() messages.Contains("BDApp en instancia, se encuentra usuario por defecto."))
+            Assert.Contains("Base de datos creada correctamente.", messages)
+            Assert.True(SubsFunc_Generic.CheckDatabaseExists(sql.Server, "BDApp"))
+
+            messages.Clear()
+            frm.BtnBDAppCer.PerformClick()
+            WaitFor(Function() messages.Contains("BDApp en instancia, se encuentra usuario por defecto."))
+            Assert.Equal(1, messages.Count)
+        End Using
+    End Sub
+
+    ' Verificar Servicio FRC: asks for the service URL once, then GETs /api/test, or
+    ' /api/testdb/{id} when "Usuario" is checked; a local listener stands in for the service.
+    <Fact>
+    Public Sub VerifyFrcService()
+        tomcatUrl = "http://127.0.0.1:" & SqlStandIn.FreePort()
+        Dim paths As New List(Of String)
+        Using listener As New HttpListener()
+            listener.Prefixes.Add(tomcatUrl & "/")
+            listener.Start()
+            Dim serve As New Thread(Sub()
+                                        Try
+                                            Do
+                                                Dim ctx = listener.GetContext()
+                                                paths.Add(ctx.Request.Url.AbsolutePath)
+                                                Dim body = Text.Encoding.UTF8.GetBytes("{""status"":""UP""}")
+                                                ctx.Response.ContentType = "application/json"
+                                                ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                ctx.Response.Close()
+                                            Loop
+                                        Catch ex As Exception
+                                        End Try
+                                    End Sub) With {.IsBackground = True}
+            serve.Start()
+            Using frm = OpenAndRead()
+                frm.TabControl1.SelectedTab = frm.TabPage3
+                frm.BtnTomcatCer.PerformClick()
+                frm.ChkUsuario_Rec.Checked = True
+                Ctl(Of TextBox)(frm, "TxbUserId").Text = "7"
+                frm.BtnTomcatCer.PerformClick()
+            End Using
+        End Using
+        Assert.Equal({"/api/test", "/api/testdb/7"}, paths)
+        Assert.Equal(2, messages.Where(Function(m) m.StartsWith("Servicio esta ejecutandose correctamente.") AndAlso m.Contains("UP")).Count)
     End Sub
 End Class

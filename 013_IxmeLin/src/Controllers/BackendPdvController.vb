@@ -696,7 +696,7 @@ Namespace Controllers
                 response = Request.CreateResponse(HttpStatusCode.NotFound)
                 response.Headers.Add("Connection", "close")
             Else
-                If strCuenta.Contains("null,") Then
+                If strCuenta.Contains("""message"":null,") Then
                     response = Request.CreateResponse(HttpStatusCode.InternalServerError)
                     response.Headers.Add("Connection", "close")
                 Else
@@ -913,7 +913,7 @@ Namespace Controllers
         <SwaggerProduces("application/json")>
         <SwaggerConsumes("application/x-www-form-urlencoded")>
         <HttpPost()>
-        Async Function CuentaAccountIdOrdenar(ByVal accountId As String, <FromBody()> value As CuentaIdCambiarStatus) As Task(Of IHttpActionResult)
+        Async Function CuentaAccountIdOrdenar(ByVal accountId As String, <FromBody()> value As OrdenarNota) As Task(Of IHttpActionResult)
             Dim timer = Diagnostics.Stopwatch.StartNew()
             Dim size As Integer = -1
 
@@ -931,7 +931,7 @@ Namespace Controllers
                 response = Request.CreateResponse(HttpStatusCode.NotFound)
                 response.Headers.Add("Connection", "close")
             Else
-                If strCuenta.Contains("null,") Then
+                If strCuenta.Contains("""message"":null,") Then
                     response = Request.CreateResponse(HttpStatusCode.InternalServerError)
                     response.Headers.Add("Connection", "close")
                 Else

@@ -324,6 +324,8 @@ Namespace Controllers
 
                 '***** SECCION PARA LEER EL CUERPO DEL REQUEST AL CONTROLADOR WEB PARA OBTENER LOS PARAMETROS DEL BODY DE LA PETICION
 
+                ' Self-hosted (OWIN) there is no IIS context and binding has read the body: the bound value stands for it.
+                If Not Me.Request.Properties.ContainsKey("MS_HttpContext") Then ArgumentsJson = Newtonsoft.Json.JsonConvert.SerializeObject(value) : Exit Try
                 Dim response As HttpContextBase = CType(Me.Request.Properties("MS_HttpContext"), HttpContextBase)
 
                 ' Model binding has already read the request body to build value, so the

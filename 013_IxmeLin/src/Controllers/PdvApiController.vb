@@ -71,7 +71,7 @@ Namespace Controllers
         Async Function PostOrdenar(<FromBody()> ByVal value As OrdenarNota) As Task(Of IHttpActionResult)
             Dim ThisProcessSessionGuid As String
             Dim ThisProcessClientIp As String
-            Dim CurrentSeverPath As String = HostingEnvironment.MapPath("~/")
+            Dim CurrentSeverPath As String = If(Web.HttpContext.Current Is Nothing, Nothing, HostingEnvironment.MapPath("~/"))
             Dim PostContentString As String
             Dim RequestUri As String
             Dim RequestMethod As String

@@ -152,7 +152,7 @@ Namespace Controllers
 
             ' Obtenemos repsuesta
             Dim string_response As Object = New CalraRen.Pdv_Iva().GetIva(ip, sessionid, path,
-                                                                       CStr(userdata.userid), userdata.user, pathmethod)
+                                                                       CStr(userdata.userid), userdata.user, pathmethod).Result
             ' Deserialzara objeto
             Dim Response As Object = JsonConvert.DeserializeObject(string_response, GetType(TablaIvaResponse),
                                                                    WebApi_JSONDecimalSettings)
@@ -225,7 +225,7 @@ Namespace Controllers
 
             ' Obtenemos repsuesta
             Dim string_response As Object = New CalraRen.Pdv_TpoVta().GetTpoVta(ip, sessionid, path,
-                                                                             CStr(userdata.userid), userdata.user, pathmethod)
+                                                                             CStr(userdata.userid), userdata.user, pathmethod).Result
 
             ' Deserialzara objeto
             Dim Response As Object = JsonConvert.DeserializeObject(string_response, GetType(TiposVentaResponse),
@@ -299,7 +299,7 @@ Namespace Controllers
 
             ' Obtenemos repsuesta
             Dim string_response As Object = New CalraRen.Pdv_Plus().GetPlus("%", ip, sessionid, path,
-                                                                         CStr(userdata.userid), userdata.user, cat, noNull, pathmethod)
+                                                                         CStr(userdata.userid), userdata.user, cat, noNull, pathmethod).Result
 
             ' Deserialzara objeto
             Dim Response As Object = JsonConvert.DeserializeObject(string_response, GetType(PlusResponse),
@@ -370,7 +370,7 @@ Namespace Controllers
 
             ' Obtenemos repsuesta
             Dim string_response As Object = New CalraRen.Pdv_Plus().GetPlus(plu, ip, sessionid, path,
-                                                                         CStr(userdata.userid), userdata.user, cat, NoNull, pathmethod)
+                                                                         CStr(userdata.userid), userdata.user, cat, NoNull, pathmethod).Result
             ' This action does not deserialize the back end's reply or read its status. The HTTP
             ' code is always 200, and the string is sent as the body whatever it contains.
             Dim result As HttpResponseMessage = Request.CreateResponse(Net.HttpStatusCode.OK)

@@ -26,7 +26,7 @@ Namespace Controllers
         <Route("ordenar")>
         <ResponseType(GetType(OrdenarResponse))>
         Public Async Function PostOrdenar(<FromBody> value As OrdenarNota) As Task(Of IHttpActionResult)
-            Dim rootPath = HostingEnvironment.MapPath("~/")
+            Dim rootPath = If(Web.HttpContext.Current Is Nothing, Nothing, HostingEnvironment.MapPath("~/"))
             ' The session id is created before validation so that rejected requests can also be
             ' tagged with it.
             Dim sessionID As String = Guid.NewGuid.ToString()

@@ -34,7 +34,7 @@ Namespace Controllers
         Async Function GETRappiOrders(Optional status As String = "0") As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -90,7 +90,7 @@ Namespace Controllers
         Async Function GETRappiOrder(ByVal orderid As String, Optional status As String = "1") As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -160,7 +160,7 @@ Namespace Controllers
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
             Dim respmsg As New Rappi_Terminal_Response With {.status = "500", .message = "Error"}
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -237,7 +237,7 @@ Namespace Controllers
         Async Function GETRappiStores() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -283,7 +283,7 @@ Namespace Controllers
         Async Function PostRappiOrder(<FromBody()> value As RappiOrder) As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -297,9 +297,9 @@ Namespace Controllers
 
             Dim _bodystring As String = Await Me.Request.Content.ReadAsStringAsync()
             Using _reqstream As System.IO.MemoryStream = New System.IO.MemoryStream()
-                Dim _controlctx As HttpContextBase = DirectCast(Me.Request.Properties("MS_HttpContext"), HttpContextBase)
-                _controlctx.Request.InputStream.Seek(0, System.IO.SeekOrigin.Begin)
-                _controlctx.Request.InputStream.CopyTo(_reqstream)
+                Dim _controlctx As Microsoft.Owin.IOwinContext = Me.Request.GetOwinContext()
+                _controlctx.Request.Body.Seek(0, System.IO.SeekOrigin.Begin)
+                _controlctx.Request.Body.CopyTo(_reqstream)
                 _bodystring = Encoding.UTF8.GetString(_reqstream.ToArray)
             End Using
 
@@ -367,7 +367,7 @@ Namespace Controllers
         Async Function PostRappiOrderEventCancel() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -437,7 +437,7 @@ Namespace Controllers
         Async Function PostRappiOrderOtherEvent() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -507,7 +507,7 @@ Namespace Controllers
         Async Function PostRappiMenuApprovedEvent() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -577,7 +577,7 @@ Namespace Controllers
         Async Function PostRappiMenuRejectedEvent() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -648,7 +648,7 @@ Namespace Controllers
         Async Function PostRappiPingEvent() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -719,7 +719,7 @@ Namespace Controllers
         Async Function PostRappiStoreConnectivityEvent() As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -790,7 +790,7 @@ Namespace Controllers
         Async Function PostRappiTerminal(ByVal terminal As String, <FromBody()> ByVal value As Rappi_Terminal_Post) As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
@@ -800,9 +800,9 @@ Namespace Controllers
             Dim _rpsignature As String = String.Empty
             Dim _retrbbody As String = String.Empty
             Using _reqstream As System.IO.MemoryStream = New System.IO.MemoryStream()
-                Dim _controlctx As HttpContextBase = DirectCast(Me.Request.Properties("MS_HttpContext"), HttpContextBase)
-                _controlctx.Request.InputStream.Seek(0, System.IO.SeekOrigin.Begin)
-                _controlctx.Request.InputStream.CopyTo(_reqstream)
+                Dim _controlctx As Microsoft.Owin.IOwinContext = Me.Request.GetOwinContext()
+                _controlctx.Request.Body.Seek(0, System.IO.SeekOrigin.Begin)
+                _controlctx.Request.Body.CopyTo(_reqstream)
                 _retrbbody = Encoding.UTF8.GetString(_reqstream.ToArray)
             End Using
             _retrbbody = _retrbbody
@@ -846,7 +846,7 @@ Namespace Controllers
         Async Function GETRappiTerminal(ByVal terminal As String) As Task(Of IHttpActionResult)
             Dim _stopWatch As Stopwatch = New Stopwatch()
             _stopWatch.Start()
-            Web.Hosting.HostingEnvironment.MapPath("~/")
+            If HttpContext.Current IsNot Nothing Then Web.Hosting.HostingEnvironment.MapPath("~/")
 
             Dim _sessionid As String = Guid.NewGuid.ToString()
             Dim _ipaddr As String = WebApi_GetIpAddress.GetIpAddress()
