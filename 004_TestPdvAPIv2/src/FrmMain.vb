@@ -885,9 +885,9 @@ Public Class FrmMain
         LstAddRangeText(mStrJsonResponse)
         Dim objResponse As OrdenarResponse = JsonConvert.DeserializeObject(Of OrdenarResponse)(
                          mStrJsonResponse, JSONDecimalSettings)
-        ' Send stays enabled after any status other than "200", so the same order can be posted
-        ' again.
-        If objResponse.status = "200" Then
+        ' Send stays enabled after any status other than "201" (the v2 order route's success), so
+        ' the same order can be posted again.
+        If objResponse.status = "201" Then
             BtnSend.Enabled = False
         Else
             BtnSend.Enabled = True

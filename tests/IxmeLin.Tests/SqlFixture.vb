@@ -52,7 +52,7 @@ Public Class SqlFixture
             End If
             args.Append($" --init ""{f}""")
         Next
-        For Each f In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "seed"), "*.sql").OrderBy(Function(x) Path.GetFileName(x), StringComparer.Ordinal)
+        For Each f In Directory.GetFiles(Path.Combine(root, "tests", "IxmeLin.Tests", "seed"), "*.sql").OrderBy(Function(x) Path.GetFileName(x), StringComparer.Ordinal)
             args.Append($" --init ""{Path.GetFullPath(f)}""")
         Next
 
