@@ -10,8 +10,10 @@ dotnet build Backend.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48)/xunit.console.exe
 out=$(mktemp -d)
 status=0
-for dll in tests/*.Tests/bin/Debug/net48/*.Tests.dll; do
-  name=$(basename "$dll" .dll)
+for dir in tests/*.Tests; do
+  name=$(basename "$dir")
+  dll="$dir/bin/Debug/net48/$name.dll"
+  [ -f "$dll" ] || continue
   for try in 1 2; do  # a second try only when Mono itself crashed and left no results
     (cd "$(dirname "$dll")" && xvfb-run -a -s "-screen 0 1280x1024x24" \
         mono "$runner" "$name.dll" -noshadow -xml "$out/$name.xml") && break
