@@ -127,7 +127,7 @@ Public Class FrmMenus
         ' Must be True before SelectedValue is set so the handler applies the filter and saves the
         ' restored store.
         bolCbo = True
-        CboStore.SelectedValue = mIntCurSuc
+        CboStore.SelectedValue = CLng(mIntCurSuc)
         Try
             If Not CboStore.SelectedValue = Nothing Then
                 bsRappiMenus.Filter = "storeId = " & CboStore.SelectedValue

@@ -189,9 +189,9 @@ Public Class FrmRappi
             CboStore.DataSource = dtRappiSuc
             CboStore.DisplayMember = dtRappiSuc.Columns("name").ToString
             CboStore.ValueMember = dtRappiSuc.Columns("storeId").ToString
-            ' The match is against the storeId column. If no rows exist, the combo keeps its
-            ' previous binding.
-            CboStore.SelectedValue = mIntCurSuc
+            ' The match is against the storeId column (bigint, so a Long: Mono matches by type). If
+            ' no rows exist, the combo keeps its previous binding.
+            CboStore.SelectedValue = CLng(mIntCurSuc)
         End If
         bolCboStoreId = True
     End Sub
@@ -803,7 +803,7 @@ Public Class FrmRappi
 
         CboStore.SelectedIndex = -1
         mIntCurSuc = intCurrentStore
-        CboStore.SelectedValue = mIntCurSuc
+        CboStore.SelectedValue = CLng(mIntCurSuc)
         CboStore.Text = mStoreName
 
         TxbMenuId.Text = mRappiMenuId

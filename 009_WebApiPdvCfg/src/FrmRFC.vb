@@ -11,8 +11,8 @@ Public Class FrmRFC
     ''' Builds both catalog tables, then binds the grid to the fiscal regime table as the default
     ''' view.
     ''' </summary>
-    Private Sub FrmRFC_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        LoadData()
+    Private Async Sub FrmRFC_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Await LoadData()
         LoadRegimenFiscal()
     End Sub
 
@@ -169,7 +169,7 @@ Public Class FrmRFC
         LoadRegimenFiscal()
     End Sub
 
-    Public Async Sub LoadData()
+    Public Async Function LoadData() As Task
         Try
 
             ' Fill appends rows to a table, so fresh tables keep a repeated load from duplicating
@@ -205,7 +205,7 @@ Public Class FrmRFC
 
 
         End Try
-    End Sub
+    End Function
 
 
 End Class
