@@ -140,6 +140,9 @@ Public Class FrmWebHook
     Private Sub DGVWebhookEvents_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles DGVWebhookEvents.CellClick
         ' RowIndex -1 is the column header.
         If e.RowIndex <> -1 Then
+            ' Mono raises CellClick before it moves the current cell and the selection to the
+            ' clicked row, so they are moved here first.
+            DGVWebhookEvents.CurrentCell = DGVWebhookEvents.Rows(e.RowIndex).Cells(e.ColumnIndex)
             If DGVWebhookEvents.CurrentCell.RowIndex >= 0 Then
                 ButtonsEnableDisable(0, 0, 0, 0, 1, 0)
                 For Each DR As DataGridViewRow In DGVWebhookEvents.SelectedRows

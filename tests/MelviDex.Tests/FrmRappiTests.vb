@@ -270,6 +270,53 @@ Public Class FrmRappiTests
         End Using
     End Sub
 
+    ' Webhooks: reset the secret of a PING webhook, switch it off, then remove the store from it;
+    ' rappiStoresWebhooks follows each answer of the Rappi stand-in.
+    <Fact>
+    Public Sub Webhook_ResetSecretChangeStatusAndRemoveStore()
+        StartUp()
+        AddStore(903, "secret-900")
+        mStoreIdWebhook = 903
+        Dim hook = "SELECT {0} FROM rappiStoresWebhooks WHERE storeId = 903 AND eventId = 5"
+        messages.Clear()
+        Dim timer = CloseMessageBoxes()
+        Try
+            Using frm As New FrmWebHook
+                frm.Show()
+                Pump(Function() frm.Text.StartsWith("Rappi WebHook") AndAlso dtRappiWebhooks.Columns.Contains("secretKey"))
+                ' The create writes the row, shows its message, writes the row again and reloads
+                ' the table; the reset starts after that reload.
+                Dim bs = bsRappiWebhooks
+                Ctl(frm, "TxbURL").Text = "http://127.0.0.1:9/api/rappi/webhook/ping"
+                frm.PostWebhookToRappi(903, "http://127.0.0.1:9/api/rappi/webhook/ping", 5)
+                Pump(Function() messages.Count = 1 AndAlso bsRappiWebhooks IsNot bs AndAlso bsRappiWebhooks.DataSource Is dtRappiWebhooks)
+                Dim secret = Convert.ToString(Scalar(String.Format(hook, "secretKey")))
+                Assert.NotEqual("", secret)
+
+                frm.PutResetSecretKey(903, 5)
+                Pump(Function() Convert.ToString(Scalar(String.Format(hook, "secretKey"))) <> secret)
+
+                frm.PutChangeStatus(903, 5, "ENABLE")
+                Pump(Function() Convert.ToString(Scalar(String.Format(hook, "state"))) = "DISABLE")
+
+                frm.ChkDelRappi.Checked = True
+                frm.DeleteWebhookFromRappi(903, 5)
+                Pump(Function() CInt(Scalar(String.Format(hook, "COUNT(*)"))) = 0)
+            End Using
+        Finally
+            timer.Stop()
+        End Try
+
+        Using http As New HttpClient()
+            Dim tok = JObject.Parse(http.PostAsync(s.RappiUrl & "/oauth/token", New FormUrlEncodedContent(New Dictionary(Of String, String) From {
+                {"grant_type", "client_credentials"}, {"client_id", "cli-900"}, {"client_secret", "secret-900"}})).Result.Content.ReadAsStringAsync().Result)
+            Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
+            req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
+            Dim hooks = JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result)
+            Assert.DoesNotContain(hooks.Children(), Function(h) h("event").ToString() = "PING" AndAlso h("stores").Children().Any(Function(x) x("store_id").ToString() = "903"))
+        End Using
+    End Sub
+
     ' A store whose secret the Rappi sign-in refuses gets no token, and the create reports Rappi's
     ' answer instead of storing a webhook.
     <Fact>
