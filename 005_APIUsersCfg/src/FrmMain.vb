@@ -194,7 +194,7 @@ Partial Public Class FrmMain
             ' Explorer's "Hidden" setting is switched to 1 (show hidden files) while the dialog is
             ' open so hidden folders can be picked; the old value is kept in nValue2 and put back
             ' afterwards.
-            regKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Advanced", True)
+            regKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Advanced")
             ' A missing value reads as 0, which counts as "not showing" and triggers the switch.
             nValue = regKey.GetValue("Hidden", 0)
             If nValue <> 1 Then

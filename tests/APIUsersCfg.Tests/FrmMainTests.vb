@@ -118,23 +118,38 @@ Public Class FrmMainTests
         Return dir & Path.DirectorySeparatorChar
     End Function
 
-    ''' <summary>Writes the tool's settings file: its API folder and its password hash.</summary>
-    Private Shared Sub WriteToolCfg(folder As String, passwordHash As String)
+    ''' <summary>Writes the tool's settings file: its own folder as the API folder, and its password hash.</summary>
+    Private Shared Sub WriteToolCfg(passwordHash As String)
         Dim cfgFile As String = Vars.strCfgFile.Replace("\"c, Path.DirectorySeparatorChar)
         Directory.CreateDirectory(Path.GetDirectoryName(cfgFile))
         File.WriteAllText(cfgFile, JsonConvert.SerializeObject(New CfgData With {
-            .Path = folder, .DBFile = mStrSQLiteDBFileName, .Password = passwordHash, .Roles = Roles, .LastRun = Date.Now, .LastUser = "admin"}))
+            .Path = AppDomain.CurrentDomain.BaseDirectory, .DBFile = mStrSQLiteDBFileName, .Password = passwordHash, .Roles = Roles, .LastRun = Date.Now, .LastUser = "admin"}))
     End Sub
 
     ''' <summary>
     ''' The tool on a folder: its settings hold the hash of an empty password, which skips the login;
-    ''' Abrir on a fresh folder finds no JWT file, Nuevo writes one, Abrir again loads it.
+    ''' Ruta API picks the folder in the folder dialog's tree, then OK; Abrir on a fresh folder finds
+    ''' no JWT file, Nuevo writes one, Abrir again loads it.
     ''' </summary>
-    Private Shared Function OpenTool(folder As String) As FrmMain
-        WriteToolCfg(folder, SimpleHash.ComputeHash("", "SHA256", Nothing))
+    Private Shared Function OpenTool(folder As String, dlg As Ui) As FrmMain
+        WriteToolCfg(SimpleHash.ComputeHash("", "SHA256", Nothing))
         Dim frm As New FrmMain
         frm.Show()
-        Assert.Equal(folder, frm.TxbPath.Text)
+        ' The dialog's tree is opened node by node down to the folder, which is then selected.
+        dlg.OnDialog = Sub(f)
+                           Dim tree As TreeView = f.Controls.OfType(Of TreeView)().Single()
+                           Dim realPath = Function(n As TreeNode) CStr(n.GetType().GetProperty("RealPath").GetValue(n))
+                           Dim node As TreeNode = tree.Nodes(0)
+                           Do Until realPath(node) & "/" = folder
+                               node.Expand()
+                               node = node.Nodes.Cast(Of TreeNode)().First(Function(c) realPath(c) IsNot Nothing AndAlso folder.StartsWith(realPath(c).TrimEnd("/"c) & "/"))
+                           Loop
+                           tree.SelectedNode = node
+                           f.Controls.OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                       End Sub
+        frm.BtnGetPath.PerformClick()
+        dlg.OnDialog = Nothing
+        Assert.Equal(folder.TrimEnd(Path.DirectorySeparatorChar) & "\", frm.TxbPath.Text)
         Dim first As Task(Of Boolean) = frm.ReadJWTSQLiteCfg()
         Ui.PumpUntil(Function() first.IsCompleted)
         If first.IsFaulted Then
@@ -199,7 +214,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub SignIn_WrongPassword_IsRefusedAndAskedAgain()
         Ui.Run(Sub(dlg)
-                   WriteToolCfg(FreshFolder(), SimpleHash.ComputeHash("clave9", "SHA256", Nothing))
+                   WriteToolCfg(SimpleHash.ComputeHash("clave9", "SHA256", Nothing))
                    dlg.Passwords.Enqueue("123456")
                    dlg.Passwords.Enqueue("clave9")
                    Using frm As New FrmMain
@@ -216,7 +231,8 @@ Public Class FrmMainTests
     Public Sub OpenFreshFolder_CreatesStoreAndJwtParameters()
         Ui.Run(Sub(dlg)
                    Dim folder As String = FreshFolder()
-                   Using frm As FrmMain = OpenTool(folder)
+                   Using frm As FrmMain = OpenTool(folder, dlg)
+                       Assert.Equal(frm.TxbPath.Text, JObject.Parse(File.ReadAllText(Vars.strCfgFile.Replace("\"c, Path.DirectorySeparatorChar)))("Path").ToString())
                        Assert.True(File.Exists(folder & "Data/ApiUsers.db"))
                        Assert.Equal(6L, CLng(Scalar("SELECT count(*) FROM sqlite_master WHERE type = 'table' AND name IN ('users','swagger','params','tokens','validations','cardex_swagger')")))
                        Dim jwt = JObject.Parse(File.ReadAllText(folder & "Cfg/JWT_Parameters.json"))
@@ -234,7 +250,7 @@ Public Class FrmMainTests
     Public Sub SaveJwtParameters_ReadBack()
         Ui.Run(Sub(dlg)
                    Dim folder As String = FreshFolder()
-                   Using frm As FrmMain = OpenTool(folder)
+                   Using frm As FrmMain = OpenTool(folder, dlg)
                        frm.TabControl2.SelectedTab = frm.TabPage2
                        frm.ChkWebCfg.Checked = True
                        frm.TxbExpireMinutes.Text = "15"
@@ -264,7 +280,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub User_AddUpdateResetDelete()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        AddUser(frm, "Cajero1")
                        Dim hash As String = CStr(Scalar("SELECT password FROM users WHERE username = 'cajero1'"))
                        Assert.True(SimpleHash.VerifyHash("123456", "SHA256", hash))
@@ -295,7 +311,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub User_EmptyName_IsRefused()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        AddUser(frm, "   ", dlg)
                        Assert.Single(dlg.Messages)
                        Assert.Contains("constraint", dlg.Messages(0), StringComparison.OrdinalIgnoreCase)
@@ -309,7 +325,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub SwaggerUser_Add()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        frm.TabControl2.SelectedTab = frm.TabPage3
                        frm.BtnAddNewSwagger.PerformClick()
                        frm.TxbUserNameSwagger.Text = "Docs"
@@ -326,7 +342,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub ToolPassword_Change()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        dlg.OnDialog = Sub(f)
                                           Dim chg As FrmChgPassWd = CType(f, FrmChgPassWd)
                                           Assert.Equal("admin", chg.TxbCurrentUser.Text)
@@ -347,7 +363,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub UserPassword_Change_And_ClientsList()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        AddUser(frm, "cajero3")
                        ClickUserRow(frm, "cajero3")
                        dlg.OnDialog = Sub(f)
@@ -381,7 +397,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub SwaggerSettings_Save()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        frm.TabControl2.SelectedTab = frm.TabPage3
                        frm.TxbSwaggerTitle.Text = "Mi API"
                        frm.BtnSaveCfg.PerformClick()
@@ -404,7 +420,7 @@ Public Class FrmMainTests
                    Dim stub As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/bin/iisreset"))
                    Environment.SetEnvironmentVariable("PATH", stub & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
                    Dim iis As FrmIIS = Nothing
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        dlg.OnDialog = Sub(f) iis = CType(f, FrmIIS)
                        frm.BtnResetIIS.PerformClick()
                    End Using
@@ -419,7 +435,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub ToolUser_GetsTokenFromService_ThenTokensDeactivated()
         Ui.Run(Sub(dlg)
-                   Using frm As FrmMain = OpenTool(FreshFolder())
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
                        AddUser(frm, "cajero2")
                        Using WebApp.Start(Of Startup)("http://127.0.0.1:9320")
                            Dim client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:9320")}
