@@ -100,7 +100,7 @@ Public Class FrmDgv
             dgv1.AdvancedCellBorderStyle.Bottom = DataGridViewAdvancedCellBorderStyle.None
             dgv1.AdvancedCellBorderStyle.Top = DataGridViewAdvancedCellBorderStyle.None
             dgv1.RowTemplate.ReadOnly = False
-            dgv1.RowTemplate.Height = 16
+            dgv1.RowTemplate.Height = 20
             dgv1.RowTemplate.Resizable = DataGridViewTriState.[False]
             dgv1.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
             dgv1.ColumnHeadersHeight = 20
