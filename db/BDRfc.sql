@@ -118,8 +118,7 @@ CREATE TABLE RfcParametros (
     RfcParametros_P104 nvarchar(50) NULL,
     RfcParametros_P105 nvarchar(50) NULL,
     RfcParametros_TasaIsrResico decimal(18,4) NULL DEFAULT 1.25,
-    RfcParametros_FolioRfc int NOT NULL DEFAULT 0,
-    RfcParametros_FolioRef int NOT NULL DEFAULT 0
+    RfcParametros_FolioRfc int NOT NULL DEFAULT 0
 )
 GO
 
@@ -446,11 +445,11 @@ BEGIN
 END
 GO
 
--- Next invoice reference number (ExecuteScalar; the caller pads it to eight digits).
+-- Reference number of the invoice about to be made (ExecuteScalar; the caller pads it to eight
+-- digits): the folio that FolioRfc, called next, gives it, so its files are found by that folio.
 CREATE PROCEDURE dbo.FolioRef
 AS
 BEGIN
-    UPDATE RfcParametros SET RfcParametros_FolioRef = RfcParametros_FolioRef + 1 WHERE RfcParametros_ClaveParametros = '0001'
-    SELECT RfcParametros_FolioRef FROM RfcParametros WHERE RfcParametros_ClaveParametros = '0001'
+    SELECT RfcParametros_FolioRfc + 1 FROM RfcParametros WHERE RfcParametros_ClaveParametros = '0001'
 END
 GO

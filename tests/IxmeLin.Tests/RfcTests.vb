@@ -197,9 +197,9 @@ Public Class RfcTests
         ' The mail, to the customer with the copy, with the PDF and the XML.
         Dim mail = Directory.GetFiles(st.MailDir, "*.eml").Select(Function(f) File.ReadAllText(f)).Single(Function(m) m.Contains("juan@cliente.example"))
         Assert.Contains("X-Envelope-To: juan@cliente.example, contador@cliente.example", mail)
-        Assert.Matches("(?m)^Subject: .*Factura A\d{8} ", mail)
-        Assert.Matches("filename=""?A\d{8} [^""\r\n]*JUAN GOMEZ MARTINEZ\.pdf", mail)
-        Assert.Matches("filename=""?A\d{8} [^""\r\n]*JUAN GOMEZ MARTINEZ\.xml", mail)
+        Assert.Matches("(?m)^Subject: .*Factura A00001201 ", mail)
+        Assert.Matches("filename=""?A00001201 [^""\r\n]*JUAN GOMEZ MARTINEZ\.pdf", mail)
+        Assert.Matches("filename=""?A00001201 [^""\r\n]*JUAN GOMEZ MARTINEZ\.xml", mail)
 
         ' Invoiced: the ticket and a second request answer with the stored files.
         Dim after = Call_(HttpMethod.Get, "rfcticket/" & ticket)

@@ -2,8 +2,9 @@
 -- database; @svr is the SQL Server that holds branch 000's BDWeb, @smtp the mail server's port).
 -- The system stays as the schema leaves it: not authorised, not demo, no licence date.
 -- Flags (RfcParametros_VecRfc, 1-based): 11 = the stamping service's testing endpoint.
+-- The invoice series goes on from an earlier system's: the next invoice is 1201.
 UPDATE RfcParametros SET
-  RfcParametros_ClaveFacManual = '0001', RfcParametros_Serie = 'A',
+  RfcParametros_ClaveFacManual = '0001', RfcParametros_Serie = 'A', RfcParametros_FolioRfc = 1200,
   RfcParametros_RutKey = 'C:\SierraDocs\FE\Ventas\Cer\csd_prueba.key', RfcParametros_PswKey = '12345678a',
   RfcParametros_RutCer = 'C:\SierraDocs\FE\Ventas\Cer\csd_prueba.cer', RfcParametros_NumCer = '30001000000500000001',
   RfcParametros_Num = '100', RfcParametros_Cp = '06000', RfcParametros_Mun = 'CUAUHTEMOC', RfcParametros_ClaveCiudad = 'CDMX',
