@@ -489,7 +489,7 @@ Public Class FrmWebHook
                 Dim rappipp As Rappi_Webhook_Get_Response = New Rappi_Webhook_Get_Response
                 rappipp = Await PUTUpdateURLStoresWebhook(storeId, url, eventId)
 
-                Dim rappiData As New Rappi_Webhook_data
+                Dim rappiData As New Rappi_Webhook_data With {.eventId = eventId}
                 ' A Nothing stores list is treated as a failed request.
                 If IsNothing(rappipp.stores) Then
                     MsgBox(mStrResponseMessageError)
@@ -523,7 +523,7 @@ Public Class FrmWebHook
             ' The new secret comes from rappipp.secret. Failure is detected the same way as in
             ' PutURLToRappi, and the raw JSON is shown when there is some.
             Dim rappipp As Rappi_Webhook_Post_Response = Await PUTResetSecretKeyStoresWebhook(storeId, eventId)
-            Dim rappiData As New Rappi_Webhook_data
+            Dim rappiData As New Rappi_Webhook_data With {.eventId = eventId}
             If IsNothing(rappipp.stores) Then
 
                 If String.IsNullOrEmpty(mResponseJSON) Then

@@ -46,7 +46,7 @@ Partial Module VarsFuncsRappi
                 If dtRappiMenuCategory.Rows.Count > 0 Then
                     ' The index is built on the table as filled, ordered by id, before the sort
                     ' below replaces dtRappiMenuCategory.
-                    idxRappiMenuCategory = BuildIndex(dtRappiMenuCategory, 2)   'pk_rappiMenuCategoryId
+                    idxRappiMenuCategory = BuildIndex(dtRappiMenuCategory, 1)   'pk_rappiMenuCategoryId
                 End If
 
                 'order by menú mayor

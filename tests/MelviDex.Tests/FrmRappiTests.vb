@@ -210,13 +210,23 @@ Public Class FrmRappiTests
         Assert.Equal(77, CInt(Scalar("SELECT rappiId FROM rappiMenusCategories WHERE name = 'Bebidas'")))
     End Sub
 
-    ' Menu editing: two products sent from FrmPlus become two items of the menu JSON that
-    ' "Salvar Menu" shows.
+    ' Menu editing: a category stored at position 3 is chosen, then two products sent from FrmPlus
+    ' become two items of the menu JSON that "Salvar Menu" shows, in that category at its position.
     <Fact>
     Public Sub TwoProducts_MakeTheMenuJSON()
         StartUp()
+        Using cat As New FrmCat
+            cat.Show()
+            cat.TxbCatId.Text = ""
+            cat.TxbRappiId.Text = "78"
+            cat.TxbCatName.Text = "Postres"
+            cat.NCatSortingPosition.Value = 3
+            cat.BtnAdd.PerformClick()
+            Pump(Function() dtRappiMenuCategory.Rows.Cast(Of DataRow).Any(Function(r) r("name").ToString() = "Postres"))
+        End Using
         Using frm As New FrmRappi
             frm.InitLoad()
+            frm.cboCategory.SelectedValue = 78
             frm.CboTablaPrecio.SelectedIndex = 1
             lstPdvPluData = New List(Of PluTransferData) From {
                 New PluTransferData With {.plu = "10001", .nomL = "Cafe americano", .precio1 = 30D, .precio2 = 35D},
@@ -228,36 +238,46 @@ Public Class FrmRappiTests
         Assert.Equal("10001", items(0)("sku").ToString())
         Assert.Equal(35D, CDec(items(0)("price")))
         Assert.Equal("Te verde", items(1)("name").ToString())
+        Assert.Equal("78", items(0)("category")("id").ToString())
+        Assert.Equal(3, CInt(items(0)("category")("sortingPosition")))
         Using box As New FrmTxtBox
             box.Show()
             Assert.Equal(mStrMenuJSON, box.TxbJSON.Text)
         End Using
     End Sub
 
-    ' Webhooks: create one for NEW_ORDER, then change its URL; the Rappi stand-in holds it and
-    ' rappiStoresWebhooks agrees.
+    ' Webhooks: create one for NEW_ORDER and one for STORE_CONNECTIVITY, then change the latter's
+    ' URL; the Rappi stand-in holds it, its row in rappiStoresWebhooks agrees and the NEW_ORDER
+    ' row stays as it was.
     <Fact>
     Public Sub Webhook_CreateAndChangeUrl()
         StartUp()
         AddStore(901, "secret-900")
         mStoreIdWebhook = 901
+        Dim newOrder = "SELECT url + ' ' + secretKey FROM rappiStoresWebhooks WHERE storeId = 901 AND eventId = 0"
+        Dim before As Object = Nothing
         Dim timer = CloseMessageBoxes()
         Try
             Using frm As New FrmWebHook
                 frm.Show()
                 Pump(Function() frm.Text.StartsWith("Rappi WebHook") AndAlso dtRappiWebhooks.Columns.Contains("secretKey"))
                 ' The create sends the URL box's text, as typed by the user.
-                Ctl(frm, "TxbURL").Text = "http://127.0.0.1:9/api/rappi/webhook/new-order"
-                frm.PostWebhookToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/new-order", 0)
-                Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = 0").Length > 0 AndAlso
-                         dtRappiWebhooks.Select("storeId = 901 AND eventId = 0")(0)("secretKey").ToString() <> "")
-                frm.PutURLToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/v2/new-order", 0)
-                Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = 0 AND url = 'http://127.0.0.1:9/api/rappi/webhook/v2/new-order'").Length > 0)
+                For Each ev In {0, 6}
+                    Ctl(frm, "TxbURL").Text = "http://127.0.0.1:9/api/rappi/webhook/" & ev
+                    frm.PostWebhookToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/" & ev, ev)
+                    Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = " & ev).Length > 0 AndAlso
+                             dtRappiWebhooks.Select("storeId = 901 AND eventId = " & ev)(0)("secretKey").ToString() <> "" AndAlso
+                             Scalar(newOrder) IsNot Nothing)
+                Next
+                before = Scalar(newOrder)
+                frm.PutURLToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/v2/6", 6)
+                Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = 6 AND url = 'http://127.0.0.1:9/api/rappi/webhook/v2/6'").Length > 0)
             End Using
         Finally
             timer.Stop()
         End Try
-        Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/new-order", Scalar("SELECT url FROM rappiStoresWebhooks WHERE storeId = 901 AND eventId = 0"))
+        Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/6", Scalar("SELECT url FROM rappiStoresWebhooks WHERE storeId = 901 AND eventId = 6"))
+        Assert.Equal(before, Scalar(newOrder))
 
         Using http As New HttpClient()
             Dim tok = JObject.Parse(http.PostAsync(s.RappiUrl & "/oauth/token", New FormUrlEncodedContent(New Dictionary(Of String, String) From {
@@ -265,8 +285,8 @@ Public Class FrmRappiTests
             Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
             req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
             Dim hooks = JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result)
-            Dim st = hooks.Children().First(Function(h) h("event").ToString() = "NEW_ORDER")("stores").Children().First(Function(x) x("store_id").ToString() = "901")
-            Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/new-order", st("url").ToString())
+            Dim st = hooks.Children().First(Function(h) h("event").ToString() = "STORE_CONNECTIVITY")("stores").Children().First(Function(x) x("store_id").ToString() = "901")
+            Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/6", st("url").ToString())
         End Using
     End Sub
 
@@ -295,6 +315,8 @@ Public Class FrmRappiTests
 
                 frm.PutResetSecretKey(903, 5)
                 Pump(Function() Convert.ToString(Scalar(String.Format(hook, "secretKey"))) <> secret)
+                ' The store has no NEW_ORDER webhook, and the reset makes none.
+                Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM rappiStoresWebhooks WHERE storeId = 903 AND eventId = 0")))
 
                 frm.PutChangeStatus(903, 5, "ENABLE")
                 Pump(Function() Convert.ToString(Scalar(String.Format(hook, "state"))) = "DISABLE")
