@@ -256,22 +256,25 @@ Public Class FrmRappiTests
         mStoreIdWebhook = 901
         Dim newOrder = "SELECT url + ' ' + secretKey FROM rappiStoresWebhooks WHERE storeId = 901 AND eventId = 0"
         Dim before As Object = Nothing
+        messages.Clear()
         Dim timer = CloseMessageBoxes()
         Try
             Using frm As New FrmWebHook
                 frm.Show()
                 Pump(Function() frm.Text.StartsWith("Rappi WebHook") AndAlso dtRappiWebhooks.Columns.Contains("secretKey"))
-                ' The create sends the URL box's text, as typed by the user.
+                ' The create sends the URL box's text, as typed by the user. Each action ends once its
+                ' message has been answered, so none is left open for the next one.
                 For Each ev In {0, 6}
+                    Dim shown = messages.Count
                     Ctl(frm, "TxbURL").Text = "http://127.0.0.1:9/api/rappi/webhook/" & ev
                     frm.PostWebhookToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/" & ev, ev)
-                    Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = " & ev).Length > 0 AndAlso
+                    Pump(Function() messages.Count > shown AndAlso dtRappiWebhooks.Select("storeId = 901 AND eventId = " & ev).Length > 0 AndAlso
                              dtRappiWebhooks.Select("storeId = 901 AND eventId = " & ev)(0)("secretKey").ToString() <> "" AndAlso
                              Scalar(newOrder) IsNot Nothing)
                 Next
                 before = Scalar(newOrder)
                 frm.PutURLToRappi(901, "http://127.0.0.1:9/api/rappi/webhook/v2/6", 6)
-                Pump(Function() dtRappiWebhooks.Select("storeId = 901 AND eventId = 6 AND url = 'http://127.0.0.1:9/api/rappi/webhook/v2/6'").Length > 0)
+                Pump(Function() messages.Count = 3 AndAlso dtRappiWebhooks.Select("storeId = 901 AND eventId = 6 AND url = 'http://127.0.0.1:9/api/rappi/webhook/v2/6'").Length > 0)
             End Using
         Finally
             timer.Stop()
@@ -314,7 +317,7 @@ Public Class FrmRappiTests
                 Assert.NotEqual("", secret)
 
                 frm.PutResetSecretKey(903, 5)
-                Pump(Function() Convert.ToString(Scalar(String.Format(hook, "secretKey"))) <> secret)
+                Pump(Function() messages.Count = 2 AndAlso Convert.ToString(Scalar(String.Format(hook, "secretKey"))) <> secret)
                 ' The store has no NEW_ORDER webhook, and the reset makes none.
                 Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM rappiStoresWebhooks WHERE storeId = 903 AND eventId = 0")))
 
