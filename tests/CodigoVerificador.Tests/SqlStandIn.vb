@@ -1,9 +1,6 @@
 Imports System.Diagnostics
 Imports System.IO
 Imports System.IO.Compression
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
 
 ''' <summary>
 ''' Starts the SQL Server stand-in on a free port with BDWeb, BDPdv and BDRfc_000999_2024 and the
@@ -16,7 +13,6 @@ Public Class SqlStandIn
     Public Const RfcLic As String = "000999", RfcAño As String = "2024"
     Public ReadOnly Port As Integer = FreePort()
     Public ReadOnly Server As String = "127.0.0.1," & Port
-    Private ReadOnly root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
     Private ReadOnly dataDir As String = Path.Combine(Path.GetTempPath(), "codigoverificador-tests-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly procs As New List(Of Process)
 
@@ -24,8 +20,8 @@ Public Class SqlStandIn
         Directory.CreateDirectory(dataDir)
         Dim rfc = Path.Combine(dataDir, "BDRfc.sql")
         Dim bd = $"BDRfc_{RfcLic}_{RfcAño}"
-        File.WriteAllText(rfc, $"CREATE DATABASE {bd}{vbLf}GO{vbLf}USE {bd}{vbLf}GO{vbLf}" & File.ReadAllText(Path.Combine(root, "db", "BDRfc.sql")))
-        Dim scripts As New List(Of String) From {Path.Combine(root, "db", "BDWeb.sql"), Path.Combine(root, "db", "BDPdv.sql"), rfc}
+        File.WriteAllText(rfc, $"CREATE DATABASE {bd}{vbLf}GO{vbLf}USE {bd}{vbLf}GO{vbLf}" & File.ReadAllText(Path.Combine(Root, "db", "BDRfc.sql")))
+        Dim scripts As New List(Of String) From {Path.Combine(Root, "db", "BDWeb.sql"), Path.Combine(Root, "db", "BDPdv.sql"), rfc}
         scripts.AddRange(Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed"), "*.sql").OrderBy(Function(f) f))
         Start(Port, Path.Combine(dataDir, "data"), scripts)
 
@@ -45,7 +41,7 @@ Public Class SqlStandIn
     ''' </summary>
     Public Function BackupZip(name As String, seed As String) As String
         Dim dir = Path.Combine(dataDir, "bk-" & name)
-        Dim p = Start(FreePort(), Path.Combine(dir, "data"), {Path.Combine(root, "db", "BDPdv.sql"), seed})
+        Dim p = Start(FreePort(), Path.Combine(dir, "data"), {Path.Combine(Root, "db", "BDPdv.sql"), seed})
         p.Kill()
         p.WaitForExit()
         Dim files = Path.Combine(dir, "files", "bdpdv")
@@ -58,37 +54,11 @@ Public Class SqlStandIn
         Return zip
     End Function
 
-    ''' <summary>Starts the stand-in's built dll and waits until the scripts have run and it listens.</summary>
+    ''' <summary>Starts the stand-in and waits until the scripts have run and it listens.</summary>
     Private Function Start(onPort As Integer, data As String, scripts As IEnumerable(Of String)) As Process
-        Dim project = Path.Combine(root, "stubs", "sqlserver")
-        Dim dll = Path.Combine(project, "bin", "Debug", "net10.0", "sqlserver.dll")
-        If Not File.Exists(dll) Then
-            Using b = Process.Start(New ProcessStartInfo("dotnet", $"build ""{project}"" -nologo -v q") With {.UseShellExecute = False})
-                b.WaitForExit()
-            End Using
-        End If
-        Dim args = $"""{dll}"" --port {onPort} --data ""{data}""" & String.Concat(scripts.Select(Function(s) $" --init ""{s}"""))
-        Dim p = Process.Start(New ProcessStartInfo("dotnet", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        p.BeginOutputReadLine() : p.BeginErrorReadLine()
+        Dim p = StartStandIn("sqlserver", $"--port {onPort} --data ""{data}""" & String.Concat(scripts.Select(Function(s) $" --init ""{s}""")), onPort)
         procs.Add(p)
-        Dim until = Date.Now.AddSeconds(120)
-        Do
-            Try
-                Using c As New TcpClient("127.0.0.1", onPort)
-                    Return p
-                End Using
-            Catch ex As SocketException
-                If p.HasExited OrElse Date.Now > until Then Throw
-                Thread.Sleep(200)
-            End Try
-        Loop
-    End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Return p
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

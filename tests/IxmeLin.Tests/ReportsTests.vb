@@ -2,8 +2,6 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
-Imports System.Net.Sockets
-Imports System.Threading
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports Xunit
@@ -22,32 +20,13 @@ Public Class ReportsBranches
     Private ReadOnly dirs As New List(Of String)
 
     Public Sub New()
-        Dim root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
-        Dim dll = Path.Combine(root, "stubs", "sqlserver", "bin", "Debug", "net10.0", "sqlserver.dll")
         For Each suc In {"701", "702"}
-            Dim l As New TcpListener(IPAddress.Loopback, 0)
-            l.Start()
-            Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
-            l.Stop()
+            Dim port = FreePort()
             Dim data = Path.Combine(Path.GetTempPath(), "IxmeLin.Reports." & suc & "." & Guid.NewGuid.ToString("N"))
             Directory.CreateDirectory(data)
             dirs.Add(data)
             Dim seed = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "seed", "reports", "branch" & suc & ".sql"))
-            Dim p = Process.Start(New ProcessStartInfo("dotnet", $"""{dll}"" --port {port} --data ""{data}"" --init ""{Path.Combine(root, "db", "BDPdv.sql")}"" --init ""{seed}""") With {
-                .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            p.BeginOutputReadLine() : p.BeginErrorReadLine()
-            procs.Add(p)
-            Dim until = Date.Now.AddSeconds(120)
-            Do
-                Try
-                    Using c As New TcpClient("127.0.0.1", port)
-                    End Using
-                    Exit Do
-                Catch ex As SocketException
-                    If p.HasExited OrElse Date.Now > until Then Throw
-                    Thread.Sleep(250)
-                End Try
-            Loop
+            procs.Add(StartStandIn("sqlserver", $"--port {port} --data ""{data}"" --init ""{Path.Combine(Root, "db", "BDPdv.sql")}"" --init ""{seed}""", port))
             Servers(suc) = "127.0.0.1," & port
         Next
     End Sub

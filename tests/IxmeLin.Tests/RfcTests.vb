@@ -3,7 +3,6 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
-Imports System.Net.Sockets
 Imports System.Security.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
@@ -22,7 +21,6 @@ Imports Xunit
 Public Class RfcStandIns
     Implements IDisposable
 
-    Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "RfcTests." & Guid.NewGuid.ToString("N"))
     Public ReadOnly PacPort As Integer = CInt(Regex.Match(File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile),
         "name=""TimbradoEndpoint_TESTING"" address=""http://127\.0\.0\.1:(\d+)/").Groups(1).Value)
@@ -31,43 +29,8 @@ Public Class RfcStandIns
     Private ReadOnly procs As New List(Of Process)
 
     Public Sub New()
-        procs.Add(Start("stubs/pac", $"--port {PacPort} --store ""{Path.Combine(Dir, "pac")}"" --xslt ""{Path.Combine(Root, "003_CalraRen", "src", "7z", "Rfc", "Base40", "cadenaoriginal_4_0.xslt")}"""))
-        procs.Add(Start("stubs/smtp", $"--port {SmtpPort} --dir ""{MailDir}"""))
-        WaitPort(PacPort)
-        WaitPort(SmtpPort)
-    End Sub
-
-    Private Function Start(project As String, args As String) As Process
-        Dim dir = Path.Combine(Root, project)
-        Dim dll = Path.Combine(dir, "bin", "Debug", "net10.0", Path.GetFileName(project) & ".dll")
-        Using b = Process.Start(New ProcessStartInfo("dotnet", $"build ""{dir}"" -nologo -v q") With {.UseShellExecute = False})
-            b.WaitForExit()
-        End Using
-        Dim p = Process.Start(New ProcessStartInfo("dotnet", $"""{dll}"" {args}") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        p.BeginOutputReadLine() : p.BeginErrorReadLine()
-        Return p
-    End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
-    Private Shared Sub WaitPort(port As Integer)
-        Dim until = Date.Now.AddSeconds(120)
-        Do
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As SocketException
-                If Date.Now > until Then Throw
-                Threading.Thread.Sleep(250)
-            End Try
-        Loop
+        procs.Add(StartStandIn("pac", $"--port {PacPort} --store ""{Path.Combine(Dir, "pac")}"" --xslt ""{Path.Combine(Root, "003_CalraRen", "src", "7z", "Rfc", "Base40", "cadenaoriginal_4_0.xslt")}""", PacPort))
+        procs.Add(StartStandIn("smtp", $"--port {SmtpPort} --dir ""{MailDir}""", SmtpPort))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -182,7 +145,7 @@ Public Class RfcTests
         Assert.Equal("290.00", comp.GetAttribute("Total"))
         Assert.Equal("GOMJ800101AB3", CType(xml.SelectSingleNode("//cfdi:Receptor", ns), XmlElement).GetAttribute("Rfc"))
         Dim xslt As New XslCompiledTransform()
-        xslt.Load(Path.Combine(st.Root, "003_CalraRen", "src", "7z", "Rfc", "Base40", "cadenaoriginal_4_0.xslt"))
+        xslt.Load(Path.Combine(Root, "003_CalraRen", "src", "7z", "Rfc", "Base40", "cadenaoriginal_4_0.xslt"))
         Dim chain As New StringWriter()
         xslt.Transform(New XPathDocument(New XmlNodeReader(xml)), Nothing, chain)
         Assert.StartsWith("||4.0|A|", chain.ToString())

@@ -3,9 +3,7 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
-Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 Imports Microsoft.Owin.Hosting
 Imports Newtonsoft.Json.Linq
 Imports Xunit
@@ -34,7 +32,6 @@ Public Class SqlFixture
     Private ReadOnly host As IDisposable
 
     Public Sub New()
-        Dim root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
         Directory.CreateDirectory(DocsRoot & "sql")
         SqlServer = "127.0.0.1," & SqlPort
 
@@ -42,7 +39,7 @@ Public Class SqlFixture
         ' the back end names it.
         Dim year = If(Date.Now.ToString("dd-MM") = "01-01", Date.Now.Year - 1, Date.Now.Year)
         Dim args As New StringBuilder($"--port {SqlPort} --data ""{DocsRoot}sql""")
-        For Each f In Directory.GetFiles(Path.Combine(root, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal)
+        For Each f In Directory.GetFiles(Path.Combine(Root, "db"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal)
             Dim name = Path.GetFileNameWithoutExtension(f)
             If name = "BDRfc" OrElse name = "BDAnv" Then
                 Dim db = $"{name}_{Licence}_{year}"
@@ -52,21 +49,11 @@ Public Class SqlFixture
             End If
             args.Append($" --init ""{f}""")
         Next
-        For Each f In Directory.GetFiles(Path.Combine(root, "tests", "IxmeLin.Tests", "seed"), "*.sql").OrderBy(Function(x) Path.GetFileName(x), StringComparer.Ordinal)
+        For Each f In Directory.GetFiles(Path.Combine(Root, "tests", "IxmeLin.Tests", "seed"), "*.sql").OrderBy(Function(x) Path.GetFileName(x), StringComparer.Ordinal)
             args.Append($" --init ""{Path.GetFullPath(f)}""")
         Next
 
-        Dim dir = Path.Combine(root, "stubs", "sqlserver")
-        Dim dll = Path.Combine(dir, "bin", "Debug", "net10.0", "sqlserver.dll")
-        If Not File.Exists(dll) Then
-            Using b = Process.Start(New ProcessStartInfo("dotnet", $"build ""{dir}"" -nologo -v q") With {.UseShellExecute = False})
-                b.WaitForExit()
-            End Using
-        End If
-        sqlProc = Process.Start(New ProcessStartInfo("dotnet", $"""{dll}"" {args}") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        sqlProc.BeginOutputReadLine() : sqlProc.BeginErrorReadLine()
-        WaitPort(SqlPort)
+        sqlProc = StartStandIn("sqlserver", args.ToString(), SqlPort)
 
         ' The documents root away from the system drive's, as Init.Tests does.
         CalraRen.Vars.mPathDocs = DocsRoot & "SierraDocs\"
@@ -156,28 +143,6 @@ Public Class SqlFixture
             End Using
         End Using
     End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
-    Private Sub WaitPort(port As Integer)
-        Dim until = Date.Now.AddSeconds(180)
-        Do
-            If sqlProc.HasExited Then Throw New InvalidOperationException("The SQL Server stand-in stopped, exit code " & sqlProc.ExitCode)
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As SocketException
-                If Date.Now > until Then Throw
-                Thread.Sleep(250)
-            End Try
-        Loop
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try

@@ -1,9 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Net
 Imports System.Net.Http
-Imports System.Net.Sockets
 Imports System.Threading
 Imports System.Windows.Forms
 Imports MelviDex
@@ -25,50 +23,14 @@ Public Class StandIns
     Private ReadOnly dataDir As String = Path.Combine(Path.GetTempPath(), "melvidex-tests-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
-        Dim root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
         Directory.CreateDirectory(dataDir)
-        procs.Add(Start(root, "stubs/sqlserver", $"--port {SqlPort} --data {dataDir}"))
-        procs.Add(Start(root, "stubs/rappi", $"--port {RappiPort} --client cli-900:secret-900"))
-        WaitPort(SqlPort) : WaitPort(RappiPort)
+        procs.Add(StartStandIn("sqlserver", $"--port {SqlPort} --data {dataDir}", SqlPort))
+        procs.Add(StartStandIn("rappi", $"--port {RappiPort} --client cli-900:secret-900", RappiPort))
         RappiUrl = $"http://127.0.0.1:{RappiPort}"
 
         ' The start-up as FrmAppServer leaves it: the SQL Server name in the SQLite parameters.
         Assert.True(CreateSQLiteDb())
         Assert.True(SaveAppServerSQLite($"127.0.0.1,{SqlPort}"))
-    End Sub
-
-    Private Shared Function Start(root As String, project As String, args As String) As Process
-        Dim dir = Path.Combine(root, project)
-        Using b = Process.Start(New ProcessStartInfo("dotnet", $"build {dir} -nologo -v q") With {.UseShellExecute = False})
-            b.WaitForExit()
-        End Using
-        Dim dll = Path.Combine(dir, "bin", "Debug", "net10.0", Path.GetFileName(project) & ".dll")
-        Dim psi As New ProcessStartInfo("dotnet", $"{dll} {args}") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Dim p = Process.Start(psi)
-        p.BeginOutputReadLine() : p.BeginErrorReadLine()
-        Return p
-    End Function
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
-    Private Shared Sub WaitPort(port As Integer)
-        Dim until = Date.Now.AddSeconds(180)
-        Do
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                    Return
-                End Using
-            Catch ex As SocketException
-                If Date.Now > until Then Throw
-                Thread.Sleep(250)
-            End Try
-        Loop
     End Sub
 
     ''' <summary>Points BDDel's Demo country and Development sign-in at the Rappi stand-in.</summary>
@@ -151,6 +113,17 @@ Public Class FrmRappiTests
         End Using
     End Function
 
+    ''' <summary>The webhooks the Rappi stand-in holds, as its API lists them to the test client.</summary>
+    Private Function RappiWebhooks() As IEnumerable(Of JToken)
+        Using http As New HttpClient()
+            Dim tok = JObject.Parse(http.PostAsync(s.RappiUrl & "/oauth/token", New FormUrlEncodedContent(New Dictionary(Of String, String) From {
+                {"grant_type", "client_credentials"}, {"client_id", "cli-900"}, {"client_secret", "secret-900"}})).Result.Content.ReadAsStringAsync().Result)
+            Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
+            req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
+            Return JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result).Children()
+        End Using
+    End Function
+
     Private Sub StartUp()
         Assert.True(Run(ReadCfg(True)) OrElse dtRappiDomains.Rows.Count > 0)
         s.PointRappiDomains()
@@ -222,7 +195,8 @@ Public Class FrmRappiTests
             cat.TxbCatName.Text = "Postres"
             cat.NCatSortingPosition.Value = 3
             cat.BtnAdd.PerformClick()
-            Pump(Function() dtRappiMenuCategory.Rows.Cast(Of DataRow).Any(Function(r) r("name").ToString() = "Postres"))
+            ' The categories are read back and indexed by Rappi id before FrmRappi looks one up.
+            Pump(Function() idxRappiMenuCategory IsNot Nothing AndAlso idxRappiMenuCategory.Values.Any(Function(r) r("name").ToString() = "Postres"))
         End Using
         Using frm As New FrmRappi
             frm.InitLoad()
@@ -282,15 +256,8 @@ Public Class FrmRappiTests
         Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/6", Scalar("SELECT url FROM rappiStoresWebhooks WHERE storeId = 901 AND eventId = 6"))
         Assert.Equal(before, Scalar(newOrder))
 
-        Using http As New HttpClient()
-            Dim tok = JObject.Parse(http.PostAsync(s.RappiUrl & "/oauth/token", New FormUrlEncodedContent(New Dictionary(Of String, String) From {
-                {"grant_type", "client_credentials"}, {"client_id", "cli-900"}, {"client_secret", "secret-900"}})).Result.Content.ReadAsStringAsync().Result)
-            Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
-            req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
-            Dim hooks = JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result)
-            Dim st = hooks.Children().First(Function(h) h("event").ToString() = "STORE_CONNECTIVITY")("stores").Children().First(Function(x) x("store_id").ToString() = "901")
-            Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/6", st("url").ToString())
-        End Using
+        Dim st = RappiWebhooks().First(Function(h) h("event").ToString() = "STORE_CONNECTIVITY")("stores").Children().First(Function(x) x("store_id").ToString() = "901")
+        Assert.Equal("http://127.0.0.1:9/api/rappi/webhook/v2/6", st("url").ToString())
     End Sub
 
     ' Webhooks: reset the secret of a PING webhook, switch it off, then remove the store from it;
@@ -332,14 +299,7 @@ Public Class FrmRappiTests
             timer.Stop()
         End Try
 
-        Using http As New HttpClient()
-            Dim tok = JObject.Parse(http.PostAsync(s.RappiUrl & "/oauth/token", New FormUrlEncodedContent(New Dictionary(Of String, String) From {
-                {"grant_type", "client_credentials"}, {"client_id", "cli-900"}, {"client_secret", "secret-900"}})).Result.Content.ReadAsStringAsync().Result)
-            Dim req As New HttpRequestMessage(HttpMethod.Get, s.RappiUrl & "/api/v2/restaurants-integrations-public-api/webhook")
-            req.Headers.Add("x-authorization", "bearer " & tok("access_token").ToString())
-            Dim hooks = JArray.Parse(http.SendAsync(req).Result.Content.ReadAsStringAsync().Result)
-            Assert.DoesNotContain(hooks.Children(), Function(h) h("event").ToString() = "PING" AndAlso h("stores").Children().Any(Function(x) x("store_id").ToString() = "903"))
-        End Using
+        Assert.DoesNotContain(RappiWebhooks(), Function(h) h("event").ToString() = "PING" AndAlso h("stores").Children().Any(Function(x) x("store_id").ToString() = "903"))
     End Sub
 
     ' A store whose secret the Rappi sign-in refuses gets no token, and the create reports Rappi's

@@ -183,7 +183,7 @@ Public Class FrmCfgTests
     ' /api/testdb/{id} when "Usuario" is checked; a local listener stands in for the service.
     <Fact>
     Public Sub VerifyFrcService()
-        tomcatUrl = "http://127.0.0.1:" & SqlStandIn.FreePort()
+        tomcatUrl = "http://127.0.0.1:" & FreePort()
         Dim paths As New List(Of String)
         Using listener As New HttpListener()
             listener.Prefixes.Add(tomcatUrl & "/")
