@@ -86,6 +86,7 @@ namespace Init
                     // no. existe, hay que crearlo con valores "por defecto - hardcode"
                     Vars.mDllMsg = "No existe archivo " + Vars.mPathCfgFile + ", creando con valores por defecto.";
                     Vars.bolReadURLTxt = false;
+                    Vars.mStrPdvSvrSQL = System.Net.Dns.GetHostName().ToString() + @"\SQLExpress,1433";
                     // The default file stores the same built-in values that the read branch falls
                     // back to, encrypted with the same Encrypt_CBC, so reading it back later
                     // yields those defaults.
@@ -115,9 +116,8 @@ namespace Init
                     }
                 }
 
-                // Built after both branches, so on a first run it uses whatever Vars.mStrPdvSvrSQL
-                // already held, because the new-file branch writes the default server name only
-                // into the file, not into this variable.
+                // Built after both branches; on a first run the new-file branch has already set
+                // Vars.mStrPdvSvrSQL to the default server name it writes into the file.
                 Vars.mStrBDPdvConn = "Server=" + Vars.mStrPdvSvrSQL + ";  uid=" + Vars.uid + ";pwd=" + Vars.pwd + ";database=BDPdv;" + "Connection Timeout=" + Conversions.ToString(Vars.mIntSQLTimeOut);
 
                 // The method returns true only when both the file step and ReadParamsDB succeed;
