@@ -58,6 +58,7 @@ Partial Module SubsFunc_Generic
             Else
                 mDllMsg = "No existe archivo " + mPathCfgFile + ", creando con valores por defecto."
                 bolReadURLTxt = False
+                mStrPdvSvrSQL = System.Net.Dns.GetHostName().ToString + "\SQLExpress,1433"
 
 
                 ' Create blank JSON File
@@ -82,8 +83,7 @@ Partial Module SubsFunc_Generic
 
             End If
 
-            ' On the create path mStrPdvSvrSQL is not assigned here, so it keeps whatever value it
-            ' held before this call.
+            ' On the create path mStrPdvSvrSQL already holds the default server written to the file.
             mStrBDPdvConn = "Server=" + mStrPdvSvrSQL + ";  uid=" + uid + ";pwd=" + pwd + ";database=BDPdv;Connection Timeout=" + mIntSQLTimeOut.ToString()
 
 

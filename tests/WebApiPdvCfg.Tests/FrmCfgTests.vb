@@ -111,6 +111,12 @@ Public Class FrmCfgTests
             Assert.Equal("2071", Ctl(Of TextBox)(frm, "TxbCaj").Text)
             Assert.Equal("127.0.0.1,14330", Ctl(Of TextBox)(frm, "TxbPdvSvr").Text)
         End Using
+
+        ' With the file gone, the reader writes it anew and its connection uses the server it wrote.
+        File.Delete(Vars.mPathCfgFile)
+        Vars.mStrPdvSvrSQL = Nothing
+        SubsFunc_Generic.ReadBackEndCFGJSONFILE()
+        Assert.StartsWith("Server=" & Dns.GetHostName & "\SQLExpress,1433;", Vars.mStrBDPdvConn)
     End Sub
 
     ' Sucursales tab (shown when reports do not take branches from BDPdv): Añadir, edit and
