@@ -153,8 +153,8 @@ Partial Public Class Pdv_Reports
                         Dim dsAllData As New DataSet
 
                         Const StrDelim As String = ","
-                        Dim NombreSucursal As String = New String(CType(String.Empty, Char()))
-                        Dim StrTitRep As String = New String(CType(String.Empty, Char()))
+                        Dim NombreSucursal As String = String.Empty
+                        Dim StrTitRep As String = String.Empty
                         Dim StrTotVem As Decimal
                         Dim StrTotPlus As Decimal
                         Dim SubTVenta As Decimal
@@ -227,8 +227,8 @@ Partial Public Class Pdv_Reports
                         ' becomes "00042".
                         Dim dtAlmacena_Index = SubsFunc_Generic.BuildIndex(dtSucs, 3)
 
-                        Dim SentenciaSQL_1 As String = New String(CType(String.Empty, Char()))
-                        Dim SentenciaSQL_2 As String = New String(CType(String.Empty, Char()))
+                        Dim SentenciaSQL_1 As String = String.Empty
+                        Dim SentenciaSQL_2 As String = String.Empty
 
                         ' If this read fails, the defaults are today only, no minute window and 60
                         ' minutes. If the user has no row, all three stay 0 and no date filter is
