@@ -227,7 +227,7 @@ namespace Init
             // day. Each database year below starts from this value when no year vector is
             // available.
             if (DateTime.Now.ToString("dd-MM") == "01-01")
-              Vars.mStrYear = checked (Conversions.ToInteger(Vars.mStrYear) - 1).ToString();
+              Vars.mStrYear = (Conversions.ToInteger(Vars.mStrYear) - 1).ToString();
 
             // Every connection string shares this timeout, which is written as text in seconds as
             // the Connection Timeout keyword expects.

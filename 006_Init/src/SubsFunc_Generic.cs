@@ -128,10 +128,10 @@ namespace Init
                 }
             }
 
-            catch (Exception mEx_0)
+            catch (Exception ex)
             {
                 functionReturnValue = false;
-                WriteBackendLog("Error reading CFG - ", 3, mEx_0);
+                WriteBackendLog("Error reading CFG - ", 3, ex);
             }
 
             return functionReturnValue;
