@@ -153,7 +153,7 @@ Public Class FrmBarCode
     End Sub
 
     Private Sub TxbCode_DoubleClick(sender As Object, e As EventArgs) Handles TxbCode.DoubleClick
-        My.Computer.Clipboard.SetText(TxbCode.Text.Trim)
+        If Not String.IsNullOrEmpty(TxbCode.Text.Trim) Then My.Computer.Clipboard.SetText(TxbCode.Text.Trim)
     End Sub
 
     Private Sub DataGridView1_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles DataGridView1.ColumnWidthChanged
@@ -215,6 +215,7 @@ Public Class FrmBarCode
     End Sub
     Dim dtBDWeb As New DataTable
     Dim dtTickets As New DataTable
+    Dim loadGen As Integer
     Async Sub leersql()
         Dim stwC As New Stopwatch
         Dim stwG As New Stopwatch
@@ -235,8 +236,10 @@ Public Class FrmBarCode
         Dim dtFechaP As Date
         Dim cx As New SqlConnection("Server=" & mStrSqlBDWeb & ";uid=" & uid & ";pwd=" & pwd & ";database=BDWeb")
         Try
-            dtBDWeb = New DataTable
-            dtTickets = New DataTable
+            loadGen += 1
+            Dim gen As Integer = loadGen
+            Dim dtBDWeb As New DataTable
+            Dim dtTickets As New DataTable
             Dim newID = New DataColumn With {
            .DataType = System.Type.GetType("System.Int32")
         }
@@ -263,6 +266,7 @@ Public Class FrmBarCode
             Await cx.OpenAsync()
             Dim da = New SqlDataAdapter("SELECT * FROM WebCta ORDER BY WebCta_Fol ASC", cx)
             Await Task.Run(Function() da.Fill(dtBDWeb))
+            If gen <> loadGen Then Exit Sub
             cx.Close()
 
             dtBDWeb = Trim_Datatable(dtBDWeb)
