@@ -180,9 +180,12 @@ Public Class FrmMain
 
             ' Columns are read by position, so this depends on the column order of WebCta.
             For Each mRow As Object In mDs.Rows
+                mStrSerie = String.Empty
+                mStrDate = String.Empty
+                mStrCtrl = String.Empty
                 Try
-                    ' Fields are not cleared per row, so an error line may carry values from the
-                    ' previous row.
+                    ' Fields are cleared per row, so an error line carries only values from the
+                    ' current row.
                     mStrSerie = mRow(1).trim
                     mStrDate = CDate(mRow(2)).ToString("MMddyy").Trim
                     ' The check digit covers the series followed by the MMddyy date.
@@ -217,12 +220,13 @@ Public Class FrmMain
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return mList
         Finally
             mxWebCom.Close()
             mxWebCom.Dispose()
         End Try
 
-        ' This runs even if the query failed; the file then holds only the lines collected so far.
+        ' This runs only when the query succeeded, so an earlier export is kept after a failure.
         Try
             ' The folder sits at the root of the system drive, e.g. C:\SybeDex.
             Directory.CreateDirectory(Path.GetPathRoot(Environment.SystemDirectory & "/") & "SybeDex")

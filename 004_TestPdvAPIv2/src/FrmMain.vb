@@ -111,7 +111,7 @@ Public Class FrmMain
             ' before the next request.
             If GetValidationTokens() Then
                 LstAddText("Leyendo TiposVta")
-                Dim client As New HttpClient
+                Using client As New HttpClient
                 client.BaseAddress = New Uri(mStrWebApiSvr + "/salestype")
                 With client
                     .DefaultRequestHeaders.Accept.Clear()
@@ -156,6 +156,7 @@ Public Class FrmMain
                 Catch ex As Exception
                     LstAddText(ex.Message)
                 End Try
+                End Using
             End If
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
@@ -174,7 +175,7 @@ Public Class FrmMain
         Try
             If GetValidationTokens() Then
                 LstAddText("Leyendo PLUs")
-                Dim client As New HttpClient
+                Using client As New HttpClient
                 client.BaseAddress = New Uri(mStrWebApiSvr + "/plu")
                 With client
                     .DefaultRequestHeaders.Accept.Clear()
@@ -225,6 +226,7 @@ Public Class FrmMain
                 Catch ex As Exception
                     LstAddText(ex.Message)
                 End Try
+                End Using
             End If
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
@@ -243,7 +245,7 @@ Public Class FrmMain
         Try
             If GetValidationTokens() Then
                 LstAddText("Leyendo TablaIva")
-                Dim client As New HttpClient
+                Using client As New HttpClient
                 client.BaseAddress = New Uri(mStrWebApiSvr + "/tax")
                 With client
                     .DefaultRequestHeaders.Accept.Clear()
@@ -274,6 +276,7 @@ Public Class FrmMain
                 Catch ex As Exception
                     LstAddText(ex.Message)
                 End Try
+                End Using
             End If
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
@@ -292,7 +295,7 @@ Public Class FrmMain
         Try
             If GetValidationTokens() Then
                 LstAddText("Leyendo Empleados")
-                Dim client As New HttpClient
+                Using client As New HttpClient
                 client.BaseAddress = New Uri(mStrWebApiSvr + "/server")
                 With client
                     .DefaultRequestHeaders.Accept.Clear()
@@ -321,6 +324,7 @@ Public Class FrmMain
                 Catch ex As Exception
                     LstAddText(ex.Message)
                 End Try
+                End Using
             End If
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
