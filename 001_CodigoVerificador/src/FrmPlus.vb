@@ -60,7 +60,7 @@ Public Class FrmPlus
     End Sub
     ''' <summary>
     ''' Load starts this without waiting, so the window opens before the data arrives. Any exception
-    ''' leaves the grids unbound and shows no message.
+    ''' leaves the grids unbound and shows its message.
     ''' </summary>
     Public Async Sub loadDTPlusPagos()
         Dim scx As String
@@ -89,7 +89,7 @@ Public Class FrmPlus
 
             dtPlus = New DataTable
             dtPagos = New DataTable
-            Dim con As New SqlConnection(scx)
+            Using con As New SqlConnection(scx)
             Await con.OpenAsync()
 
             Dim adapter = New SqlDataAdapter(strSQL, con)
@@ -100,7 +100,7 @@ Public Class FrmPlus
             con.Close()
             dtPlus = Trim_Datatable(dtPlus)
             For Each column As DataColumn In dtPlus.Columns
-                column.ColumnName = column.ColumnName.Replace("PdvCdx_", "")
+                column.ColumnName = column.ColumnName.Replace("PdvCdx_", "").Replace("WebCdx_", "")
             Next
             bsPlus.DataSource = dtPlus
 
@@ -112,9 +112,10 @@ Public Class FrmPlus
             Await Task.Run(Function() adapter1.Fill(dtPagos))
 
             con.Close()
+            End Using
             dtPagos = Trim_Datatable(dtPagos)
             For Each column As DataColumn In dtPagos.Columns
-                column.ColumnName = column.ColumnName.Replace("PdvPag_", "")
+                column.ColumnName = column.ColumnName.Replace("PdvPag_", "").Replace("WebPag_", "")
             Next
             bsPagos.DataSource = dtPagos
             DgvPlus.DataSource = Nothing
@@ -131,7 +132,7 @@ Public Class FrmPlus
             DgvPlus.Refresh()
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
