@@ -3,6 +3,7 @@ Public Class FrmQRCode
     Dim dtBDPdv As New DataTable
     Dim dtTickets As New DataTable
     Dim dtFec As DateTime = Nothing
+    Dim bolLeyendo As Boolean = False
     Private Sub FrmBarCode_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' Index 1 makes QR codes; index 0 sends the code to MakeBarCode. The box is hidden.
         CboCode.SelectedIndex = 1
@@ -81,11 +82,11 @@ Public Class FrmQRCode
                 End If
                 ' The total is the subtotal plus tax; the tip (cell 25) is shown apart and is not
                 ' included.
-                LblTotal.Text = CDec(DataGridView1.Rows(e.RowIndex).Cells(11).Value + DataGridView1.Rows(e.RowIndex).Cells(12).Value).ToString("#,###,##0.0000")
+                LblTotal.Text = (CellDec(DataGridView1.Rows(e.RowIndex).Cells(11).Value) + CellDec(DataGridView1.Rows(e.RowIndex).Cells(12).Value)).ToString("#,###,##0.0000")
 
                 LblFecha.Text = dtFecCta.ToString("ddMMyyyy")
                 ' 0 means open and 1 means closed. Any other value leaves the status blank.
-                Select Case CInt(DataGridView1.Rows(e.RowIndex).Cells(24).Value)
+                Select Case CInt(If(IsDBNull(DataGridView1.Rows(e.RowIndex).Cells(24).Value), -1, DataGridView1.Rows(e.RowIndex).Cells(24).Value))
                     Case 0
                         LblStatus.Text = "Cuenta Abierta"
                     Case 1
@@ -99,7 +100,7 @@ Public Class FrmQRCode
                 Dim pdvCFecVta As String = dtFec.ToString("ddMMyyyy")
                 ' Total is subtotal plus tax, without the tip, as 12 digits with the decimal point
                 ' removed. For example, 420 becomes "0000000420.00", then "000000042000".
-                Dim pdvCTot As String = Math.Abs(CDec(DataGridView1.Rows(e.RowIndex).Cells(11).Value + DataGridView1.Rows(e.RowIndex).Cells(12).Value)).ToString("0000000000.00").Replace(".", "")
+                Dim pdvCTot As String = Math.Abs(CellDec(DataGridView1.Rows(e.RowIndex).Cells(11).Value) + CellDec(DataGridView1.Rows(e.RowIndex).Cells(12).Value)).ToString("0000000000.00").Replace(".", "")
                 ' The code is 6 + 8 + 12 = 26 digits: account, sales date as ddMMyyyy, then total.
                 Dim Ticket As String = pdvCtaCon + pdvCFecVta + pdvCTot
                 TxbCode.Text = Ticket
@@ -151,7 +152,7 @@ Public Class FrmQRCode
         End Try
     End Sub
     Private Sub TxbCode_DoubleClick(sender As Object, e As EventArgs) Handles TxbCode.DoubleClick
-        My.Computer.Clipboard.SetText(TxbCode.Text.Trim)
+        If Not String.IsNullOrEmpty(TxbCode.Text.Trim) Then My.Computer.Clipboard.SetText(TxbCode.Text.Trim)
     End Sub
 
     Private Sub DataGridView1_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs) Handles DataGridView1.ColumnWidthChanged
@@ -206,7 +207,13 @@ Public Class FrmQRCode
         CboCode.SelectedIndex = 1
         leersql()
     End Sub
+    Private Function CellDec(ByVal v As Object) As Decimal
+        If IsDBNull(v) Then Return 0D
+        Return CDec(v)
+    End Function
     Async Sub leersql()
+        If bolLeyendo Then Exit Sub
+        bolLeyendo = True
         Dim sWatchConnection, sWatchQuery, sWatchData As Stopwatch
         sWatchConnection = New Stopwatch
         sWatchQuery = New Stopwatch
@@ -272,6 +279,7 @@ Public Class FrmQRCode
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
+            bolLeyendo = False
             ' No row is selected after a reload, so the code box is emptied even when loading
             ' fails.
             TxbCode.Clear()
