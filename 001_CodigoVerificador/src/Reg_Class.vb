@@ -38,7 +38,7 @@ Public Class Reg_Class
             regDat = Registry.CurrentUser.OpenSubKey("Software", True)
             ' Creates both path levels if absent. The returned key is not kept, so it is
             ' reopened writable below.
-            regDat.CreateSubKey("MelmeTix\CodigoVerificador")
+            regDat.CreateSubKey("MelmeTix\CodigoVerificador").Close()
             regDat.Close()
             regDat = Registry.CurrentUser.OpenSubKey("Software\MelmeTix\CodigoVerificador", True)
             ' Default servers target a local SQL Express instance on port 1433.
@@ -68,6 +68,7 @@ Public Class Reg_Class
             regval.SetValue("RfcAño", mStrRfcAño)
             regval.Close()
         Catch ex As Exception
+            If regval IsNot Nothing Then regval.Close()
             MsgBox("Error Saving Registry", MsgBoxStyle.Exclamation)
         End Try
     End Sub

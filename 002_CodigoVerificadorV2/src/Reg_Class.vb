@@ -36,7 +36,7 @@ Public Class Reg_Class
         Try
 
             regDat = Registry.CurrentUser.OpenSubKey("Software", True) 'I assume you want write permissions
-            regDat.CreateSubKey("MelmeTix\CodigoVerificador")
+            regDat.CreateSubKey("MelmeTix\CodigoVerificador").Close()
             regDat.Close()
             regDat = Registry.CurrentUser.OpenSubKey("Software\MelmeTix\CodigoVerificador", True) 'you need true here if you want to edit values
             ' Defaults point all three servers at the local SQL Express instance on port 1433. The
@@ -69,6 +69,7 @@ Public Class Reg_Class
             regval.SetValue("RfcAño", mStrRfcAño)
             regval.Close()
         Catch ex As Exception
+            If regval IsNot Nothing Then regval.Close()
             MsgBox("Error Saving Registry", MsgBoxStyle.Exclamation)
         End Try
     End Sub
