@@ -102,7 +102,9 @@ Public Class FrmBdPdv
     End Sub
 
     Private Sub TxbCode_DoubleClick(sender As Object, e As EventArgs) Handles TxbCode.DoubleClick
-        My.Computer.Clipboard.SetText(Me.TxbCode.Text.Trim)
+        If Not String.IsNullOrEmpty(Me.TxbCode.Text.Trim) Then
+            My.Computer.Clipboard.SetText(Me.TxbCode.Text.Trim)
+        End If
     End Sub
 
     Private Sub TxbSucursal_KeyDown(sender As Object, e As KeyEventArgs) Handles TxbSucursal.KeyDown
@@ -281,7 +283,8 @@ Public Class FrmBdPdv
         Dim sw3 As New System.Diagnostics.Stopwatch()
         Dim conexion As New SqlConnection("Server=" & mStrSqlBDPdv & ";uid=" & uid & ";pwd=" & pwd & ";database=" & bd)
         Try
-            Me.DsPdv = New DataSet
+            Dim ds As New DataSet
+            Me.DsPdv = ds
             Me.dtPdvCta = New DataTable
             Me.dtPdvCdx = New DataTable
             Me.dtPdvPag = New DataTable
@@ -323,7 +326,8 @@ SELECT * FROM PdvPrm ORDER BY PdvPrm_Cve ASC;
 
             ' Fill runs off the UI thread so the form stays responsive. The Await resumes on the
             ' UI thread, so the grid and labels can be set afterwards.
-            Await Task.Run(Function() pdv.Fill(DsPdv))
+            Await Task.Run(Function() pdv.Fill(ds))
+            If ds IsNot Me.DsPdv Then Exit Sub
             conexion.Close()
 
             Me.dtPdvCta = Me.DsPdv.Tables(0)
@@ -357,7 +361,7 @@ SELECT * FROM PdvPrm ORDER BY PdvPrm_Cve ASC;
                 Dim Iva As Decimal = 0
                 Dim Total As Decimal = 0
                 Dim Efectivo As String = String.Empty
-                Dim Propina As String = String.Empty
+                Dim Propina As Decimal = 0
                 Dim Cred As Integer = 0
                 Dim Fec As Date = Nothing
                 ' A failure on one row drops only that row, and the loop goes on.
@@ -395,8 +399,8 @@ SELECT * FROM PdvPrm ORDER BY PdvPrm_Cve ASC;
                         Iva = CDec(dr(43))
                     End If
                     Total = Neto + Iva
-                    If Not IsDBNull(dr(8)) Then
-                        Propina = dr(24)
+                    If Not IsDBNull(dr(24)) Then
+                        Propina = CDec(dr(24))
                     End If
                     If Not IsDBNull(dr(0)) Then
                         Efectivo = dr(0)
@@ -459,7 +463,12 @@ SELECT * FROM PdvPrm ORDER BY PdvPrm_Cve ASC;
         Me.OpenFileDialog1.Dispose()
         Dim FileName As String = Me.OpenFileDialog1.FileName
         folder = System.IO.Path.GetDirectoryName(FileName)
-        ' The backup name without extension must have at least 10 characters, or this throws.
+        ' The backup name without extension must have at least 10 characters; a shorter name is
+        ' rejected with a message.
+        If System.IO.Path.GetFileNameWithoutExtension(FileName).Length < 10 Then
+            MsgBox("El nombre del respaldo debe tener al menos 10 caracteres.")
+            Exit Sub
+        End If
         ' Characters 3 to 10 become part of the database name, e.g. "BK12345678" gives "12345678".
         Dim Suc As String = System.IO.Path.GetFileNameWithoutExtension(FileName).Substring(2, 8)
         Dim uniqueId As String = System.Guid.NewGuid().ToString()
