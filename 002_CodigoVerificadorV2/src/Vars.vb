@@ -99,7 +99,6 @@ Module Vars
             Else
                 SQLCmdDrop = False
             End If
-            SQLCmdDrop = True
         Catch ex As Exception
             MsgBox("SQLCmdDrop - " & ex.Message)
             SQLCmdDrop = False
@@ -212,20 +211,22 @@ Module Vars
             Dim InputStream As StreamWriter = PzP.StandardInput
             Dim OutputStream As StreamReader = PzP.StandardOutput
             Dim ErrorStream As StreamReader = PzP.StandardError
+            Dim ErrorTask As System.Threading.Tasks.Task(Of String) = ErrorStream.ReadToEndAsync()
             Do Until OutputStream.EndOfStream = True
                 Dim tstrOut As String = OutputStream.ReadLine()
                 strOutput += tstrOut & vbCrLf
             Loop
-            Do Until ErrorStream.EndOfStream = True
-                Dim tstrOut As String = ErrorStream.ReadLine()
-                strError += tstrOut & vbCrLf
-            Loop
+            strError = ErrorTask.Result
             ' Standard input is closed before waiting so the tool cannot block on a prompt.
             InputStream.Close()
             PzP.WaitForExit()
             Dim intExitCode As Integer = PzP.ExitCode
             PzP.Close()
             Dim strDestFolder As String = (New DirectoryInfo(strDest)).Name
+            If intExitCode > 1 Then
+                MsgBox("_7zUn7zLocal - " & intExitCode & " " & strError)
+                Return False
+            End If
 
             _7zUn7zLocal = True
         Catch ex As Exception

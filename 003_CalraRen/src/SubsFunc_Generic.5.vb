@@ -726,14 +726,12 @@ Public Partial Module SubsFunc_Generic
             Dim sIn As StreamWriter = p.StandardInput
             Dim sOut As StreamReader = p.StandardOutput
             Dim sErr As StreamReader = p.StandardError
+            Dim errTask As System.Threading.Tasks.Task(Of String) = sErr.ReadToEndAsync()
             While Not sOut.EndOfStream
                 Dim s As String = sOut.ReadLine()
                 mStr7zMsg += s & vbCrLf
             End While
-            While Not sErr.EndOfStream
-                Dim s As String = sErr.ReadLine()
-                mStr7zMsgError += s & vbCrLf
-            End While
+            mStr7zMsgError = errTask.Result
 
             sIn.Close()
             p.WaitForExit()
