@@ -32,6 +32,9 @@ Public Class AES_Encryption
             Return encrypt
         Catch ez As Exception
             Return ""
+        Finally
+            rijndaelManaged.Clear()
+            sha256CryptoServiceProvider.Clear()
         End Try
     End Function
 
@@ -72,6 +75,9 @@ Public Class AES_Encryption
                 Return decrypt
             Catch ez As Exception
                 Return ""
+            Finally
+                rijndaelManaged.Clear()
+                sha256CryptoServiceProvider.Clear()
             End Try
         End If
     End Function
@@ -88,7 +94,7 @@ Public Class AES_Encryption
 
             Return Convert.ToBase64String(desEncrypter.TransformFinalBlock(buffer, 0, buffer.Length))
         Catch ez As Exception
-            Return String.Empty
+            Throw
         End Try
 
     End Function
@@ -105,7 +111,7 @@ Public Class AES_Encryption
 
             Return System.Text.Encoding.UTF8.GetString(desEncrypter.TransformFinalBlock(buffer, 0, buffer.Length))
         Catch ez As Exception
-            Return String.Empty
+            Throw
         End Try
     End Function
 End Class
