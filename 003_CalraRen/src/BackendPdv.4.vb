@@ -82,14 +82,14 @@ Partial Public Class BackendPdv
                     If String.IsNullOrEmpty(pos) Then
                         WriteBackendLog(Vars.mStrGUID + " -- " + Vars.mIp + " -- " + Vars.mMethod + " -- " + Vars.mStrUri + " -- " + "pos null or empty.", 2)
 
-                        Dim ret = JsonConvert.SerializeObject(New With {.timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), .message = "Terminal " + empNumero + " no fue encontrada", .details = "uri=" + Vars.mStrUri + ";client=" + Vars.mIp.Trim(), .[error] = "Not Found"})
+                        Dim ret = JsonConvert.SerializeObject(New With {.timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), .message = "Terminal " + pos + " no fue encontrada", .details = "uri=" + Vars.mStrUri + ";client=" + Vars.mIp.Trim(), .[error] = "Not Found"})
 
                         Return ret
                     End If
                     If Not IsNumeric(pos) Then
                         WriteBackendLog(Vars.mStrGUID + " -- " + Vars.mIp + " -- " + Vars.mMethod + " -- " + Vars.mStrUri + " -- " + "pos not numeric.", 2)
 
-                        Dim ret = JsonConvert.SerializeObject(New With {.timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), .message = "Terminal " + empNumero + " no fue encontrada", .details = "uri=" + Vars.mStrUri + ";client=" + Vars.mIp.Trim(), .[error] = "Not Found"})
+                        Dim ret = JsonConvert.SerializeObject(New With {.timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), .message = "Terminal " + pos + " no fue encontrada", .details = "uri=" + Vars.mStrUri + ";client=" + Vars.mIp.Trim(), .[error] = "Not Found"})
 
                         Return ret
                     End If
