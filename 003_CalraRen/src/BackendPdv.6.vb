@@ -124,7 +124,9 @@ Partial Public Class BackendPdv
             ' returns either the new identity or -128.
             Dim query As String =
         "
-IF NOT EXISTS ( SELECT PdvCta_Cta FROM PdvCta WHERE PdvCta_Cta = @PdvCta_Cta AND PdvCta_StaAbi = @PdvCta_StaAbi )
+SET XACT_ABORT ON;
+BEGIN TRAN;
+IF NOT EXISTS ( SELECT PdvCta_Cta FROM PdvCta WITH (UPDLOCK, HOLDLOCK) WHERE PdvCta_Cta = @PdvCta_Cta AND PdvCta_StaAbi = @PdvCta_StaAbi )
 BEGIN
     INSERT INTO PdvCta (
         PdvCta_Hor,
@@ -184,7 +186,8 @@ BEGIN
 ELSE
 BEGIN
     SELECT -128;
-END"
+END
+COMMIT TRAN;"
 
             Dim executeScalar As Object
 
