@@ -305,8 +305,7 @@ FROM
         ''' <summary>
         ''' Counts the accounts with this opener and open state. COUNT on a column skips rows where
         ''' PdvCta_Cta is NULL. COUNT always yields an integer, so ExecuteScalar never returns
-        ''' Nothing here. After a failure the result stays 0, which looks the same as having no
-        ''' accounts.
+        ''' Nothing here. After a failure the error is logged and passed on to the caller.
         ''' </summary>
         Friend Function GetCuentCountAllCuentasEmpleado() As Integer
             Dim intCta As Integer
@@ -334,6 +333,7 @@ WHERE PdvCta_Abr = @PdvCta_Abr AND PdvCta_StaAbi = @PdvCta_StaAbi"
 
             Catch ex As Exception
                 WriteBackendLog(mStrGUID & " - - " & mip & " -- " & mmethod & " -- " & mstruri & " -- ERROR GetCuentaCountAllCuentasEmpleadoAsync ", 3, ex)
+                Throw
             End Try
 
             Return intCta
