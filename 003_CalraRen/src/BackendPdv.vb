@@ -29,7 +29,8 @@ Partial Public Class BackendPdv
                                          ' SELECT * is followed by trimmed copies under the same
                                          ' aliases. If V_Plus already has columns with these
                                          ' names, DataAdapter.Fill keeps the first one under the
-                                         ' plain name and gives the trimmed copy a numbered name.
+                                         ' plain name and gives the trimmed copy a numbered name,
+                                         ' whose values are copied to the plain name after the fill.
                                          Dim strSql As String = "
 SELECT *
       ,RTRIM([SaleDAL_DESCRIPTION]) AS SaleDAL_DESCRIPTION
@@ -78,6 +79,10 @@ SELECT *
                                                      End Using
                                                  End Using
                                              End Using
+                                             For Each row As DataRow In dt.Rows
+                                                 row("SaleDAL_DESCRIPTION") = row("SaleDAL_DESCRIPTION1")
+                                                 row("SaleDAL_PROMOTION_CODE") = row("SaleDAL_PROMOTION_CODE1")
+                                             Next
                                          Catch ex As Exception
                                              SubsFunc_Generic.WriteBackendLog(Vars.mStrGUID + " -- " + Vars.mIp + " -- " + Vars.mMethod + " -- " + Vars.mStrUri + " -- ERROR: ", 3, ex)
                                          End Try
@@ -357,8 +362,8 @@ FROM [BDPdv].[dbo].[Tableros]
                 ' When img is not a colour name, it is taken as a path. Everything up to and
                 ' including "Pdv\" is dropped and backslashes become slashes. For example,
                 ' "D:\Img\Pdv\Bebidas\cafe.png" becomes "Bebidas/cafe.png". If "Pdv\" is absent,
-                ' IndexOf returns -1, so only the first three characters are dropped.
-                color = color.Substring(color.IndexOf("Pdv\", StringComparison.InvariantCultureIgnoreCase) + 4)
+                ' the text is kept whole.
+                If color.IndexOf("Pdv\", StringComparison.InvariantCultureIgnoreCase) >= 0 Then color = color.Substring(color.IndexOf("Pdv\", StringComparison.InvariantCultureIgnoreCase) + 4)
                 color = color.Replace("\", "/")
             ElseIf resColor = "SinColor" Then
                 color = ""
