@@ -123,12 +123,12 @@ Module ModuleAnalisisImp
                     If ra.Attributes("Impuesto").Any Then
                         If ra.Attribute("Impuesto").Value = "001" Then
                             If ra.Attributes("Base").Any Then _
-                                mAnaImpIsrRet = ra.Attribute("Base").Value
+                                mAnaImpBaseIsrRetm = ra.Attribute("Base").Value
                             If ra.Attributes("Importe").Any Then _
                                 mAnaImpIsrRet = ra.Attribute("Importe").Value
                         ElseIf ra.Attribute("Impuesto").Value = "002" Then
                             If ra.Attributes("Base").Any Then _
-                                mAnaImpIvaRet = ra.Attribute("Base").Value
+                                mAnaImpBaseIvaRet = ra.Attribute("Base").Value
                             If ra.Attributes("Importe").Any Then _
                                 mAnaImpIvaRet = ra.Attribute("Importe").Value
                         ElseIf ra.Attribute("Impuesto").Value = "003" Then
@@ -143,7 +143,8 @@ Module ModuleAnalisisImp
                 For Each tra As XElement In el.Elements(nameS + "Traslados").Elements
                     If tra.Attributes("Impuesto").Any Then
                         ' CStr on a missing TasaOCuota attribute gives Nothing, which matches none
-                        ' of these branches, so a traslado without a rate is skipped. The rate
+                        ' of the rate branches, so a traslado without a rate is skipped unless its
+                        ' TipoFactor is Exento. The rate
                         ' must also match the text exactly with six decimals, so "0.16" falls
                         ' through.
                         If tra.Attribute("Impuesto").Value = "002" And CStr(tra.Attribute("TasaOCuota")) = "0.000000" Then
@@ -166,6 +167,11 @@ Module ModuleAnalisisImp
                                 mAnaImpBaseIeps = tra.Attribute("Base").Value
                             If tra.Attributes("Importe").Any Then _
                         mAnaImpIeps = tra.Attribute("Importe").Value
+                        ElseIf tra.Attribute("Impuesto").Value = "002" And CStr(tra.Attribute("TipoFactor")) = "Exento" Then
+                            If tra.Attributes("Base").Any Then _
+                                    mAnaImpBaseEx = tra.Attribute("Base").Value
+                            If tra.Attributes("Importe").Any Then _
+                                mAnaImpIvaEx = tra.Attribute("Importe").Value
                         End If
                     End If
                 Next
@@ -353,9 +359,10 @@ Module ModuleAnalisisImp
     Public Function RevisaBdRfcAnaImp(Optional ByVal bypass As Boolean = False) As Boolean
         If bypass Then Return True
         Dim tabla As Boolean = False
+        Dim dConn As SqlConnection = Nothing
         Try
             Dim qry As String
-            Dim dConn As New SqlConnection
+            dConn = New SqlConnection
             Dim dCmd As New SqlCommand
             dConn = New SqlConnection With {.ConnectionString = mStrBDRfcConn}
             dConn.Open()
@@ -427,6 +434,8 @@ Module ModuleAnalisisImp
 
         Catch ex As Exception
             WriteErrorLog("SessionID: " & mStrGUID & " -- " & mIp & " -- Error al crear tabla RfcAnaImp - " & ex.Message, False, ex)
+        Finally
+            If dConn IsNot Nothing Then dConn.Dispose()
         End Try
         Return tabla
     End Function
