@@ -119,6 +119,7 @@ Public Class Pdv_Api
             Return New Pdv_Ordenar().PostOrder(strJSON, stGUID, stip, uri, userid, username, method, True).Result
 
         Catch ex As Exception
+            SubsFunc_Generic.WriteErrorLog("PostOrderV2 //>> " & ex.Message, False, ex)
         End Try
 
 
