@@ -32,7 +32,7 @@ Partial Public Class Pdv_CertRec
         Dim mPtrFolCmd As Integer
         Dim mStaTS As Boolean = False
 
-        ' This outer Catch swallows any exception not handled by an inner block. The caller then
+        ' This outer Catch logs any exception not handled by an inner block. The caller then
         ' gets mInfo with status False and no error code set here.
         Try
             mInfo.status = False
@@ -50,7 +50,7 @@ Partial Public Class Pdv_CertRec
                         With mCmd
                             .Connection = mCon
                             .CommandType = CommandType.Text
-                            .CommandText = "SELECT TOP 1 PdvCta_Cta FROM PdvCta WHERE PdvCta_Cta >= '" & lngFolio.ToString() & "' ORDER BY PdvCta_Cta DESC"
+                            .CommandText = "SELECT TOP 1 PdvCta_Cta FROM PdvCta WHERE PdvCta_Cta >= '" & lngFolio.ToString().PadLeft(6, "0"c) & "' ORDER BY PdvCta_Cta DESC"
                             Await mCon.OpenAsync()
                             ' When no account is found, ExecuteScalarAsync returns Nothing, which
                             ' becomes 0 in the Integer. The check below then starts numbering from
@@ -732,7 +732,8 @@ Partial Public Class Pdv_CertRec
             mInfo.caj = strOrden
 
         Catch ex As Exception
-
+            mDllMsg = "Error //> " & ex.ToString
+            WriteErrorLog(mDllMsg, False, Nothing)
         End Try
 
         Return mInfo

@@ -87,6 +87,18 @@ Public Class GiftCardsTests
         End Try
     End Sub
 
+    ' A prefix shorter than an account number still gives each posted load its own account.
+    <Fact>
+    Public Sub GiftCard_ShortPrefix_EachLoadItsOwnAccount()
+        SetGiftCardSettings("GiftCardPOST = 1, GiftCardCashier = '71', GiftCardPayPlu = '91001', GiftCardPos = '71', GiftCardPrefix = '98000', GiftCardCertPlu = '71001'")
+        Try
+            Dim ctas = {"710021", "710022"}.Select(Function(c) Call_(HttpMethod.Post, "giftcards", HttpStatusCode.Created, "{""cardNumber"":""" & c & """,""amount"":10}")("giftcards")(0)("history")(0)("Cta").ToString()).ToArray()
+            Assert.NotEqual(ctas(0), ctas(1))
+        Finally
+            SetGiftCardSettings("GiftCardPOST = 0")
+        End Try
+    End Sub
+
     Private Sub SetGiftCardSettings(assignments As String)
         Using conn As New System.Data.SQLite.SQLiteConnection(CalraRen.Vars.mStrSQLiteDataDBConnString)
             Using cmd As New System.Data.SQLite.SQLiteCommand("UPDATE WebAPI_Pdv_Prm SET " & assignments & " WHERE suc = 0", conn)
