@@ -47,9 +47,9 @@ Partial Public Class Pdv_CertRec
 
         If Await GetPdvSqlServerDataAsync() Then
             dtVipCli = New DataTable
-            ' The list is cleared so that cards from an earlier call are not returned with this
+            ' A new list is used so that cards from an earlier call are not returned with this
             ' one.
-            lstRewardsCards.Clear()
+            Dim lstCards As New List(Of RewardCard)
             Using scnVipFunc As New SqlClient.SqlConnection(
                 "Server=" + mStrVipSvrSQL +
                 ";uid=" + uid + ";pwd=" + pwd +
@@ -69,10 +69,10 @@ Partial Public Class Pdv_CertRec
             Dim n As Integer = 1
             For Each drVip As DataRow In dtRewardsCli.Rows
                 Dim value As String = drVip.Item("Cve")
-                lstRewardsCards.Add(Await GetRewardCardData(value, n))
+                lstCards.Add(Await GetRewardCardData(value, n))
                 n += 1
             Next
-            objRewardsResp.rewards = lstRewardsCards
+            objRewardsResp.rewards = lstCards
             objRewardsResp.status = True
             objRewardsResp.count = dtRewardsCli.Rows.Count
             mDllMsg = "Ok. N:" + objRewardsResp.number
@@ -94,7 +94,7 @@ Partial Public Class Pdv_CertRec
         Try
             objRewardCard.id = intI
             objRewardCard.number = strID.Trim()
-            dtVipCli = New DataTable
+            Dim dtCli As New DataTable
             Using scnVip As New SqlClient.SqlConnection(
                "Server=" + mStrVipSvrSQL +
                ";uid=" + uid + ";pwd=" + pwd +
@@ -103,14 +103,14 @@ Partial Public Class Pdv_CertRec
                     cmdVip.CommandType = CommandType.Text
                     cmdVip.Parameters.AddWithValue("@cve", strID.Trim)
                     Using adpVip As New SqlClient.SqlDataAdapter(cmdVip)
-                        Await Task.Run(Function() adpVip.Fill(dtVipCli))
+                        Await Task.Run(Function() adpVip.Fill(dtCli))
                     End Using
                 End Using
             End Using
-            dtVipCli = Trim_Datatable(dtVipCli)
+            dtCli = Trim_Datatable(dtCli)
             ' If several rows match, the last row's values win. If none match, the client fields
             ' keep their defaults.
-            For Each drVip As DataRow In dtVipCli.Rows
+            For Each drVip As DataRow In dtCli.Rows
                 clientHistory.categoria = drVip.Field(Of String)("VipCli_Cat")
                 clientHistory.celular = drVip.Field(Of String)("VipCli_Cel")
                 clientHistory.ciudad = drVip.Field(Of String)("VipCli_Ciu")
@@ -130,7 +130,7 @@ Partial Public Class Pdv_CertRec
                 clientHistory.telefono = drVip.Field(Of String)("VipCli_Tel")
             Next
             objRewardCard.client = clientHistory
-            dtVipCdx = New DataTable
+            Dim dtVipCdx As New DataTable
             Using scnVipCdx As New SqlClient.SqlConnection(
                    "Server=" + mStrVipSvrSQL +
                    ";uid=" + uid + ";pwd=" + pwd +

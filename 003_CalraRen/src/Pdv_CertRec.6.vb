@@ -64,8 +64,8 @@ Partial Public Class Pdv_CertRec
             End If
 
             Try
-                ' Reset so that rows left over from an earlier call cannot count as a match.
-                Vars.dtVipCli = New DataTable
+                ' A table of this call's own, so that rows from another call cannot count as a match.
+                Dim dtVipCli As New DataTable
                 ' A folio of 0 skips the duplicate check. The comparison converts the text to a
                 ' number.
                 If strFolio <> 0 Then
@@ -75,7 +75,7 @@ Partial Public Class Pdv_CertRec
                             sqlCmdFolio.CommandType = Data.CommandType.Text
                             sqlCmdFolio.Parameters.AddWithValue("@VipCdx_Fol", EscapeLikeValue(strFolio))
                             Using sqlDaFolio As New SqlDataAdapter(sqlCmdFolio)
-                                Await Task.Run(Function() sqlDaFolio.Fill(Vars.dtVipCli))
+                                Await Task.Run(Function() sqlDaFolio.Fill(dtVipCli))
 
                             End Using
                         End Using
@@ -84,8 +84,8 @@ Partial Public Class Pdv_CertRec
                 End If
                 ' Rows found here mean this folio was already recorded, so nothing is inserted and
                 ' the account is not read.
-                If Vars.dtVipCli.Rows.Count <= 0 Then
-                    Vars.dtVipCli = New DataTable
+                If dtVipCli.Rows.Count <= 0 Then
+                    dtVipCli = New DataTable
                     Using ssConVipCli As New SqlConnection("Server=" & Vars.mStrVipSvrSQL & ";uid=" & Vars.uid & ";pwd=" & Vars.pwd & ";" +
                                                     "database=BDVip;Connection Timeout=" & Vars.mIntSQLTimeOut)
 
@@ -94,16 +94,16 @@ Partial Public Class Pdv_CertRec
                             sqlCmdVipCli.Parameters.AddWithValue("@VipCli_Cve", EscapeLikeValue(strid))
 
                             Using sqlDa As New SqlDataAdapter(sqlCmdVipCli)
-                                Await Task.Run(Function() sqlDa.Fill(Vars.dtVipCli))
+                                Await Task.Run(Function() sqlDa.Fill(dtVipCli))
 
                             End Using
                         End Using
                     End Using
 
-                    Vars.dtVipCli = SubsFunc_Generic.Trim_Datatable(Vars.dtVipCli)
+                    dtVipCli = SubsFunc_Generic.Trim_Datatable(dtVipCli)
 
                     ' An unknown account key leaves the message and status code untouched.
-                    If Vars.dtVipCli.Rows.Count > 0 Then
+                    If dtVipCli.Rows.Count > 0 Then
                         Try
                             Vars.strSQLQuery =
                                 "INSERT INTO VipCdx (VipCdx_Cve, VipCdx_Fec, VipCdx_Suc, VipCdx_Cta, VipCdx_Caj, VipCdx_Fol, VipCdx_Car, VipCdx_Abo, VipCdx_StaMan)
