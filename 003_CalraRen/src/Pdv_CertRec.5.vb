@@ -185,15 +185,25 @@ SELECT CAST(PdvPunPor_Cve AS varchar) AS Cve, PdvPunPor_Pun AS Pun, PdvPunPor_Po
 
         If Await SubsFunc.GetPdvSqlServerDataAsync() Then
 
-            ' This parse runs outside any Try, so malformed JSON raises an exception to the caller
-            ' instead of a response.
-            objReward = JsonConvert.DeserializeObject(Of Reward_Post)(strJSON, Vars.JSONDecimalSettings)
-            strCardNumber2 = objReward.cardNumber
+            ' Malformed JSON or a missing client object returns status 400 as a response.
+            Try
+                objReward = JsonConvert.DeserializeObject(Of Reward_Post)(strJSON, Vars.JSONDecimalSettings)
+                strCardNumber2 = objReward.cardNumber
 
-            objClient = objReward.client
+                objClient = objReward.client
+                If objClient Is Nothing Then Throw New ArgumentNullException("client")
+            Catch ex As Exception
+                Vars.mDllMsg = "Error al capturar reward //> " & ex.Message
+                Vars.mDllStatus = "400"
+                SubsFunc_Generic.WriteErrorLog(Vars.mDllStatus & " - " & Vars.mDllMsg, False, Nothing)
+                mRewardsResponse.status = False
+                mRewardsResponse.msg = Vars.mDllMsg
 
-            If Not IsNumeric(objClient.sexo) AndAlso
-                    Not IsNumeric(objClient.estadoCivil) AndAlso
+                Return mRewardsResponse
+            End Try
+
+            If Not IsNumeric(objClient.sexo) OrElse
+                    Not IsNumeric(objClient.estadoCivil) OrElse
                     Not IsNumeric(objClient.categoria) Then
 
                 Vars.mDllMsg = "Error al capturar reward //> sexo, dato incorrecto."
@@ -315,6 +325,8 @@ SELECT 0"
                     mRewardsResponse.status = False
 
                 End If
+
+                mRewardsResponse.msg = Vars.mDllMsg
 
             Catch ex As Exception
 
