@@ -17,7 +17,7 @@ Partial Public Class Pdv_CertRec
         If blnLocal Then
             Try
                 Using cn As New SqlConnection(mStrBDCerConn)
-                    Using cmd As New SqlCommand("DELETE FROM CerCer WHERE CerCer_Cve LIKE @CerCer_Cve", cn)
+                    Using cmd As New SqlCommand("DELETE FROM CerCer WHERE CerCer_Cve = @CerCer_Cve", cn)
                         cmd.Parameters.AddWithValue("@CerCer_Cve", strid)
                         cmd.CommandType = CommandType.Text
                         Await cn.OpenAsync()
