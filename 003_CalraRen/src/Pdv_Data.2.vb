@@ -92,6 +92,13 @@ Partial Public Class Pdv_Data
                     End If
 
                     If bArchZipExist = False Then
+                        SubsFunc.SQLCmdDrop(DescDBSuc)
+                        Try
+                            If IO.Directory.Exists(mPathDocsPdv & tmpPath) Then
+                                IO.Directory.Delete(mPathDocsPdv & tmpPath, True)
+                            End If
+                        Catch ex2 As Exception
+                        End Try
                         Return False
                     End If
                 Else
@@ -101,6 +108,15 @@ Partial Public Class Pdv_Data
             End If
 
             If argus <> True AndAlso Not SubsFunc_Generic.CheckDatabaseExists(mStrPdvSvrSQL, DescDBSuc) Then
+                If DescDBSuc.ToLower <> "bdpdv" Then
+                    SubsFunc.SQLCmdDrop(DescDBSuc)
+                End If
+                Try
+                    If IO.Directory.Exists(mPathDocsPdv & tmpPath) Then
+                        IO.Directory.Delete(mPathDocsPdv & tmpPath, True)
+                    End If
+                Catch ex2 As Exception
+                End Try
                 Return False
             End If
 
@@ -2007,12 +2023,12 @@ ORDER BY
 
                 If stats Then
                     Dim foundPdvRows() As DataRow = dtPdvPlu.Select("PdvPlu_Cve = '91102'")
-                    Dim foundPrmRows() As DataRow = dtPdvPrm.Select("PdvPrm_Cve = '0001'")
+                    Dim foundPrmRows() As DataRow = If(dtPdvPrm.Columns.Contains("PdvPrm_Cve"), dtPdvPrm.Select("PdvPrm_Cve = '0001'"), New DataRow() {})
                     Dim nRow As DataRow = dtPluMonExt.NewRow()
                     nRow("plu") = "91102"
                     If foundPdvRows.Count > 0 Then
                         nRow("Nombre") = foundPdvRows(0).Item(1)
-                        nRow("TipoCambio") = foundPrmRows(0).Item(1)
+                        If foundPrmRows.Count > 0 Then nRow("TipoCambio") = foundPrmRows(0).Item(1)
                         nRow("Maximo") = foundPdvRows(0).Item(6)
                     End If
                     dtPluMonExt.Rows.InsertAt(nRow, 0)
