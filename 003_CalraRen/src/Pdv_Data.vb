@@ -150,6 +150,7 @@ Partial Public Class Pdv_Data
             dsPdvDta.Tables.Add(dtPdvPos)
             dsPdvDta.Tables.Add(dtPdvEmp)
             dsPdvDta.Tables.Add(dtPdvSuc)
+            If dtPdvPrm.DataSet IsNot Nothing Then dtPdvPrm.DataSet.Tables.Remove(dtPdvPrm)
             dsPdvDta.Tables.Add(dtPdvPrm)
             dsPdvDta.Tables.Add(dtPdvMca)
             dsPdvDta.Tables.Add(dtRep026)
