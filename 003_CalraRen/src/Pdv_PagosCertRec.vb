@@ -106,7 +106,7 @@ Public Class Pdv_PagosCertRec
         Vars.mStrUserid = userid
         Vars.mStrUsername = username
 
-        Dim _itemId As Integer = _note
+        Dim _itemId As Integer
         Dim listCuenta As List(Of cuentaPos) = New List(Of cuentaPos)
         Dim tempCuentaPos As cuentaPos = New cuentaPos
 
@@ -132,6 +132,7 @@ Public Class Pdv_PagosCertRec
         pagoCRResponse.status = "400"
 
         Try
+            _itemId = _note
             Dim saldo As Decimal
             Dim tempPtr As String = qrdata.Substring(0, 6)
 
@@ -245,16 +246,19 @@ Public Class Pdv_PagosCertRec
             pagoCRResponse.msg = "Autorizado."
             pagoCRResponse.account = tempCuentaPos.cuenta
             pagoCRResponse.charge = tempCuentaPos.subTotal + tempCuentaPos.iva
+            Vars.mDllStatus = pagoCRResponse.status
+            Vars.mDllMsg = pagoCRResponse.msg
 
         Catch ex As Exception
             ' After an exception the response keeps status "400" and any message set so far. A
             ' qrdata shorter than 14 characters or with an invalid date ends here.
             SubsFunc_Generic.WriteErrorLog("PostPagoCard - ", False, ex)
+            Vars.mDllStatus = pagoCRResponse.status
+            Vars.mDllMsg = ex.Message
         End Try
 
         ' Every earlier Return skips this, so only the authorised and exception paths reach the
-        ' cardex. This method never sets Vars.mDllStatus or Vars.mDllMsg, so the entry carries
-        ' whatever those held before.
+        ' cardex. Both paths set Vars.mDllStatus and Vars.mDllMsg to this payment's outcome.
         SubsFunc.AddToCardex(uri, method, Vars.mDllStatus, Vars.mDllMsg, userid, username, JsonConvert.SerializeObject(pagoCRResponse, Formatting.Indented).ToString())
         Return JsonConvert.SerializeObject(pagoCRResponse, Formatting.Indented).ToString()
 
@@ -1080,8 +1084,8 @@ WHERE
 
         Catch ex As Exception
             SubsFunc_Generic.WriteErrorLog("CheckCardUse - " & ex.Message, False, ex)
-            ' A failed lookup reports the card as not in use, so PostPagoCard continues.
-            isClose = False
+            ' A failed lookup reports the card as in use, so PostPagoCard refuses the payment.
+            isClose = True
         End Try
 
         Return isClose
