@@ -267,10 +267,13 @@ Partial Public Class Pdv_Reports
                     i = 1119
                     SubsFunc_Generic.WriteErrorLog("no report data -- flg:" & i.ToString & " rpt: " & rpt & " G: " & guidRep & " F:" & rptFile, False, Nothing)
                     SubsFunc_Generic.WriteErrorDataFile(mPathDocsPdv & "Logs\CreatePdf_Error\" & guidRep & ".json", "No report data, strData: " & strData)
+                    crReportDoc.Dispose()
+                    strSucNumber = OldSucNumber
                     Return String.Empty
                 End If
                 i = 1121
                 i = 11214
+                crReportDoc.Dispose()
                 crReportDoc = New ReportDocument
                 Try
                     ' A load failure is logged with the file path and is not rethrown here.
@@ -457,7 +460,7 @@ Partial Public Class Pdv_Reports
                 Else
                     ' Cloud requests skip the disk entirely and encode the exported stream.
                     Using stream = crReportDoc.ExportToStream(ExportFormatType.PortableDocFormat)
-                        Dim byteInfoP As Byte() = New Byte(CInt(stream.Length)) {}
+                        Dim byteInfoP As Byte() = New Byte(CInt(stream.Length) - 1) {}
                         stream.Read(byteInfoP, 0, CInt(stream.Length))
                         b64 = Convert.ToBase64String(byteInfoP)
                     End Using
@@ -470,6 +473,11 @@ Partial Public Class Pdv_Reports
             SubsFunc_Generic.WriteErrorLog("report export -- flg:" & i.ToString & " rpt: " & rpt & " G: " & guidRep & " -- " & ex.Message, False, Nothing)
             SubsFunc_Generic.WriteErrorDataFile(mPathDocsPdv & "Logs\CreatePdf_Error\" & guidRep & ".json", strData)
             b64 = String.Empty
+            Try
+                crReportDoc.Close()
+                crReportDoc.Dispose()
+            Catch
+            End Try
         End Try
         strSucNumber = OldSucNumber
         swTime.Stop()
@@ -485,11 +493,14 @@ Partial Public Class Pdv_Reports
         Dim crReportDoc As New ReportDocument
 
         Try
+            crReportDoc.Dispose()
             crReportDoc = New ReportDocument
             crReportDoc.Load(mPathDocsPdv & "Reps\Rpt\01.rpt", CrystalDecisions.Shared.OpenReportMethod.OpenReportByTempCopy)
+            crReportDoc.Close()
         Catch ex As Exception
             SubsFunc_Generic.WriteErrorLog("LoadCrystal Error: " & ex.Message, False, Nothing)
         End Try
+        crReportDoc.Dispose()
     End Sub
     ''' <summary>
     ''' When mIntReportsSucBdPdv is "0", the branch number comes from column 34 of parameter row
