@@ -263,8 +263,8 @@ Partial Public Class Pdv_Reports
                     sucCount = 0
                     For Each rw In dtResp.Rows
 
-                        ' Any conversion or parse failure inside this Try drops the row without
-                        ' logging it.
+                        ' Any conversion or parse failure inside this Try drops the row and
+                        ' logs it.
                         Try
                             Dim rowGrupoId As Integer = CInt(rw("grupo"))
                             Dim rowSucursalId = CInt(rw("sucursal"))
@@ -322,6 +322,7 @@ Partial Public Class Pdv_Reports
 
                             End If
                         Catch ex As Exception
+                            WriteErrorLog("Error dtResp.Rows - " & ex.Message, False, Nothing)
                         End Try
 
                         oldGrupoId = CInt(rw("grupo"))
