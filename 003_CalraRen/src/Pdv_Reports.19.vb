@@ -28,19 +28,21 @@ Partial Public Class Pdv_Reports
         Dim dataOK As Boolean = False
         Dim ReportsResponse As New ReportsResponse
 
-        ' Vars.mDllMsg is shared state, and the "5000" and "5010" responses send whatever it holds
-        ' at that moment. When nothing later changes it, that is this "Obteniendo Reporte" text.
-        Vars.mDllMsg = "Obteniendo Reporte " & rpt
+        ' The "5010" response sends the message last set by this call: this "Obteniendo Reporte"
+        ' text unless the 98 path changes it. "5000" sends the config reader's message.
+        Dim sDllMsg As String = "Obteniendo Reporte " & rpt
+        Vars.mDllMsg = sDllMsg
 
         ' The config has to load before the connection strings in Vars are used, so a failure
         ' returns "5000" without touching the database.
         Dim StrConfigFile As Boolean = Await SubsFunc_Generic.ReadCFGJSONFile(True, "", False)
 
         If Not StrConfigFile Then
+            sDllMsg = Vars.mDllMsg
             Vars.mDllStatus = "5000"
-            SubsFunc_Generic.WriteErrorLog(Vars.mDllStatus & " - " & Vars.mDllMsg, False, Nothing)
-            ReportsResponse.status = Vars.mDllStatus
-            ReportsResponse.msg = Vars.mDllMsg
+            SubsFunc_Generic.WriteErrorLog("5000" & " - " & sDllMsg, False, Nothing)
+            ReportsResponse.status = "5000"
+            ReportsResponse.msg = sDllMsg
             ReportsResponse.sucess = False
             Return ReportsResponse
         End If
@@ -202,7 +204,7 @@ Partial Public Class Pdv_Reports
                         dtVars.Columns.Add("Titulo", GetType(System.String))
                         dtVars.Columns.Add("Reporte", GetType(System.String))
                         dtVars.Columns.Add("NumeroSucursales", GetType(System.Int32))
-                        dtVars.Columns.Add("VentaTotal", GetType(System.Int32))
+                        dtVars.Columns.Add("VentaTotal", GetType(System.Decimal))
                         dtVars.Columns.Add("NumeroDePlus", GetType(System.Int32))
                         dtVars.Columns.Add("Generado", GetType(System.DateTime))
 
@@ -351,6 +353,8 @@ Partial Public Class Pdv_Reports
                         If dtSucs.Rows.Count > 0 Then
 
                             For Each sdat In dtSucs.Rows
+
+                                If IsDBNull(sdat("grupo")) Then Continue For
 
                                 Dim strGroup As String = CStr(sdat("grupo"))
                                 Dim dtyDt As New DataTable
@@ -622,9 +626,9 @@ Partial Public Class Pdv_Reports
                                 dtReps98.Columns.Remove("grupo")
                             End If
 
-                            ' Sucursal is padded to three digits, so "7" becomes "007". VentaTotal
-                            ' and NumeroDePlus are Int32 columns, so the decimal totals are
-                            ' rounded when stored: 1234.56 becomes 1235.
+                            ' Sucursal is padded to three digits, so "7" becomes "007". NumeroDePlus
+                            ' is an Int32 column, so the decimal plus total is rounded when stored:
+                            ' 1234.56 becomes 1235.
                             dtVars.Rows.Add(suc.ToString.PadLeft(3, CType("0", Char)), StrTitRep, "VENTAS POR SUCURSAL", "98", NumeroDeReportes98, SubTVenta, SubTPlus, genDateMaxHora)
 
                             Dim ds As New DataSet()
@@ -635,9 +639,10 @@ Partial Public Class Pdv_Reports
                             ds.Tables.Add(dtReps98)
 
                             Vars.mDllStatus = "200"
-                            Vars.mDllMsg = "Reporte 98 Generado."
-                            ReportsResponse.status = Vars.mDllStatus
-                            ReportsResponse.msg = Vars.mDllMsg
+                            sDllMsg = "Reporte 98 Generado."
+                            Vars.mDllMsg = sDllMsg
+                            ReportsResponse.status = "200"
+                            ReportsResponse.msg = sDllMsg
                             ReportsResponse.sucess = True
                             ReportsResponse.data = ds
                             ReportsResponse.fileName = Nothing
@@ -792,9 +797,10 @@ Partial Public Class Pdv_Reports
             ' "400" and an empty DataSet.
             If dataOK = False Then
                 Vars.mDllStatus = "400"
-                Vars.mDllMsg = "Reporte no disponible."
-                ReportsResponse.status = Vars.mDllStatus
-                ReportsResponse.msg = Vars.mDllMsg
+                sDllMsg = "Reporte no disponible."
+                Vars.mDllMsg = sDllMsg
+                ReportsResponse.status = "400"
+                ReportsResponse.msg = sDllMsg
                 ReportsResponse.sucess = False
                 ReportsResponse.data = New DataSet
             End If
@@ -803,9 +809,9 @@ Partial Public Class Pdv_Reports
             ' The response data is left as it was. Callers should rely on sucess and status, not
             ' on data.
             Vars.mDllStatus = "5010"
-            SubsFunc_Generic.WriteErrorLog(Vars.mDllStatus & " - " & Vars.mDllMsg & " - " & exSel.Message, False, Nothing)
-            ReportsResponse.status = Vars.mDllStatus
-            ReportsResponse.msg = Vars.mDllMsg
+            SubsFunc_Generic.WriteErrorLog("5010" & " - " & sDllMsg & " - " & exSel.Message, False, Nothing)
+            ReportsResponse.status = "5010"
+            ReportsResponse.msg = sDllMsg
             ReportsResponse.sucess = False
             Return ReportsResponse
         End Try
