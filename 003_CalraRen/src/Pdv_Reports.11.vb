@@ -519,7 +519,7 @@ nextCat:
             dtSucursal.Columns.Add("Reporte", GetType(String))
 
             dtSucursal.Columns.Add("NumeroSucursales", GetType(Integer))
-            dtSucursal.Columns.Add("VentaTotal", GetType(Integer))
+            dtSucursal.Columns.Add("VentaTotal", GetType(Decimal))
             dtSucursal.Columns.Add("NumeroDePlus", GetType(Integer))
             dtSucursal.Columns.Add("Generado", GetType(Date))
 
@@ -549,8 +549,8 @@ nextCat:
             ' There is only one branch, so its share is fixed at 100.
             DtRep98.Rows.Add(0, strSucNumber, strSucName, decTotalCantidad, decTotalImporte, 100)
 
-            ' VentaTotal and NumeroDePlus are Integer columns, so the decimal totals are stored
-            ' there as whole numbers. DtRep98 keeps them as Decimal. The Generado time is in UTC.
+            ' NumeroDePlus is an Integer column, so the decimal quantity is stored there as a whole
+            ' number. DtRep98 keeps it as Decimal. The Generado time is in UTC.
             dtSucursal.Rows.Add(strSucNumber, strSucName, "VENTAS POR SUCURSAL", "98", intNumeroDePlus, decTotalImporte, decTotalCantidad, Date.UtcNow)
 
 

@@ -51,7 +51,7 @@ Partial Public Class Pdv_Reports
             sdata98.Columns.Add("Titulo", GetType(String))
             sdata98.Columns.Add("Reporte", GetType(String))
             sdata98.Columns.Add("NumeroSucursales", GetType(Integer))
-            sdata98.Columns.Add("VentaTotal", GetType(Integer))
+            sdata98.Columns.Add("VentaTotal", GetType(Decimal))
             sdata98.Columns.Add("NumeroDePlus", GetType(Integer))
             sdata98.Columns.Add("Generado", GetType(DateTime))
 
