@@ -42,7 +42,7 @@ Partial Public Class Pdv_Reports
                 End If
                 Dim qw = dtPtr.Rows.Count - 1
                 For i = 0 To qw
-                    PdvCdx_Ptr = dtPtr(i)("PdvCta_Con").ToString
+                    PdvCdx_Ptr = dtPtr.Rows(i)("PdvCta_Con").ToString
                     'get Cdx row
                     VarNeg = dtPdvCdx.Compute("Sum(PdvCdx_Can)", "(PdvCdx_Vod LIKE '.' AND PdvCdx_Fwd = '0' AND PdvCdx_Ptr = '" & PdvCdx_Ptr & "' And PdvCdx_Plu NOT LIKE '88%' )")
                     If IsDBNull(VarNeg) Then
