@@ -456,7 +456,7 @@ Partial Public Class Pdv_Reports
             varTableRetVar.Columns.Add("Titulo", GetType(System.String))
             varTableRetVar.Columns.Add("Reporte", GetType(System.String))
             varTableRetVar.Columns.Add("NumeroSucursales", GetType(System.Int32))
-            varTableRetVar.Columns.Add("VentaTotal", GetType(System.Int32))
+            varTableRetVar.Columns.Add("VentaTotal", GetType(System.Decimal))
             varTableRetVar.Columns.Add("NumeroDePlus", GetType(System.Int32))
             varTableRetVar.Columns.Add("Generado", GetType(System.DateTime))
 
