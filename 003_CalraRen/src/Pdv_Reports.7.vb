@@ -824,8 +824,9 @@ Partial Public Class Pdv_Reports
                 End If
 
                 ' The array is reset to 24 entries because the earlier ReDim Preserve shrank it.
-                ' The hour walk below reuses hre_ini and hre_fin from the line-level range; the
-                ' desde and hacia values just set do not change it.
+                ' The hour walk below runs over the hour range of the audited orders.
+                hre_ini = desde.ToString("HH")
+                hre_fin = hacia.ToString("HH")
                 ReDim pcnt_vta(23)
                 hra_ini = hre_ini - 1
                 k = 0
