@@ -357,6 +357,9 @@ Partial Public Class Pdv_Reports
                     nvafila("MotivoCancelacion") = opcs("TypeVoid")
                     nvafila("Cuenta") = opcs("Order")
                     dtData_.Rows.Add(nvafila)
+                    NumeroCancelacion += 1
+                    CantidadPlusCancelados += nvafila("Cantidad")
+                    TotalCancelacion += nvafila("Venta")
                 Catch ex As Exception
                     WriteErrorLog("Error in Rep17 Argus  rows - " & ex.Message, False, Nothing)
                 End Try
