@@ -21,9 +21,9 @@ Public Class Pdv_Iva
         Vars.mStrNomC = nomC 'mStroEmpNom (2)
         Vars.mStrTerminal = terminal
 
-        Vars.dtPdvIva = New DataTable
+        Dim dtPdvIva As New DataTable
         Dim objIva As New List(Of Iva)
-        Dim objIvaRes As New TablaIvaResponse With {.count = Vars.dtPdvIva.Rows.Count, .msg = " found", .status = "200", .iva = objIva}
+        Dim objIvaRes As New TablaIvaResponse With {.count = dtPdvIva.Rows.Count, .msg = " found", .status = "200", .iva = objIva}
 
         Try
             Dim mCon As String
@@ -43,7 +43,7 @@ Public Class Pdv_Iva
                     With sqlCom
                         .CommandType = CommandType.Text
                         Using sqlDa As New SqlDataAdapter( sqlCom )
-                            Await Task.Run( Function() sqlDa.Fill( Vars.dtPdvIva ) )
+                            Await Task.Run( Function() sqlDa.Fill( dtPdvIva ) )
                         End Using
                     End With
                 End Using
@@ -51,7 +51,7 @@ Public Class Pdv_Iva
 
             'Quitar el prefijo de la tabla en el nombre de las columnas para serializacion
             Try
-                For Each col As DataColumn In Vars.dtPdvIva.Columns
+                For Each col As DataColumn In dtPdvIva.Columns
                     ' Strips the table prefix so that, for example, PdvIva_Cve becomes Cve, the
                     ' name the row reads below expect. A failed rename is ignored here and
                     ' surfaces as a missing-column error there.
@@ -61,7 +61,7 @@ Public Class Pdv_Iva
 
             End Try
 
-            For Each row As DataRow In Vars.dtPdvIva.Rows
+            For Each row As DataRow In dtPdvIva.Rows
                 ' Field(Of Decimal) throws on a null Porc, which turns the whole reply into a 404
                 ' error.
                 Dim newIva As New Iva With {
@@ -71,7 +71,7 @@ Public Class Pdv_Iva
                 objIva.Add(newIva)
             Next
             objIvaRes.status = "200"
-            objIvaRes.msg = (Vars.dtPdvIva.Rows.Count) & " found"
+            objIvaRes.msg = (dtPdvIva.Rows.Count) & " found"
 
         Catch ex As Exception
             SubsFunc_Generic.WriteErrorLog( "GetTpoVta //>> " & ex.Message, False, Nothing )
@@ -79,12 +79,11 @@ Public Class Pdv_Iva
             objIvaRes.msg = ex.Message
         End Try
 
-        ' Sits outside the Try, so a userid that is not an integer throws to the caller instead of
-        ' returning JSON.
-        SubsFunc.AddToCardex(Vars.mStrUri, method, objIvaRes.status, objIvaRes.msg, CInt(Vars.mStrUserid), Vars.mStrUsername, "")
+        ' Sits outside the Try; a userid that is not an integer is audited as 0.
+        SubsFunc.AddToCardex(uri, method, objIvaRes.status, objIvaRes.msg, CInt(Val(userid)), username, "")
         ' Still 0 when the query failed, because the table is replaced with an empty one on every
         ' call.
-        objIvaRes.count = Vars.dtPdvIva.Rows.Count
+        objIvaRes.count = dtPdvIva.Rows.Count
         objIvaRes.iva = objIva
         Return Newtonsoft.Json.JsonConvert.SerializeObject(objIvaRes, Formatting.Indented).ToString
 

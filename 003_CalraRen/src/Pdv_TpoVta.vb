@@ -22,10 +22,10 @@ Public Class Pdv_TpoVta
         Vars.mStrTerminal = terminal
 
         ' A fresh table on each call keeps rows from a previous call out of this response.
-        Vars.dtPdvTpo = New DataTable
+        Dim dtPdvTpo As New DataTable
 
         Dim objSalidaData As New List(Of TiposDeVenta)
-        Dim objSalida As New TiposVentaResponse With {.count = Vars.dtPdvTpo.Rows.Count, _
+        Dim objSalida As New TiposVentaResponse With {.count = dtPdvTpo.Rows.Count, _
                                                        .msg = "plus found", .status = "200", _
                                                        .tiposVenta = objSalidaData
         }
@@ -49,7 +49,7 @@ Public Class Pdv_TpoVta
                     mCmd.CommandType = CommandType.Text
 
                     Using mDa As New SqlDataAdapter(mCmd)
-                        Await Task.Run(Function() mDa.Fill(Vars.dtPdvTpo))
+                        Await Task.Run(Function() mDa.Fill(dtPdvTpo))
                     End Using
 
                 End Using
@@ -59,17 +59,17 @@ Public Class Pdv_TpoVta
             Try
                 ' Removing the prefix gives the column names Cve, Des and Tab that the row loop
                 ' reads.
-                For Each dcRow As DataColumn In Vars.dtPdvTpo.Columns
+                For Each dcRow As DataColumn In dtPdvTpo.Columns
                     dcRow.ColumnName = dcRow.ColumnName.Replace("PdvTpo_", "")
                 Next
             Catch ex As Exception
 
             End Try
 
-            Vars.dtPdvTpo = SubsFunc_Generic.Trim_Datatable(Vars.dtPdvTpo)
+            dtPdvTpo = SubsFunc_Generic.Trim_Datatable(dtPdvTpo)
 
             'do your stuff for each row
-            For Each row As DataRow In Vars.dtPdvTpo.Rows
+            For Each row As DataRow In dtPdvTpo.Rows
 
                 Dim objSalidaRowData As New TiposDeVenta With {
                     .Cve = row.Field(Of Integer)("Cve"),
@@ -81,7 +81,7 @@ Public Class Pdv_TpoVta
             Next
 
             objSalida.status = "200"
-            objSalida.msg = Vars.dtPdvTpo.Rows.Count & " types found"
+            objSalida.msg = dtPdvTpo.Rows.Count & " types found"
 
         Catch ex As Exception
             SubsFunc_Generic.WriteErrorLog("GetTpoVta //>> " & ex.Message)
@@ -91,13 +91,14 @@ Public Class Pdv_TpoVta
             objSalida.msg = ex.Message
         End Try
 
-        objSalida.count = Vars.dtPdvTpo.Rows.Count
+        objSalida.count = dtPdvTpo.Rows.Count
         objSalida.tiposVenta = objSalidaData
 
-        ' This sits outside the Try, so a non-numeric user id makes CInt throw to the caller and
-        ' no JSON is returned.
-        Call SubsFunc.AddToCardex(Vars.mStrUri, method, objSalida.status, _
-                                   objSalida.msg, CInt(Vars.mStrUserid), Vars.mStrUsername)
+        ' This sits outside the Try; a non-numeric user id is audited as 0.
+        Dim intUserId As Integer = 0
+        Integer.TryParse(userid, intUserId)
+        Call SubsFunc.AddToCardex(uri, method, objSalida.status, _
+                                   objSalida.msg, intUserId, username)
         Return JsonConvert.SerializeObject(objSalida, Formatting.Indented).ToString
     End Function
 
