@@ -291,7 +291,19 @@ Public Class RfcClients
         _RFCResponse.query = stRfc
         _RFCResponse.status = False
 
-        Dim robj As RfcNewClientData = Newtonsoft.Json.JsonConvert.DeserializeObject(Of RfcNewClientData)(stRFCdata)
+        Dim robj As RfcNewClientData = Nothing
+        Try
+            robj = Newtonsoft.Json.JsonConvert.DeserializeObject(Of RfcNewClientData)(stRFCdata)
+        Catch exc As Exception
+            WriteErrorLog("RFCPut //>> " & exc.Message)
+        End Try
+
+        If robj Is Nothing OrElse robj.rfc Is Nothing Then
+            mDllMsg = "4404 - Error, RFC no valido."
+            WriteErrorLog(mDllMsg)
+            _RFCResponse.msg = mDllMsg
+            Return _RFCResponse
+        End If
 
         If Not Await ReadCFGJSONFile() Then
             WriteErrorLog(mDllMsg)
@@ -313,6 +325,12 @@ Public Class RfcClients
         End If
 
         numCliRfc = GetRFCClientes_Cli_Num(robj.rfc)
+
+        If numCliRfc = String.Empty Then
+            _RFCResponse.msg = mDllMsg
+            _RFCResponse.code = mDllStatus
+            Return _RFCResponse
+        End If
 
         Try
 
