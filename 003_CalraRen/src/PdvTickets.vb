@@ -143,8 +143,8 @@ Public Class PdvTickets
         ' number.
         Dim lchk As Integer = Rfc_Facturar.ChecksumEAN13(strFolio & strnFolio)
         ' Checa Digito de control del Ticket
-        Dim chkDgt As Integer = CInt(strId.Substring(strId.Length - 1, 1))
-        If lchk <> chkDgt Then
+        Dim chkDgt As Integer
+        If Not Integer.TryParse(strId.Substring(strId.Length - 1, 1), chkDgt) OrElse lchk <> chkDgt Then
             aTicket.code = "400"
             aTicket.msg = "Numero de Nota Invalido."
             mDllMsg = aTicket.msg

@@ -19,6 +19,7 @@ Public Class RfcTickets
     Private darClientes As SqlClient.SqlDataReader
     Private strClientes As String
     Private strBDRFC As String
+    Private mBolErrorNota As Boolean
 
 
     ''' <summary>
@@ -372,14 +373,29 @@ Public Class RfcTickets
         mStrFechaTicket = stTickCaja.Substring(9, 6)
 
         mSuc = mStrSucurTicket
-        ' A non-numeric branch makes CInt throw. Nothing here catches it, so the task faults.
-        mintSuc = CInt(mSuc)
+        ' A non-numeric branch is rejected as an invalid ticket.
+        If Not Integer.TryParse(mSuc, mintSuc) Then
+            mDllStatus = "400"
+            mDllMsg = "Número de Ticket no" & ChrW(160) & "valido"
+            WriteErrorLog(mDllMsg)
+            ticketResponse.code = mDllStatus
+            ticketResponse.status = False
+            Return ticketResponse
+        End If
 
         ' Se Agrego 30.11.11 Para que funcione con fecha de ticket del 2015 ojo ajustar
         mStrFechaTicket = mStrFechaTicket.Substring(0, 4) & "20" & mStrFechaTicket.Substring(4, 2)
 
         ' DateSerial rolls an out-of-range month or day over into the next month or year instead
-        ' of failing. Non-digit characters make CInt throw.
+        ' of failing. Non-digit characters are rejected as an invalid ticket.
+        If Not mStrFechaTicket Like "########" Then
+            mDllStatus = "400"
+            mDllMsg = "Número de Ticket no" & ChrW(160) & "valido"
+            WriteErrorLog(mDllMsg)
+            ticketResponse.code = mDllStatus
+            ticketResponse.status = False
+            Return ticketResponse
+        End If
         mDatFecTkt = DateSerial(CInt(mStrFechaTicket.Substring(4, 4)), CInt(mStrFechaTicket.Substring(0, 2)), CInt(mStrFechaTicket.Substring(2, 2)))
 
         WriteDebugLog("Datos de la nota " & stTicket & " --> Sucursal: " & mStrSucurTicket & " Folio: " & mStrFolioTicket & " Fecha: " & mDatFecTkt.ToString("yyyy-MM-dd"))
@@ -430,9 +446,8 @@ Public Class RfcTickets
 
         Dim intCveFac As Integer
 
-        ' A non-digit last character makes CInt throw, uncaught.
-        intCveFac = CInt(stTicket.Substring(stTicket.Length - 1, 1))
-        If Not intVecTemp = intCveFac Then
+        ' A non-digit last character is rejected as an invalid ticket.
+        If Not Integer.TryParse(stTicket.Substring(stTicket.Length - 1, 1), intCveFac) OrElse Not intVecTemp = intCveFac Then
             mDllStatus = "400"
             mDllMsg = "Número de Ticket no" & ChrW(160) & "valido"
             WriteErrorLog(mDllMsg)
@@ -474,9 +489,13 @@ Public Class RfcTickets
         Catch ex As Exception
             mDllStatus = "500"
             lngExisteTkt = False 'No va a permitir generar una factura en uno de mas...
-            ' A read failure falls through to the check below and is reported as a missing ticket
-            ' with status 400.
+            ' A read failure is logged and reported as a server error.
+            mDllMsg = "Error leyendo ticket..."
+            WriteErrorLog(mDllMsg & " -- " & ex.Message)
             ticketResponse.success = False
+            ticketResponse.code = mDllStatus
+            ticketResponse.status = False
+            Return ticketResponse
         End Try
 
         If Not lngExisteTkt Then
@@ -644,6 +663,15 @@ Public Class RfcTickets
         ' ValidarNota returns True when no invoice is found (and also when it fails), False when
         ' the ticket is already invoiced.
         Dim validation = Await ValidarNota(stTicket)
+        If mBolErrorNota Then
+            ticketResponse.success = False
+            mDllStatus = "500"
+            mDllMsg = "Error validando factura..."
+            WriteErrorLog(mDllMsg)
+            ticketResponse.code = mDllStatus
+            ticketResponse.status = False
+            Return ticketResponse
+        End If
         If validation Then
             mDllStatus = "200"
             mDllMsg = "Ticket Encontrado"
@@ -687,6 +715,7 @@ Public Class RfcTickets
         Dim cursor As New DataView
         Dim valores As New DataTable
         Dim tray3 As SqlDataReader
+        mBolErrorNota = False
 
         Try
             modAno = CStr(Today.Year)
@@ -834,6 +863,8 @@ Public Class RfcTickets
 
 
         Catch ex As Exception
+            mBolErrorNota = True
+            WriteErrorLog("error validar nota -- " & ex.Message)
             cmdt.Dispose()
             dadtA.Dispose()
             cnnB.Close()
