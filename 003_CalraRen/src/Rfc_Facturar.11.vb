@@ -155,7 +155,7 @@ Partial Public Class Rfc_Facturar
                 GetPDFFromSolFac(mDllUUID) '12-mayo-2025
             Else
 
-                Dim lObjReporte As New ReportDocument()
+                Using lObjReporte As New ReportDocument()
 
                 davCdx = modDataView
 
@@ -281,6 +281,7 @@ Partial Public Class Rfc_Facturar
                 'Por que no se puede usar el "using" aqui en este caso?
                 lObjReporte.Dispose()
                 strRuta = "11"
+                End Using
             End If
 
             ' The Base64 step covers whichever PDF now exists at the path. If no file is there,
@@ -359,7 +360,7 @@ Partial Public Class Rfc_Facturar
 
     ''' <summary>
     ''' Loads the lines for invoice mintFolio and CSD key mCveRfc into table tabFac. An empty result
-    ''' still yields an empty view. Errors are only logged.
+    ''' still yields an empty view. Errors are logged and rethrown.
     ''' </summary>
     Private Sub Leer_Factura2()
         Dim strLeer As String
@@ -377,6 +378,7 @@ Partial Public Class Rfc_Facturar
             End If
         Catch ex As Exception
             Call WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- LeerFactura2 - " & ex.Message, False, Nothing)
+            Throw
         Finally
             ' Disposing does not drop the filled table, so davFactura stays readable after the
             ' connection closes.
@@ -460,6 +462,9 @@ Partial Public Class Rfc_Facturar
 
         Catch ex As Exception
             Call WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Error al enviar correo: " & ex.Message, False, Nothing)
+        Finally
+            objCorreo.Dispose()
+            objEnvCorr.Dispose()
         End Try
 
     End Sub
