@@ -61,6 +61,13 @@ Partial Public Class Rfc_Facturar
                 resp.RegimenFiscal = listRegimenFiscales
                 resp.msg = "Ok."
 
+            Else
+                mDllStatus = "400"
+                mDllMsg = "Error al leer catalogos."
+                resp.status = False
+                resp.request = method
+                resp.msg = mDllMsg
+                WriteErrorLog("SessionID: " + StrGUID + " -- " + ip + " -- " + mDllMsg, False, Nothing)
             End If
 
 
@@ -70,7 +77,7 @@ Partial Public Class Rfc_Facturar
             resp.msg = mDllMsg 'if false must have a reason why it was false the function calling this one may change the value of this var
             WriteErrorLog("SessionID: " + StrGUID + " -- " + ip + " -- " + mDllMsg, False, Nothing)
         End If
-        ' This runs on both branches. On failure, mDllStatus and mDllMsg still hold whatever
+        ' This runs on both branches. On a config read failure, mDllStatus and mDllMsg still hold whatever
         ' ReadCFGJSONFile left in them.
         AddToCardex(uri, method, mDllStatus, mDllMsg, userid, username, "UsoCFDI")
 
