@@ -534,7 +534,7 @@ Partial Public Class Rfc_Facturar
         'Descarga los datos del objeto de acceso
         cmdCdx.Dispose()
         dapCdx.Dispose()
-        darCdx.Close()
+        If darCdx IsNot Nothing Then darCdx.Close()
 
         'Cierra la conexión
         cnnBDRFC.Close()
@@ -593,9 +593,9 @@ Partial Public Class Rfc_Facturar
             ' failure.
             mBolProcessError = True
         Finally
-            cmdFolioF.Dispose()
+            If cmdFolioF IsNot Nothing Then cmdFolioF.Dispose()
             dapFolioF.Dispose()
-            darFolioF.Close()
+            If darFolioF IsNot Nothing Then darFolioF.Close()
             cnnBDRFCfolio.Close()
             cnnBDRFCfolio.Dispose()
         End Try
@@ -645,7 +645,7 @@ Partial Public Class Rfc_Facturar
             mBolProcessError = True
         Finally
             dapClientes.Dispose()
-            darClientes.Close()
+            If darClientes IsNot Nothing Then darClientes.Close()
             cnnBDRFC.Close()
         End Try
     End Sub
