@@ -215,6 +215,10 @@ Partial Public Class Rfc_Facturar
                     davCdx = dasCdx.Tables("tabCdx").DefaultView
                 End If
             Catch ex As Exception
+                mDllMsg = ex.Message.ToString
+                SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Leer Plus 1 - " & mDllMsg, False, Nothing)
+                mBolProcessError = True
+                davCdx = New DataView
             Finally
                 Me.cmdCdx.Dispose()
                 Me.dapCdx.Dispose()
@@ -391,7 +395,10 @@ Partial Public Class Rfc_Facturar
             Next
 
         Catch ex As Exception
-
+            mDllMsg = ex.Message.ToString
+            SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Leer Plus 2 - " & mDllMsg, False, Nothing)
+            mBolProcessError = True
+            bolErrPag = True
         Finally
             Me.cmdCdx.Dispose()
             mdaDaX.Dispose()

@@ -156,7 +156,7 @@ Partial Public Class Rfc_Facturar
     Private decIsrRet As Decimal = 0D
     Private decTasaIsrResico As Decimal
     Private valMsg As String
-    Private bolIepsVersion As Boolean = False, bolCxc As Boolean = False
+    Private bolIepsVersion As Boolean = False, bolCxc As Boolean = False, bolErrPag As Boolean = False
 
 
     ''''''''''''''''''''''
@@ -427,6 +427,13 @@ Partial Public Class Rfc_Facturar
                 If bolCxc Then
                     mDllStatus = "400"
                     mDllMsg = "Cuenta a credito"
+                    SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & mDllMsg, False, Nothing)
+                    mBolProcessError = True
+                    Return False
+                End If
+                ' A failed payment read cannot rule out a credit sale, so the ticket is refused.
+                If bolErrPag Then
+                    mDllMsg = "Error leyendo pagos"
                     SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & mDllMsg, False, Nothing)
                     mBolProcessError = True
                     Return False
