@@ -242,8 +242,13 @@ Partial Public Class Rfc_Facturar
 
         If Await PrepInitialData() = True Then
 
-            ' A False result here takes the already-invoiced path below.
-            If Verifica_Nota(notaJson) = False Then
+            ' A False result here takes the already-invoiced path below, unless the lookup failed
+            ' (mBolErr), which is reported as an error and not invoiced.
+            Dim bolNotaLibre As Boolean = Verifica_Nota(notaJson)
+            If mBolErr Then
+                mDllStatus = "500"
+                mDllMsg = "Error al verificar nota..."
+            ElseIf bolNotaLibre = False Then
 
                 mFeSer = mDllSerie.TrimEnd
                 ' The folio is zero-padded to 8 characters, so "123" becomes "00000123".

@@ -62,8 +62,8 @@ Partial Public Class Rfc_Facturar
     End Function
 
     ''' <summary>
-    ''' Returns False only when creating and stamping fails. A failed email or copy still returns
-    ''' True.
+    ''' Returns False only when the reference or folio cannot be taken or creating and stamping
+    ''' fails. A failed email or copy still returns True.
     ''' </summary>
     Public Function Facturacion(ByVal ticket As String) As Boolean
 
@@ -85,6 +85,14 @@ Partial Public Class Rfc_Facturar
         ' The folio is taken before stamping. If stamping fails, it is recorded as not stamped
         ' unless position 35 of mVecRfc is "1".
         Generar_FolioAntesDeTimbrar()
+
+        ' A failed reference or folio number stops the invoice before it is stamped.
+        If mBolErr Then
+            mDllStatus = "500"
+            mDllMsg = "Error al generar folio..."
+            WriteErrorLog("SessionID: " + StrGUID + " -- " + Ip + " -- " + mDllMsg, False, Nothing)
+            Return False
+        End If
 
         ' If GetUsoCFDI returns False, mStrUsoCFDIDesc keeps whatever value it already had.
         If GetUsoCFDI() Then

@@ -171,9 +171,11 @@ Partial Public Class Rfc_Facturar
                 End If
             End If
         Catch ex As Exception
+            WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Error en Leer_Rfc - " & ex.Message, , ex)
+            mBolErr = True
         Finally
             dapClientes.Dispose()
-            darClientes.Close()
+            If darClientes IsNot Nothing Then darClientes.Close()
             cnnBDRFC.Close()
         End Try
     End Sub
@@ -247,8 +249,10 @@ Partial Public Class Rfc_Facturar
             Return True
 
         Catch ex As Exception
+            WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Error en Verifica_Nota - " & ex.Message, , ex)
+            mBolErr = True
             Finalizar_Rfc()
-            Return True
+            Return False
         Finally
             Finalizar_Rfc()
         End Try
@@ -351,6 +355,8 @@ Partial Public Class Rfc_Facturar
                 bolExisteCli = True
             End If
         Catch ex As Exception
+            WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Error en Existe_Cli - " & ex.Message, , ex)
+            bolExisteCli = True
         Finally
             cmdCli.Dispose()
             dapCli.Dispose()
@@ -393,6 +399,7 @@ Partial Public Class Rfc_Facturar
             mintFolio = intFolio
         Catch ex As Exception
             WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- Error en Genera_FolioInterno - " & ex.Message, , ex)
+            mBolErr = True
         Finally
             cmdFolio.Dispose()
             cnnBDRFCfolio.Close()
