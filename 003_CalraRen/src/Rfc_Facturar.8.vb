@@ -39,7 +39,7 @@ Partial Public Class Rfc_Facturar
         mTipoDeComprobante = "I"
         Vars.modEdoEmp = modEdo
 
-        ' Starting rate only; each row with a non-null aPorcIva replaces it.
+        ' Starting rate only; each row replaces it from aPorcIva, with zero when it is null.
         decPorcIva = 16
 
         ' One row per distinct VAT rate. tabla keeps the tax table of the first line seen at that
@@ -287,7 +287,7 @@ Partial Public Class Rfc_Facturar
                     If IsDBNull(davCardex.Item(i1).Item("aPorcIva")) = False Then
                         decPorcIva = davCardex.Item(i1).Item("aPorcIva")
                     Else
-                        strStaSku = 0
+                        decPorcIva = 0
                     End If
                 Catch ex As Exception
                     decPorcIva = 0
@@ -438,19 +438,21 @@ Partial Public Class Rfc_Facturar
 
                 decDsc = 0
 
-                ' With flag 13 set, the header discount mdecDsc is added onto each line's price
-                ' and written as that line's Descuento. With cantidad 1, unitario 100 and mdecDsc
-                ' 10, this gives ValorUnitario 110, Importe 110, Descuento 10 and, below, Base
-                ' 100.
+                ' With flag 13 set, the header discount mdecDsc is carried by the first line:
+                ' spread over its quantity in the price and written as its Descuento. With
+                ' cantidad 1, unitario 100 and mdecDsc 10, this gives ValorUnitario 110, Importe
+                ' 110, Descuento 10 and, below, Base 100.
                 If Mid(mVecRfc, 13, 1) = "1" Then
 
-                    aWriter.WriteAttributeString("ValorUnitario", Format((decUni + mdecDsc), "##0.0000").ToString())
-                    aWriter.WriteAttributeString("Importe", Format(((decCan * decUni) + mdecDsc), "##0.0000").ToString())
-                    decUni2X = decUni + mdecDsc
-
-                    If mdecDsc > 0 Then
-                        aWriter.WriteAttributeString("Descuento", mdecDsc.ToString("##0.0000"))
+                    If i1 = 0 AndAlso mdecDsc > 0 Then
                         decDsc = mdecDsc
+                    End If
+                    decUni2X = decUni + If(decCan = 0, 0D, decDsc / decCan)
+                    aWriter.WriteAttributeString("ValorUnitario", Format((decUni2X), "##0.0000").ToString())
+                    aWriter.WriteAttributeString("Importe", Format(((decCan * decUni) + decDsc), "##0.0000").ToString())
+
+                    If decDsc > 0 Then
+                        aWriter.WriteAttributeString("Descuento", decDsc.ToString("##0.0000"))
                     End If
                 Else
                     aWriter.WriteAttributeString("ValorUnitario", Format((decUni), "##0.0000".ToString()))
@@ -474,9 +476,9 @@ Partial Public Class Rfc_Facturar
 
                 aWriter.WriteStartElement(PREFIX, "Traslado", CFDI_NAMESPACE)
 
-                ' decUni2X holds the price before the line discount in both branches: decUni +
-                ' mdecDsc with flag 13 set, otherwise the unrounded aUni2. The line discount is
-                ' then taken off here.
+                ' decUni2X holds the price before the line discount in both branches: decUni plus
+                ' the line's share of mdecDsc per unit with flag 13 set, otherwise the unrounded
+                ' aUni2. The line discount is then taken off here.
                 aWriter.WriteAttributeString("Base", Format(((decCan * decUni2X) - decDsc), "##0.0000").ToString())
                 aWriter.WriteAttributeString("Impuesto", "002")
                 aWriter.WriteAttributeString("TipoFactor", "Tasa")
@@ -538,8 +540,8 @@ Partial Public Class Rfc_Facturar
                 davCardex.Item(i1).Item("aImpuesto") = "Impuesto:  002" & "  IVA"
                 davCardex.Item(i1).Item("aImporte") = "Importe:  " & (Format((decIva), "##0.00")).ToString()
                 If Mid(mVecRfc, 13, 1) = "1" Then
-                    If mdecDsc > 0 Then
-                        davCardex.Item(i1).Item("aDescuento") = "Descuento: " & (Format((mdecDsc), "##0.00")).ToString()
+                    If decDsc > 0 Then
+                        davCardex.Item(i1).Item("aDescuento") = "Descuento: " & (Format((decDsc), "##0.00")).ToString()
                     Else
                         davCardex.Item(i1).Item("aDescuento") = ""
                     End If
@@ -652,6 +654,10 @@ Partial Public Class Rfc_Facturar
         Catch ex As Exception
             mDllStatus = "500"
             mDllMsg = ex.Message
+            cnnBDWeb.Close()
+            cnnBDWeb.Dispose()
+            cnnBDRFCIva.Close()
+            cnnBDRFCIva.Dispose()
         End Try
 
     End Sub
