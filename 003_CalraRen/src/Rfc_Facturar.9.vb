@@ -125,7 +125,7 @@ Partial Public Class Rfc_Facturar
                 strSello = System.Convert.ToBase64String(strSigned)
                 selloDigital = strSello
             Catch ex As Exception
-
+                Throw
             End Try
 
             CFDICompleto.GetElementsByTagName("Comprobante", "http://www.sat.gob.mx/cfd/4")(0).Attributes("Sello").Value = selloDigital
@@ -244,7 +244,7 @@ Partial Public Class Rfc_Facturar
             Dim strSigned As Byte()
 
             btPrivateKey = System.Text.Encoding.UTF8.GetBytes(cadenaorig)
-            strSigned = rsaRsa.SignData(btPrivateKey, "SHA256")
+            strSigned = Convert.FromBase64String(xnAtributos("Sello").Value)
             If rsaRsa.VerifyData(btPrivateKey, "SHA256", strSigned) = False Then
                 retcode = False
                 Exit Function
@@ -330,7 +330,7 @@ Partial Public Class Rfc_Facturar
                         ' "500" on failure.
                         mDllStatus = "201"
                         ' The folio is padded to 8 digits, so "123" becomes "00000123".
-                        SubsFunc_Generic.WriteLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & "Factura realizada: " & mDllSerie & mDllFolio.PadLeft(8, "0"c) & " UUID:" & mDllUUID, 0, Nothing)
+                        SubsFunc_Generic.WriteLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & "Factura realizada: " & mDllSerie & If(mDllFolio, String.Empty).PadLeft(8, "0"c) & " UUID:" & mDllUUID, 0, Nothing)
 
                         'Nueva funcionalidad para el QR Code.
                         'Convertimos el base64 a bytes.
@@ -339,17 +339,19 @@ Partial Public Class Rfc_Facturar
                             Dim byQrCode As Byte() = Convert.FromBase64String(mQrCodeImg)
 
                             'Ponemos los datos en un memory stream.
-                            Dim msQrCode As New MemoryStream(byQrCode, 0, byQrCode.Length)
+                            Using msQrCode As New MemoryStream(byQrCode, 0, byQrCode.Length)
 
                             'Ponemos el QR code en un image.
                             Dim barCodeReader As New BarcodeReader()
-                            Dim barCodeBitMap As New Bitmap(msQrCode)
+                            Using barCodeBitMap As New Bitmap(msQrCode)
 
                             'Leemos el QR Code.
                             Dim qrResult As Result = barCodeReader.Decode(barCodeBitMap)
 
                             'Colocamos el valor extraído en la variable mQrcode.
                             mQrcode = qrResult.ToString()
+                            End Using
+                            End Using
                         Catch ex As Exception
                             mDllMsg = ex.Message
                             SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & "TimbraCFDI40 1 - " & mDllMsg, False, Nothing)
@@ -516,10 +518,11 @@ Partial Public Class Rfc_Facturar
                 End Try
             End If
         Catch ex As Exception
+            SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & "Leer_Iva - " & ex.Message, False, Nothing)
         Finally
             cmdIvas.Dispose()
             dapIvas.Dispose()
-            darIvas.Close()
+            darIvas?.Close()
         End Try
     End Sub
 
@@ -631,9 +634,11 @@ Partial Public Class Rfc_Facturar
             cnnBDRFCRef.ConnectionString = mstrCnnBDRFC
             cnnBDRFCRef.Open()
             cmdRef = New SqlCommand(strIncRef, cnnBDRFCRef)
-            ' On failure intRef keeps its previous value, and the exception is swallowed.
+            ' On failure the error is logged and mBolErr is set, so Facturacion stops before stamping.
             intRef = CInt(cmdRef.ExecuteScalar())
         Catch ex As Exception
+            SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & "Genera_referencia - " & ex.Message, False, Nothing)
+            mBolErr = True
         Finally
             cmdRef.Dispose()
             cnnBDRFCRef.Close()
