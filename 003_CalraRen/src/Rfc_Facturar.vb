@@ -287,8 +287,13 @@ Partial Public Class Rfc_Facturar
         ' date as mmddyy, and 16 the check digit. For example, "0010001230315247" gives mSuc
         ' "001", mFolX "000123", mFecX "031524" and mDigX "7".
         mSuc = Mid(strSku, 1, 3)
-        ' The first three characters must be digits. CInt raises on anything else, and this line
-        ' sits outside any Try.
+        ' The first three characters must be digits. Anything else is rejected before CInt runs.
+        If Not mSuc Like "###" Then
+            mDllMsg = "Número de Ticket no valido"
+            SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & mDllMsg, False, Nothing)
+            mBolProcessError = True
+            Return False
+        End If
         Vars.mintSuc = CInt(mSuc)
         Try
             ' strSku is always 16 characters here, so this slice and the two below always return
@@ -317,8 +322,14 @@ Partial Public Class Rfc_Facturar
         ' December gives "122024".
         strFecAct = StrDup(2 - Len(Now.Month.ToString()), "0") & Now.Month.ToString() & Now.Year.ToString()
         ' DateSerial rolls out-of-range parts forward, so a month of 13 or a day of 32 becomes a
-        ' later valid date instead of failing. Non-digit date characters make CInt raise here,
-        ' outside any Try.
+        ' later valid date instead of failing. Non-digit date characters are rejected before
+        ' CInt runs.
+        If Not mFecX Like "######" Then
+            mDllMsg = "Número de Ticket no valido"
+            SubsFunc_Generic.WriteErrorLog("SessionID: " & StrGUID & " -- " & Ip & " -- " & mDllMsg, False, Nothing)
+            mBolProcessError = True
+            Return False
+        End If
         mDatFecTkt = DateSerial(CInt("20" & Mid(mFecX, 5, 2)), CInt(Mid(mFecX, 1, 2)), CInt(Mid(mFecX, 3, 2)))
 
         ' When character 39 of mVecRfc is "1", only tickets from the current calendar month are
