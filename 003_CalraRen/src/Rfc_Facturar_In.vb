@@ -106,9 +106,9 @@ Partial Public Class Rfc_Facturar
         Catch ex As Exception
 
         Finally
-            Me.cmdCveS.Dispose()
+            If Me.cmdCveS IsNot Nothing Then Me.cmdCveS.Dispose()
             dapCveS.Dispose()
-            Me.darCveS.Close()
+            If Me.darCveS IsNot Nothing Then Me.darCveS.Close()
             Me.cnnBDRFC.Close()
         End Try
     End Sub
@@ -145,9 +145,9 @@ Partial Public Class Rfc_Facturar
         Catch ex As Exception
 
         Finally
-            Me.cmdUniS.Dispose()
+            If Me.cmdUniS IsNot Nothing Then Me.cmdUniS.Dispose()
             dapUniS.Dispose()
-            Me.darUniS.Close()
+            If Me.darUniS IsNot Nothing Then Me.darUniS.Close()
             Me.cnnBDRFC.Close()
         End Try
     End Sub
@@ -238,7 +238,7 @@ Partial Public Class Rfc_Facturar
     End Sub
 
     Public Sub GetPDFFromSolFac(uuid As String)
-        Dim client As com.sf.ws.Utilerias.UtileriasPortTypeClient
+        Dim client As com.sf.ws.Utilerias.UtileriasPortTypeClient = Nothing
         Dim campos As List(Of com.sf.ws.Utilerias.CampoPersonalizado)
         Dim response As com.sf.ws.Utilerias.ResponsePDF
 
@@ -287,6 +287,14 @@ Partial Public Class Rfc_Facturar
             End If
         Catch ex As Exception
             WriteErrorLog("SessionID: " & Me.StrGUID & " -- " & Me.Ip & " -- " & "Error general generando " & mPathPdf & mDoc & ".pdf -- " & ex.Message, False, Nothing)
+        Finally
+            If client IsNot Nothing Then
+                Try
+                    client.Close()
+                Catch
+                    client.Abort()
+                End Try
+            End If
         End Try
     End Sub
 
