@@ -1414,6 +1414,7 @@ PRAGMA foreign_keys = true;"
                 ' GetSchema, Open or Close, it holds the statement of the last step assigned
                 ' instead.
                 WriteErrorLog("CreateSQLiteDatabase Tables, str_sql: " & str_sql & " - " & ex.Message, False, Nothing)
+                cnx.Close()
             End Try
 
             ' This is also reached when the schema block above caught and logged an exception.
