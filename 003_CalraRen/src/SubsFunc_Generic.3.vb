@@ -85,8 +85,8 @@ IF NOT EXISTS(SELECT name FROM sys.filegroups WHERE is_default=1 AND name = N'PR
                 End Using
 
             End If
+            Dim mSqlConnCheck As New SqlConnection
             Try
-                Dim mSqlConnCheck As New SqlConnection
                 Dim mSqlCmdCheck As New SqlCommand
                 Dim mTableColumns As DataTable
                 mSqlConnCheck = New SqlConnection With {.ConnectionString = mStrBDDatConn}
@@ -155,6 +155,7 @@ ALTER TABLE [dbo].[reportsData] ADD  CONSTRAINT [DF_reportsData_status98]  DEFAU
                 mSqlConnCheck.Close()
             Catch ex As Exception
                 WriteErrorLog("Updating Table clients BDDat - " & ex.Message, False, Nothing)
+                mSqlConnCheck.Close()
                 Return False
             End Try
         Catch ex As Exception
@@ -227,8 +228,8 @@ IF NOT EXISTS(SELECT name FROM sys.filegroups WHERE is_default=1 AND name = N'PR
             End If
 
 
+            Dim mSqlConnCheck As New SqlConnection
             Try
-                Dim mSqlConnCheck As New SqlConnection
                 Dim mSqlCmdCheck As New SqlCommand
                 Dim mTableColumns As DataTable
                 mSqlConnCheck = New SqlConnection With {.ConnectionString = mStrBDStatCon}
@@ -264,6 +265,7 @@ CREATE TABLE [dbo].[reportsStats](
                 mSqlConnCheck.Close()
             Catch ex As Exception
                 WriteErrorLog("Updating Tables BDStat - " & ex.Message, False, Nothing)
+                mSqlConnCheck.Close()
                 Return False
             End Try
 
@@ -325,6 +327,7 @@ CREATE TABLE [dbo].[reportsStats](
                         mCmd.ExecuteNonQuery()
                         mSqlConnTmp.Close()
                     Catch
+                        If mSqlConnTmp IsNot Nothing Then mSqlConnTmp.Close()
                     End Try
                 End If
             Next
@@ -418,6 +421,7 @@ CREATE TABLE [dbo].[reportsStats](
                         mCmd.ExecuteNonQuery()
                         mSqlConnTmp.Close()
                     Catch
+                        If mSqlConnTmp IsNot Nothing Then mSqlConnTmp.Close()
                     End Try
                 End If
             Next
