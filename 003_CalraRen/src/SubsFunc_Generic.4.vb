@@ -38,8 +38,9 @@ Partial Module SubsFunc_Generic
          Next
          Return Myobject
       Catch ex As Exception
-         ' A failed conversion is not logged. The object comes back with only the properties set
+         ' A failed conversion is logged. The object comes back with only the properties set
          ' before the failing one.
+         WriteErrorLog("GetObject_DataTable_To_ListOfT_v2 - " & ex.Message)
          Return Myobject
       End Try
    End Function
@@ -123,6 +124,7 @@ Partial Module SubsFunc_Generic
       ' Each row uses its own connection, and nothing wraps the delete and the inserts together. A
       ' failing row is logged and skipped, so the catalogue can end up with only some rows. An
       ' empty dt clears the client and returns False.
+      Dim anyRowFailed As Boolean = False
       For Each dr As DataRow In dt.Rows
          Dim idx As Integer
          Dim desc As String
@@ -155,18 +157,18 @@ Partial Module SubsFunc_Generic
                   myCmd.Parameters.Clear()
                   myConn.Close()
 
-                  ' mryBol is overwritten per row, so the result reflects only the last row, not
-                  ' all of them.
+                  ' mryBol is overwritten per row; anyRowFailed records any earlier failure.
                   mryBol = True
                End Using
             End Using
          Catch ex As Exception
             mryBol = False
+            anyRowFailed = True
             WriteErrorLog("SaveSQLiteLocSuc " & ex.Message)
          End Try
       Next
 
-      Return mryBol
+      Return mryBol AndAlso Not anyRowFailed
    End Function
    ''' <summary>
    ''' Saves client location response to SQLite database
@@ -175,8 +177,9 @@ Partial Module SubsFunc_Generic
    ''' <param name="cliente">Client key</param>
    ''' <returns>Boolean</returns>
    Public Function SaveSQLiteLocOld(ByVal dt As DataTable, ByVal cliente As Integer) As Boolean
-      ' The result reflects only the last row processed. An empty dt returns False.
+      ' The result is True only when every row was stored. An empty dt returns False.
       Dim mryBol As Boolean = False
+      Dim anyRowFailed As Boolean = False
       For Each dr As DataRow In dt.Rows
          Dim idx As Integer
          Dim desc As String
@@ -221,11 +224,12 @@ Partial Module SubsFunc_Generic
             End Using
          Catch ex As Exception
             mryBol = False
+            anyRowFailed = True
             WriteErrorLog("SaveSQLiteLoc " & ex.Message)
          End Try
       Next
 
-      Return mryBol
+      Return mryBol AndAlso Not anyRowFailed
    End Function
    ''' <summary>
    ''' Deletes a location for a client from SQLite database
