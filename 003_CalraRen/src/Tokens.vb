@@ -60,7 +60,7 @@ Public Function GetNewToken(TokenSrv As String, username As String, password As 
         ' The callback accepts a certificate only when there are no SSL policy errors, and it
         ' replaces any callback set elsewhere in the process.
         ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None
-        Dim client = New HttpClient()
+        Using client = New HttpClient()
         client.DefaultRequestHeaders.Accept.Add(New System.Net.Http.Headers.MediaTypeWithQualityHeaderValue("application/json"))
         client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue(".NET", "4.5.2"))
         client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue(System.Reflection.Assembly.GetExecutingAssembly.GetName.Name, FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductVersion))
@@ -93,7 +93,7 @@ Public Function GetNewToken(TokenSrv As String, username As String, password As 
             ' Result blocks the calling thread until the response arrives. Failures come
             ' wrapped in an AggregateException, so the inner Catch handles them, not the outer
             ' WebException handler.
-            Dim response = client.PostAsync(New Uri(TokenSrv), content).Result
+            Using response = client.PostAsync(New Uri(TokenSrv), content).Result
             ' Status is a String, so the enum is stored as its number, e.g. "200", while
             ' Message gets the name, e.g. "OK".
             row.Status = response.StatusCode
@@ -121,6 +121,7 @@ Public Function GetNewToken(TokenSrv As String, username As String, password As 
                 row.Expire = tts
                 row.JSONResponse = Newtonsoft.Json.JsonConvert.SerializeObject(tdata).ToString()
             End If
+            End Using
         Catch ex As Exception
             ' The "999x" codes tell callers which handler caught the failure. "b" covers
             ' everything from the request onwards.
@@ -128,6 +129,7 @@ Public Function GetNewToken(TokenSrv As String, username As String, password As 
             row.Message = ex.Message
             row.Message = ex.ToString
         End Try
+        End Using
     Catch ex As WebException
         row.Status = "999c"
         row.Message = ex.Message
@@ -148,7 +150,7 @@ Public Function RefreshToken(TokenSrv As String, refresh_token As String, Option
             System.Net.ServicePointManager.DefaultConnectionLimit = 9999
 
             ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None
-            Dim client = New HttpClient()
+            Using client = New HttpClient()
             client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue(".NET", "4.5.2"))
             client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue(System.Reflection.Assembly.GetExecutingAssembly.GetName.Name, FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductVersion))
             client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue("(+" & TokenSrv & ")"))
@@ -159,7 +161,7 @@ Public Function RefreshToken(TokenSrv As String, refresh_token As String, Option
             Dim content = New StringContent(Newtonsoft.Json.JsonConvert.SerializeObject(data).ToString(), System.Text.Encoding.UTF8, "application/json")
             content.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/json")
 
-            Dim response = client.PostAsync(New Uri(TokenSrv), content).Result
+            Using response = client.PostAsync(New Uri(TokenSrv), content).Result
 
             row.Status = response.StatusCode
             row.Message = response.StatusCode.ToString
@@ -179,6 +181,8 @@ Public Function RefreshToken(TokenSrv As String, refresh_token As String, Option
                 ' Unlike GetNewToken, this response JSON is stored indented.
                 row.JSONResponse = Newtonsoft.Json.JsonConvert.SerializeObject(tdata, Newtonsoft.Json.Formatting.Indented).ToString()
             End If
+            End Using
+            End Using
         Catch ex As WebException
 
             row.Status = "999d"
@@ -203,7 +207,7 @@ Public Function VerifyToken(TokenSrv As String, token As String) As Boolean
         ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None
         ' GetAsync("") requests the base address itself. A TokenSrv of X gives X/auth, and a
         ' trailing slash on TokenSrv yields a double slash.
-        Dim client = New HttpClient() With {.BaseAddress = New Uri(TokenSrv & "/auth")}
+        Using client = New HttpClient() With {.BaseAddress = New Uri(TokenSrv & "/auth")}
         client.DefaultRequestHeaders.Accept.Clear()
         client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
         ' This gives 160 seconds here, while the token requests keep the HttpClient default.
@@ -214,6 +218,7 @@ Public Function VerifyToken(TokenSrv As String, token As String) As Boolean
         client.DefaultRequestHeaders.UserAgent.Add(New Headers.ProductInfoHeaderValue("(+" & TokenSrv & ")"))
         Dim response As New System.Net.Http.HttpResponseMessage
         response = client.GetAsync("").Result
+        Using response
         ' This returns True only for a success status. Every exception is swallowed and gives
         ' False, so a network failure looks the same as a rejected token.
         If Not IsNothing(response.Content) Then
@@ -223,6 +228,8 @@ Public Function VerifyToken(TokenSrv As String, token As String) As Boolean
             End If
 
         End If
+        End Using
+        End Using
     Catch ex As Exception
 
     End Try
