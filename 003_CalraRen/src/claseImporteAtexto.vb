@@ -26,14 +26,14 @@ Public Class claseImporteAtexto
         Carga_textos()
         Texto_moneda()
 
-        DblEntero = Int(Clase_DblImporte)
+        DblEntero = Int(Int(100 * Clase_DblImporte + 0.5) / 100)
 
         'convertimos a texto
         StrEntero = Mid$(Str$(DblEntero), 2)
         IntLongEntero = Len(StrEntero)
         'cantidad en decimales
         DblDecimal = Clase_DblImporte - DblEntero
-        DblDecimal = Int(100 * (Clase_DblImporte - DblEntero + 0.005))
+        DblDecimal = Int(100 * Clase_DblImporte + 0.5) - 100 * DblEntero
         StrDecimal = Mid$(Str$(DblDecimal), 2)
         'Corrige error en decenas
         If Len(StrDecimal) = 1 Then
@@ -195,7 +195,7 @@ Public Class claseImporteAtexto
             IntLongitud = 3
             Define_texto()
             If Not BolBanMiles Then
-                Clase_StrImporte = Clase_StrImporte & "DE PESOS " & StrDecimal_100
+                Clase_StrImporte = Clase_StrImporte & "DE " & StrMonedaPlur & StrDecimal_100
             Else
                 Texto_Millones2()
             End If
