@@ -641,8 +641,8 @@ Public Class FrmMain
                     For cont As Integer = 1 To intMaxPagos - 1
                         ' Each payment except the last is a random amount in cents plus 1.00. With
                         ' decRestante 100.00, Floor(10000 * Rnd) / 100 + 1 gives a value from 1.00
-                        ' to 100.99.
-                        arrPagos(cont) = CDec(Math.Floor(CSng((((decRestante * 100)) - 1 + 1)) * Rnd()) / 100) + 1
+                        ' to 100.99, capped at decRestante.
+                        arrPagos(cont) = Math.Min(CDec(Math.Floor(CSng((((decRestante * 100)) - 1 + 1)) * Rnd()) / 100) + 1, decRestante)
                         decRestante -= arrPagos(cont)
                     Next
                     ' The last payment takes whatever remains, so the payments always add up
@@ -805,10 +805,15 @@ Public Class FrmMain
 
             Dim jsonResult = postResult.Content.ReadAsStringAsync().Result
             Dim status = postResult.IsSuccessStatusCode
+            postResult.Dispose()
+            client.Dispose()
 
             Return jsonResult
         Catch ex As System.Net.WebException
             strResultData = ex.Message
+            Return strResultData
+        Catch ex As AggregateException
+            strResultData = ex.GetBaseException().Message
             Return strResultData
         End Try
     End Function
@@ -887,8 +892,14 @@ Public Class FrmMain
 
         'Deserializa respuesta
         LstAddRangeText(mStrJsonResponse)
-        Dim objResponse As OrdenarResponse = JsonConvert.DeserializeObject(Of OrdenarResponse)(
+        Dim objResponse As OrdenarResponse = Nothing
+        Try
+            objResponse = JsonConvert.DeserializeObject(Of OrdenarResponse)(
                          mStrJsonResponse, JSONDecimalSettings)
+        Catch ex As Exception
+            LstAddText(ex.Message)
+        End Try
+        If objResponse Is Nothing Then Return
         ' Send stays enabled after any status other than "201" (the v2 order route's success), so
         ' the same order can be posted again.
         If objResponse.status = "201" Then
@@ -1052,7 +1063,7 @@ Public Class FrmMain
     End Sub
 
     Private Sub TxbCaj_TextChanged(sender As Object, e As EventArgs) Handles TxbCaj.TextChanged
-        strNota = TxbCta.Text
+        strNota = TxbPref.Text + TxbCta.Text
         strAbre = TxbAbr.Text
         strCajero = TxbCaj.Text
         mStrCaj = strCajero
@@ -1084,10 +1095,10 @@ Public Class FrmMain
             End Try
             Dim expireTime = eposixTime.Add(expireTimeSpan)
 
-            ' A token is renewed only once the clock is more than 30 seconds past its expiry, not
-            ' before it. For example, expiry at 1000 s and now at 1020 s keeps the token; at 1031
-            ' s it is renewed.
-            If System.DateTime.UtcNow.AddSeconds(-30) > expireTime Then
+            ' A token is renewed once the clock is within 30 seconds of its expiry or past it. For
+            ' example, expiry at 1000 s and now at 960 s keeps the token; at 971 s it is
+            ' renewed.
+            If System.DateTime.UtcNow.AddSeconds(30) > expireTime Then
                 'Valida si se puede refrescar
                 Dim tokenResponse As New TokenResponse
                 ' With no refresh token, the default TokenResponse is tested as it is, so the code
