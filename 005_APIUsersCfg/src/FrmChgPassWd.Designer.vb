@@ -70,7 +70,7 @@ Partial Class FrmChgPassWd
         'lblMsg
         '
         Me.lblMsg.AutoSize = True
-        Me.lblMsg.Location = New System.Drawing.Point(6, 141)
+        Me.lblMsg.Location = New System.Drawing.Point(6, 117)
         Me.lblMsg.Name = "lblMsg"
         Me.lblMsg.Size = New System.Drawing.Size(0, 13)
         Me.lblMsg.TabIndex = 9
