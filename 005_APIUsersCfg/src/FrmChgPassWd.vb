@@ -80,15 +80,15 @@ Public Class FrmChgPassWd
     ''' </summary>
     Public Async Sub SavePassword(strUser As String, strPass As String)
         Dim strSQLString As String
-        Dim sqlCmd As New SQLiteCommand
+        Using sqlCmd As New SQLiteCommand
 
         Try
-            Dim sqlCon As New SQLiteConnection With {
+            Using sqlCon As New SQLiteConnection With {
                 .ConnectionString = mStrSQLiteConnString}
             Await sqlCon.OpenAsync
 
             sqlCmd.Connection = sqlCon
-            strSQLString = "UPDATE users SET password = @password WHERE lower(username) like @username;"
+            strSQLString = "UPDATE users SET password = @password WHERE lower(username) = @username;"
             sqlCmd.CommandText = strSQLString
             sqlCmd.Parameters.Add("@password", DbType.String)
             sqlCmd.Parameters("@password").Value = SimpleHash.ComputeHash(strPass, "SHA256", Nothing).PrepMySQLString
@@ -97,11 +97,13 @@ Public Class FrmChgPassWd
             sqlCmd.Parameters("@username").Value = strUser.ToLower
             Await sqlCmd.ExecuteNonQueryAsync()
             sqlCon.Close()
+            End Using
             MsgBox("Contraseña modificada con exito.")
 
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+        End Using
     End Sub
 
 End Class
