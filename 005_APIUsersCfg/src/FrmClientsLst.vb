@@ -56,7 +56,7 @@ Public Class FrmClientsLst
         ' digits keep their length.
         If IsNumeric(userClient) Then
             userClient = GetDigits(userClient)
-            userClient = CInt(userClient).ToString.PadLeft(6, "0")
+            userClient = userClient.TrimStart("0"c).PadLeft(6, "0")
             ' The check runs after normalizing, so a code already listed is ignored and nothing is
             ' saved.
             If Not clientsLst.Contains(userClient) Then
