@@ -11,6 +11,7 @@ Public Class FrmIIS
     Private m_OutputThread As System.Threading.Thread   ' The output thread
     Private m_ErrorThread As System.Threading.Thread    ' The error thread
     Private m_TextToAdd As String                    ' The text to add to the textbox
+    Private ReadOnly m_TextLock As New Object        ' Guards m_TextToAdd across the reader threads
 
     Private Sub FrmIIS_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -97,10 +98,12 @@ Public Class FrmIIS
     Private Sub AddText(ByVal Text As String)
         ' Helper function to add text to the text box
         ' from another thread.
-        m_TextToAdd = Text
-        ' Invoke waits until the UI thread has appended the text, so the field is read before this
-        ' thread sets it again.
-        Me.Invoke(New MethodInvoker(AddressOf AddTextToTextBox))
+        SyncLock m_TextLock
+            m_TextToAdd = Text
+            ' Invoke waits until the UI thread has appended the text, so the field is read before this
+            ' thread sets it again.
+            Me.Invoke(New MethodInvoker(AddressOf AddTextToTextBox))
+        End SyncLock
     End Sub
 
     Private Sub AddTextToTextBox()
@@ -112,8 +115,10 @@ Public Class FrmIIS
     Private Sub AddTextNoEnter(ByVal Text As String)
         ' Helper function to add text to the text box
         ' from another thread. No enter at the end
-        m_TextToAdd = Text
-        Me.Invoke(New MethodInvoker(AddressOf AddTextToTextBoxNoEnter))
+        SyncLock m_TextLock
+            m_TextToAdd = Text
+            Me.Invoke(New MethodInvoker(AddressOf AddTextToTextBoxNoEnter))
+        End SyncLock
     End Sub
 
     Private Sub AddTextToTextBoxNoEnter()
