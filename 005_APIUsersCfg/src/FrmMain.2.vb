@@ -67,15 +67,15 @@ Partial Public Class FrmMain
 
                 ' Re-reads the file just written, so all fields are loaded through the same path
                 ' as an existing file.
-                ReadCFGData()
+                ReadCFGData = ReadCFGData()
             Catch ex As Exception
                 ' If the default settings cannot be written, the application exits instead of
                 ' running without a settings file.
+                ReadCFGData = False
                 Application.Exit()
             End Try
-            ' This branch returns False even after the recursive call above has loaded the freshly
+            ' This branch returns the result of the recursive call above that loaded the freshly
             ' written defaults.
-            ReadCFGData = False
         End If
 
         ' Runs after both branches, so grids and user fields are always reset after a load
@@ -186,8 +186,7 @@ Partial Public Class FrmMain
             Try
                 Try
 
-                    Dim CmdSql As New SQLiteCommand
-                    Dim ConnSql As New SQLiteConnection With {
+                    Using CmdSql As New SQLiteCommand, ConnSql As New SQLiteConnection With {
                         .ConnectionString = strSQLiteConnString
                     }
                     ConnSql.Open()
@@ -219,6 +218,7 @@ Partial Public Class FrmMain
 
                     CmdSql.ExecuteNonQuery()
                     ConnSql.Close()
+                    End Using
 
                 Catch ex As Exception
                     MsgBox(ex.Message)
@@ -233,7 +233,7 @@ Partial Public Class FrmMain
 
     ''' <summary>
     ''' Values go out as raw text, so JWT_EXPIRE_MINUTES is not checked as a number here. Any
-    ''' failure is swallowed without a message.
+    ''' failure is shown in a message.
     ''' </summary>
     Sub SaveWebConfig()
         Try
@@ -255,6 +255,7 @@ Partial Public Class FrmMain
             SetWebConfigValue("API_KEY", API_KEY)
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -564,6 +565,8 @@ Partial Public Class FrmMain
             ConnString = New SQLiteConnection With {
                 .ConnectionString = strSQLiteConnString
             }
+            Using Cmd
+            Using ConnString
             ConnString.Open()
             Cmd.Connection = ConnString
 
@@ -593,6 +596,8 @@ select last_insert_rowid();"
                 SQLiteSaveUser = True
             End If
             ConnString.Close()
+            End Using
+            End Using
 
         Catch ex As Exception
             SQLiteSaveUser = False
