@@ -10,10 +10,9 @@ Partial Public Class FrmMain
     Public Function SQLiteSaveUserSwagger() As Boolean
 
         Dim booResultado As Boolean = False
+        Dim sqlConnection1 As SQLiteConnection = Nothing
+        Dim cmd As New SQLiteCommand
         Try
-
-            Dim sqlConnection1 As New SQLiteConnection()
-            Dim cmd As New SQLiteCommand
 
             sqlConnection1 = New SQLiteConnection With {.ConnectionString = strSQLiteConnString}
             sqlConnection1.Open()
@@ -46,6 +45,9 @@ select last_insert_rowid();"
         Catch ex As Exception
             booResultado = False
             MsgBox(ex.Message)
+        Finally
+            cmd.Dispose()
+            If sqlConnection1 IsNot Nothing Then sqlConnection1.Dispose()
         End Try
         Return booResultado
     End Function
@@ -65,13 +67,14 @@ select last_insert_rowid();"
         Dim cmd As New SQLiteCommand
 
         Dim booResultado As Boolean
+        Dim sqlConnection1 As SQLiteConnection = Nothing
         Try
-            Dim sqlConnection1 As New SQLiteConnection With {.ConnectionString = strSQLiteConnString}
+            sqlConnection1 = New SQLiteConnection With {.ConnectionString = strSQLiteConnString}
             sqlConnection1.Open()
             cmd.Connection = sqlConnection1
-            ' Rows are matched with lower(username) LIKE a lowercased name, so case differences in
-            ' stored names still match. The same pattern rules apply as in SQLiteDeleteUser.
-            Dim strSQL As String = "UPDATE users Set name = @nombre,  email = @correo, role = @role, status = @status, roleid = @roleid, emailConfirmed = @emailConfirmed WHERE lower(username) Like @username;"
+            ' Rows are matched with lower(username) = a lowercased name, so case differences in
+            ' stored names still match. The name is compared exactly, as in SQLiteDeleteUser.
+            Dim strSQL As String = "UPDATE users Set name = @nombre,  email = @correo, role = @role, status = @status, roleid = @roleid, emailConfirmed = @emailConfirmed WHERE lower(username) = @username;"
             cmd.CommandText = strSQL
             cmd.Parameters.Add("@nombre", DbType.String)
             cmd.Parameters("@nombre").Value = TxbName.Text.Trim
@@ -97,6 +100,9 @@ select last_insert_rowid();"
             booResultado = False
             MsgBox(ex.Message)
 
+        Finally
+            cmd.Dispose()
+            If sqlConnection1 IsNot Nothing Then sqlConnection1.Dispose()
         End Try
         Return booResultado
     End Function
@@ -124,7 +130,7 @@ select last_insert_rowid();"
 
             sqlConnection1.Open()
             cmd.Connection = sqlConnection1
-            Dim strSQL As String = "UPDATE users Set password = @password WHERE lower(username) Like @username;"
+            Dim strSQL As String = "UPDATE users Set password = @password WHERE lower(username) = @username;"
             cmd.CommandText = strSQL
             cmd.Parameters.Add("@password", DbType.String)
             ' The reset value matches the "123456" promised in the BtnResetPass_Click confirmation
@@ -153,13 +159,14 @@ select last_insert_rowid();"
 
         Dim cmd As New SQLiteCommand
 
+        Dim sqlConnection1 As SQLiteConnection = Nothing
         Try
-            Dim sqlConnection1 As New SQLiteConnection With {.ConnectionString = strSQLiteConnString}
+            sqlConnection1 = New SQLiteConnection With {.ConnectionString = strSQLiteConnString}
             sqlConnection1.Open()
             cmd.Connection = sqlConnection1
-            ' LIKE treats % and _ in the name as patterns, and SQLite's LIKE ignores ASCII case. A
-            ' name containing those characters can therefore match, and delete, more than one row.
-            Dim strSQL As String = "DELETE FROM users WHERE lower(username) Like @username;"
+            ' The lowercased name is compared exactly against lower(username), so ASCII case is
+            ' ignored and only rows with that name are deleted.
+            Dim strSQL As String = "DELETE FROM users WHERE lower(username) = @username;"
             cmd.CommandText = strSQL
             cmd.Parameters.Add("@username", DbType.String)
             cmd.Parameters("@username").Value = strUser.ToLower
@@ -172,6 +179,9 @@ select last_insert_rowid();"
             MsgBox(ex.Message)
             Return (False)
 
+        Finally
+            cmd.Dispose()
+            If sqlConnection1 IsNot Nothing Then sqlConnection1.Dispose()
         End Try
     End Function
 
@@ -456,8 +466,8 @@ select last_insert_rowid();"
         Try
 
             ' When the database file is missing nothing is written and no message appears.
-            ' Exceptions below are caught without any message, so the success box is the only sign
-            ' of success.
+            ' Exceptions below are shown in a message box, and the success box appears only after
+            ' the write.
             If File.Exists(mStrSQLiteDBFile) Then
 
                 Using conection As New SQLiteConnection(mStrSQLiteConnString)
@@ -501,6 +511,7 @@ select last_insert_rowid();"
                 End Using
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
 
     End Sub

@@ -307,6 +307,25 @@ Public Class FrmMainTests
                End Sub)
     End Sub
 
+    ' Names are matched whole: Borrar Contraseña and Borrar Usuario on cajero_1 leave cajero11.
+    <Fact>
+    Public Sub User_ResetAndDelete_TouchOnlyThatUser()
+        Ui.Run(Sub(dlg)
+                   Using frm As FrmMain = OpenTool(FreshFolder(), dlg)
+                       AddUser(frm, "cajero11")
+                       AddUser(frm, "cajero_1")
+                       Dim other As String = SimpleHash.ComputeHash("otra", "SHA256", Nothing)
+                       Scalar("UPDATE users SET password = '" & other & "'")
+                       ClickUserRow(frm, "cajero_1")
+                       frm.BtnResetPass.PerformClick()
+                       ClickUserRow(frm, "cajero_1")
+                       frm.BtnDel.PerformClick()
+                       Ui.PumpUntil(Function() frm.DgvUsers.Rows.Count = 1)
+                       Assert.Equal(other, CStr(Scalar("SELECT password FROM users WHERE username = 'cajero11'")))
+                   End Using
+               End Sub)
+    End Sub
+
     ' Grabar with an empty user name: the store refuses it, the message shows and the entry stays.
     <Fact>
     Public Sub User_EmptyName_IsRefused()
