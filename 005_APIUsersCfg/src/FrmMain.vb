@@ -159,13 +159,13 @@ Partial Public Class FrmMain
 
         If oXmlDoc IsNot Nothing Then
             Try
-                oXmlDoc.GetElementsByTagName("appSettings")(0).Attributes(KeyToSet).Value = Value
+                Dim keyNode As System.Xml.XmlElement = TryCast(oXmlDoc.SelectSingleNode(String.Format("//appSettings/add[@key='{0}']", KeyToSet)), System.Xml.XmlElement)
 
                 Dim xmlNode As System.Xml.XmlNode = oXmlDoc.SelectSingleNode("//appSettings")
                 If xmlNode IsNot Nothing Then
                     For Each MyNode2 As System.Xml.XmlNode In xmlNode
-                        If CStr(MyNode2.InnerText.Chars(0)) = KeyToSet Then
-                            MyNode2.Attributes(KeyToSet).Value = Value
+                        If MyNode2 Is keyNode Then
+                            keyNode.SetAttribute("value", Value)
                         End If
                     Next
                     ' The file is written back only when an appSettings node exists. Errors before
