@@ -228,7 +228,7 @@ Public Class FrmTokens
 
     Sub Reset_Tokens()
 
-        Dim OraSQLite As New SQLiteConnection
+        Dim OraSQLite As SQLiteConnection = Nothing
         Dim OraQuery As New SQLiteCommand
         Dim OraSql As String = String.Empty
 
@@ -269,7 +269,8 @@ Public Class FrmTokens
 
         Finally
 
-            OraSQLite.Close()
+            OraQuery.Dispose()
+            If OraSQLite IsNot Nothing Then OraSQLite.Dispose()
 
         End Try
 
@@ -309,23 +310,23 @@ Public Class FrmTokens
                         DGVTokens.DataSource = bsData
                         DGVTokensFormat()
 
-                        dtUsers = New DataTable
+                        Dim dtNewUsers As New DataTable
                         strOraSql = "SELECT id, username from users ORDER by id;"
 
                         OraAdapter = New SQLiteDataAdapter(strOraSql, OraSQLite)
-                        Await Task.Run(Function() OraAdapter.Fill(dtUsers))
+                        Await Task.Run(Function() OraAdapter.Fill(dtNewUsers))
 
                         ' Row id 0 is the "All" entry. The filters and Reset_Tokens treat the text
                         ' "0" as "no userid condition".
-                        Dim Row As DataRow = dtUsers.NewRow()
+                        Dim Row As DataRow = dtNewUsers.NewRow()
                         Row("id") = 0
                         Row("username") = "All"
-                        dtUsers.Rows.Add(Row)
+                        dtNewUsers.Rows.Add(Row)
 
-                        dtUsers.DefaultView.Sort = "id ASC"
+                        dtNewUsers.DefaultView.Sort = "id ASC"
                         ' ToTable copies the rows in sorted order, so "All" comes before every
                         ' positive id and index 0 selects it.
-                        dtUsers = dtUsers.DefaultView.ToTable
+                        dtUsers = dtNewUsers.DefaultView.ToTable
 
                         ' Display and value are crossed on purpose: Text shows the numeric id and
                         ' SelectedValue holds the username. The filters and Reset_Tokens read the
@@ -349,14 +350,14 @@ Public Class FrmTokens
                             ChkAll.Checked = False
                             bsData.Filter = Nothing
                         Else
-                            ' CheckState converts to 1 when checked and 0 when unchecked. For user
-                            ' 3 this gives "status = 1 AND userid = 3" or "status = 0 AND userid =
-                            ' 3".
-                            bsData.Filter = "status = " & ChkAll.CheckState & " AND userid = " & strUser
+                            ' For user 3 this gives "status = 1 AND userid = 3" when checked and
+                            ' "userid = 3" when unchecked, as in the checkbox handlers.
+                            bsData.Filter = If(ChkAll.Checked, "status = 1 AND ", "") & "userid = " & strUser
                         End If
 
                     End Using
                 Catch ex As Exception
+                    MsgBox("Error durante lectura de tablas" + vbCrLf + ex.Message)
                 End Try
             End If
         Catch ex As Exception
