@@ -61,8 +61,7 @@ Module Vars
                 ' lowercased input match.
                 myCmd.Parameters.AddWithValue("@username", strUser.ToLower)
 
-                Dim reader As SQLiteDataReader
-                reader = myCmd.ExecuteReader()
+                Using reader As SQLiteDataReader = myCmd.ExecuteReader()
                 If reader.HasRows Then
                     ' If several rows match, the password of the last row read is the one checked.
                     While reader.Read()
@@ -89,11 +88,12 @@ Module Vars
                     mFlgUser = 2
                     ret = False
                 End If
+                End Using
             Catch ex As Exception
                 ret = False
                 mFlgUser = 3
             Finally
-
+                Cmd.Dispose()
             End Try
         Else
             mFlgUser = 2
@@ -124,6 +124,7 @@ Module Vars
                 sw.WriteLine(cfgFileJson)
 
             End Using
+            mReturn = True
         Catch ex As Exception
         Finally
         End Try
@@ -141,7 +142,7 @@ Module Vars
 
         Dim cmd As New SQLiteCommand
         Try
-            Dim sqlcon As New SQLiteConnection With {
+            Using sqlcon As New SQLiteConnection With {
                 .ConnectionString = strSQLiteConnString
             }
             sqlcon.Open()
@@ -154,10 +155,13 @@ Module Vars
             cmd.Parameters("@id").Value = mId
             cmd.ExecuteNonQuery()
             sqlcon.Close()
+            End Using
             ret = True
         Catch ex As Exception
             ret = False
             MsgBox(ex.Message)
+        Finally
+            cmd.Dispose()
         End Try
         Return ret
     End Function
