@@ -41,9 +41,11 @@ Partial Public Class FrmMain
                         dgvFormat(DgvUsers)
                     End Using
                 Catch ex As Exception
+                    System.Windows.Forms.MessageBox.Show("Error loading users: " & ex.Message)
                 End Try
             End If
         Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show("Error loading users: " & ex.Message)
         End Try
     End Sub
 
