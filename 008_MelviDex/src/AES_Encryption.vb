@@ -16,12 +16,16 @@ Public Class AES_Encryption
             aes.GenerateIV()
             aes.Key = sha256.ComputeHash(Encoding.ASCII.GetBytes(key))
             aes.Mode = CipherMode.CBC
-            Dim DESEncrypter As ICryptoTransform = aes.CreateEncryptor()
-            Dim Buffer As Byte() = Encoding.ASCII.GetBytes(plaintext)
-            Dim str = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
-            Return Convert.ToBase64String(aes.IV) & Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            Using DESEncrypter As ICryptoTransform = aes.CreateEncryptor()
+                Dim Buffer As Byte() = Encoding.UTF8.GetBytes(plaintext)
+                Dim str = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+                Return Convert.ToBase64String(aes.IV) & Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            End Using
         Catch ex As Exception
             Return ""
+        Finally
+            aes.Clear()
+            sha256.Clear()
         End Try
     End Function
 
@@ -39,11 +43,15 @@ Public Class AES_Encryption
             aes.Key = sha256.ComputeHash(Encoding.ASCII.GetBytes(key))
             aes.IV = Convert.FromBase64String(iv)
             aes.Mode = CipherMode.CBC
-            Dim DESDecrypter As ICryptoTransform = aes.CreateDecryptor()
-            Dim Buffer As Byte() = Convert.FromBase64String(ciphertext)
-            Return Encoding.ASCII.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            Using DESDecrypter As ICryptoTransform = aes.CreateDecryptor()
+                Dim Buffer As Byte() = Convert.FromBase64String(ciphertext)
+                Return Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            End Using
         Catch ex As Exception
             Return ""
+        Finally
+            aes.Clear()
+            sha256.Clear()
         End Try
     End Function
 
