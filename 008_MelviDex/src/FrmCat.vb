@@ -1,5 +1,7 @@
 Public Class FrmCat
 
+    Private isSavingCat As Boolean
+
     Private Sub FrmCat_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If dtRappiMenuCategory.Rows.Count > 0 Then
@@ -91,6 +93,9 @@ Public Class FrmCat
     ''' save.
     ''' </summary>
     Public Async Sub SaveCat()
+        If isSavingCat Then Return
+        isSavingCat = True
+        Try
         Dim oCat = New RappiMenuCat
 
         If TxbCatId.Text = String.Empty Then
@@ -114,6 +119,9 @@ Public Class FrmCat
             ' one.
             NCatSortingPosition.Value = LastPositionValue() + 1
         End If
+        Finally
+            isSavingCat = False
+        End Try
     End Sub
 
 
