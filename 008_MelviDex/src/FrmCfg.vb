@@ -32,11 +32,10 @@ Public Class FrmCfg
                     TxbPdvServer.Text = Me.DgvSucRappi.Rows(e.RowIndex).Cells("pdvServer").Value
                     TxbIntegrationId.Text = Me.DgvSucRappi.Rows(e.RowIndex).Cells("integrationId").Value
                     TxbName.Text = Me.DgvSucRappi.Rows(e.RowIndex).Cells("name").Value
-                    ' The stored rappiURL and rappiAuth values are used as list positions here. A
-                    ' value outside the list throws, and the catch only logs it, leaving the text
-                    ' boxes already filled.
-                    Me.cboRappiDomains.SelectedIndex = Me.DgvSucRappi.Rows(e.RowIndex).Cells("rappiURL").Value
-                    Me.cboRappiAuthDomains.SelectedIndex = Me.DgvSucRappi.Rows(e.RowIndex).Cells("rappiAuth").Value
+                    ' The stored rappiURL and rappiAuth values are row ids and select the list row
+                    ' with that id.
+                    Me.cboRappiDomains.SelectedValue = Me.DgvSucRappi.Rows(e.RowIndex).Cells("rappiURL").Value
+                    Me.cboRappiAuthDomains.SelectedValue = Me.DgvSucRappi.Rows(e.RowIndex).Cells("rappiAuth").Value
                     BtnWebhook.Enabled = True
                 Catch ex As Exception
                     WriteLog("DgvSucRappi CellClick.", 3, ex)
@@ -127,10 +126,10 @@ Public Class FrmCfg
             ' column.
             mRappiAuth = cboRappiAuthDomains.SelectedIndex
             mRappiURL = cboRappiDomains.SelectedIndex
-            Await SaveStore()
-            ' When bolNoSuc is set, the flag is cleared and the form closes once SaveStore
-            ' returns.
-            If bolNoSuc Then
+            Dim bolSaved As Boolean = Await SaveStore()
+            ' When bolNoSuc is set and SaveStore succeeds, the flag is cleared and the form
+            ' closes.
+            If bolSaved AndAlso bolNoSuc Then
                 bolNoSuc = False
                 Close()
             End If
