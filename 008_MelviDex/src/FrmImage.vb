@@ -51,10 +51,11 @@ Public Class FrmImage
         p.AddArc(New Rectangle(btn.Width - 20, 0, 20, 20), -90, 90)
         p.AddLine(btn.Width, 20, btn.Width, btn.Height - 10)
         p.AddArc(New Rectangle(btn.Width - 25, btn.Height - 25, 25, 25), 0, 90)
-        p.AddLine(btn.Width - 10, btn.Width, 20, btn.Height)
+        p.AddLine(btn.Width - 10, btn.Height, 20, btn.Height)
         p.AddArc(New Rectangle(0, btn.Height - 20, 20, 20), 90, 90)
         p.CloseFigure()
         btn.Region = New Region(p)
+        p.Dispose()
     End Sub
     Public Sub RearrangeButtons()
 
