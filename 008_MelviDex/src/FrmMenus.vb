@@ -201,7 +201,7 @@ Public Class FrmMenus
         mIntCurSuc = CboStore.SelectedValue
         mStoreName = CboStore.Text
         mRappiMenuName = rapMenu.menuName
-        mRappiMenuDate = rapMenu.date
+        mRappiMenuDate = TimeZoneInfo.ConvertTimeFromUtc(rapMenu.date, TimeZoneInfo.Local).ToString("yyyy-MM-dd HH:mm:ss")
         Close()
     End Sub
 End Class
