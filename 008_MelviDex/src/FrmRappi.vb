@@ -408,7 +408,7 @@ Public Class FrmRappi
 
             Dim delRow As Object = Nothing
 
-            For Each dr2Del As DataRow In dtRappiMenuItems.Select("item.sku LIKE '" & item.sku & "' AND item.category.id = '" & item.category.id & "'")
+            For Each dr2Del As DataRow In dtRappiMenuItems.Select("item.sku = '" & Replace(item.sku, "'", "''") & "' AND item.category.id = '" & item.category.id & "'")
                 delRow = dr2Del("item.id")
                 dr2Del.Delete()
             Next
@@ -439,9 +439,10 @@ Public Class FrmRappi
                 item.maxLimit,
                 item.category.name,
                 item.category.sortingPosition,
-                item.children.Count)
+                If(item.children Is Nothing, 0, item.children.Count))
         Catch ex As Exception
             dgvIndex = dgvIndex
+            WriteLog("AddToDT.", 3, ex)
 
         End Try
 
@@ -765,8 +766,8 @@ Public Class FrmRappi
         NMaxQty.Value = 0
         TxbName.Text = String.Empty
         TxbDescr.Text = String.Empty
-        cboStock.Text = 0
-        cboType.Text = 0
+        cboStock.SelectedIndex = 0
+        cboType.SelectedIndex = 0
         TxbPrice.Text = String.Empty
         TxbImgURL.Text = String.Empty
         ChkDateFrom.Checked = False
@@ -788,10 +789,11 @@ Public Class FrmRappi
         bolRestart = False
         Dim frmMenuList As New FrmMenus
         frmMenuList.ShowDialog()
-        ' Application.Exit returns to this method, so the menu load below still starts while the
-        ' application shuts down.
+        ' Application.Exit returns to this method, so it returns at once to keep the menu load
+        ' below from starting while the application shuts down.
         If bolRestart Then
             Application.Exit()
+            Return
         End If
 
         Await LoadRappiMenuMSSQL(mRappiMenuId)
@@ -861,6 +863,8 @@ Public Class FrmRappi
     ''' </summary>
     Public Async Sub RappiMenuJsontoObj(menu As String)
         Dim menuItem As ItemRappiMenu
+        Dim dtPrev As DataTable = dtRappiMenuItems
+        Dim bsPrev As BindingSource = bsRappiMenuItems
         Try
             dtRappiMenuItems = New DataTable
             bsRappiMenuItems = New BindingSource
@@ -902,6 +906,12 @@ Public Class FrmRappi
             DgvMenuRappi.Refresh()
             DgvMenuRappi.ClearSelection()
         Catch ex As Exception
+            WriteLog("RappiMenuJsontoObj.", 3, ex)
+            dtRappiMenuItems = dtPrev
+            bsRappiMenuItems = bsPrev
+            DgvMenuRappi.DataSource = bsRappiMenuItems
+            DgvFormat(DgvMenuRappi)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
