@@ -476,9 +476,9 @@ Module Rappi_API_v2
                     Dim responseContent = response.Content.ReadAsStringAsync().Result
                     mStrResponseMessageError = responseContent
 
-                    mResponseJSON = JsonConvert.DeserializeObject(Of Object)(responseContent).ToString()
+                    mResponseJSON = JsonConvert.DeserializeObject(Of Object)(responseContent)?.ToString()
 
-                    response_object = JsonConvert.DeserializeObject(Of Rappi_Webhook_Delete_Response)(responseContent)
+                    response_object = If(JsonConvert.DeserializeObject(Of Rappi_Webhook_Delete_Response)(responseContent), New Rappi_Webhook_Delete_Response())
 
                     WriteLog($"DELETE Webhook Response:{vbCrLf}{mResponseJSON}", dmsgType.Informativo, Nothing)
 
@@ -493,6 +493,7 @@ Module Rappi_API_v2
             End If
 
         Catch ex As Exception
+            WriteLog($"Error DELETEWebhook.", dmsgType.Error, ex)
         End Try
 
         Return response_object
@@ -676,7 +677,7 @@ Module Rappi_API_v2
             End If
 
         Catch ex As Exception
-
+            WriteLog($"Error GetRappiMenu.", dmsgType.Error, ex)
         End Try
 
         Return responseFinal
@@ -817,8 +818,10 @@ Module Rappi_API_v2
                 End Try
             End If
 
-            responseAccess = JsonConvert.DeserializeObject(Of Rappi_Access_Token_Response)(mRappiAccessTokenJSON)
-            responseAccess.expires = mRappiAccessTokenExpirationDate
+            If Not String.IsNullOrEmpty(mRappiAccessTokenJSON) Then
+                responseAccess = JsonConvert.DeserializeObject(Of Rappi_Access_Token_Response)(mRappiAccessTokenJSON)
+                responseAccess.expires = mRappiAccessTokenExpirationDate
+            End If
 
         End If
 
