@@ -24,8 +24,8 @@ Module VarsFuncRappi_Generic
         Dim mSQL As String = String.Empty
         ' This creates the folder on the client machine. The xp_create_subdir call below creates
         ' it on the SQL Server host, which may be a different machine.
-        IO.Directory.CreateDirectory("C:\SierraBD\Svc")
         Try
+            IO.Directory.CreateDirectory("C:\SierraBD\Svc")
             ' The whole CREATE/ALTER block runs only when BDDel is absent. An existing database
             ' keeps its own options, including the RECOVERY SIMPLE and RECURSIVE_TRIGGERS OFF
             ' settings set here.
@@ -347,10 +347,10 @@ CREATE TRIGGER tgr_lastUpdate_UTC
    AFTER UPDATE
 AS
 BEGIN
+    SET NOCOUNT ON;
     UPDATE dbo.orders
     SET lastUpdate_UTC = GETUTCDATE()
     WHERE orderid IN (SELECT DISTINCT orderid FROM inserted)
-   SET NOCOUNT ON;
 END;
 "
                 mBDDelSQLCmd.CommandText = mSQL
