@@ -155,11 +155,11 @@ Partial Module VarsFuncsRappi
 
         Try
 
-            ' Returns 1 when no category with this name exists and a row is inserted. Otherwise it
-            ' updates the row whose id is @id and returns 0; the name check and the update key are
-            ' different columns.
+            ' Returns 1 when no category with this id or name exists and a row is inserted. Otherwise it
+            ' updates the row whose id is @id and returns 0; the existence check also matches on name,
+            ' while the update key is the id alone.
             Dim Qry As String = "
-IF NOT EXISTS (SELECT * FROM rappiMenusCategories WHERE name = @name)
+IF NOT EXISTS (SELECT * FROM rappiMenusCategories WHERE id = @id OR name = @name)
 BEGIN
 INSERT INTO rappiMenusCategories (rappiId, name, sortingPosition) VALUES (@rappiId, @name, @sortingPosition)
 SELECT 1;
