@@ -46,7 +46,7 @@ Partial Module VarsFuncsRappi
     Public Async Function DeleteStoreMSSQLDB(storeId As Integer) As Task(Of Boolean)
         Const cnsFuncName As String = "DeleteStoreMSSQLDB"
         Dim objSqlcomm As New SqlClient.SqlCommand
-        Dim objSqlConn As SqlClient.SqlConnection
+        Dim objSqlConn As SqlClient.SqlConnection = Nothing
         Dim sSQL As String
 
         ' Unlike DeleteWebhookMSSQL, this does not check that BDDel exists first. A missing
@@ -69,6 +69,9 @@ Partial Module VarsFuncsRappi
         Catch ex As Exception
             WriteLog("Error Delete DeleteStoreMSSQLDB.", 3, ex)
             Return False
+        Finally
+            objSqlcomm.Dispose()
+            objSqlConn?.Dispose()
         End Try
     End Function
 
