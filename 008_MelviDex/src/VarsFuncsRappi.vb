@@ -124,9 +124,9 @@ Partial Module VarsFuncsRappi
             ' nothing for it.
             logger = LogManager.GetLogger("SierraPdv_Deliveries_Appender")
 
-
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
 
@@ -262,7 +262,7 @@ Partial Module VarsFuncsRappi
         'Actualizamos la BD
         Try
 
-            Dim ConnSQLlite As New SQLiteConnection With {
+            Using ConnSQLlite As New SQLiteConnection With {
                 .ConnectionString = mSQLiteDataDBConnString
             }
             ConnSQLlite.Open()
@@ -299,6 +299,7 @@ Partial Module VarsFuncsRappi
 
             ConnSQLlite.Close()
             Return True
+            End Using
         Catch ex As Exception
             WriteLog("Modding SQLiteDB.", 3, ex)
             Return False
@@ -310,7 +311,7 @@ Partial Module VarsFuncsRappi
         Try
             Dim str_sql As String
 
-            Dim ConnSQLlite As New SQLiteConnection With {
+            Using ConnSQLlite As New SQLiteConnection With {
                 .ConnectionString = mSQLiteDataDBConnString
             }
             ConnSQLlite.Open()
@@ -339,6 +340,7 @@ Partial Module VarsFuncsRappi
             ConnSQLlite.Close()
 
             Return True
+            End Using
         Catch ex As Exception
             WriteLog("Error writing SaveAppServerSQLite.", 3, ex)
             Return False
@@ -350,7 +352,7 @@ Partial Module VarsFuncsRappi
         Try
             Dim str_sql As String
 
-            Dim ConnSQLlite As New SQLiteConnection With {
+            Using ConnSQLlite As New SQLiteConnection With {
                 .ConnectionString = mSQLiteDataDBConnString
             }
             ConnSQLlite.Open()
@@ -395,6 +397,7 @@ Partial Module VarsFuncsRappi
             ConnSQLlite.Close()
 
             Return True
+            End Using
         Catch ex As Exception
             WriteLog("Error saving SaveStoreSQLiteDB.", 3, ex)
             Return False
@@ -458,9 +461,8 @@ DROP DATABASE [" & strDatabase & "];
             Using oSqlConn As New SqlClient.SqlConnection(strConnectathon)
                 oSqlConn.Open()
                 Using oSqlComm As New SqlClient.SqlCommand(strQuery, oSqlConn)
-                    Using oSqlDataReader As SqlClient.SqlDataReader = oSqlComm.ExecuteReader
-                        bolData = oSqlDataReader.HasRows
-                    End Using
+                    oSqlComm.ExecuteNonQuery()
+                    bolData = True
                 End Using
                 oSqlConn.Close()
             End Using
@@ -484,7 +486,7 @@ DROP DATABASE [" & strDatabase & "];
 
             ' mStrBDDelConn must be set before this is called, or Open throws and False is
             ' returned.
-            Dim ConnMSSQL As New SqlConnection With {
+            Using ConnMSSQL As New SqlConnection With {
                 .ConnectionString = mStrBDDelConn
             }
             ConnMSSQL.Open()
@@ -503,6 +505,7 @@ DROP DATABASE [" & strDatabase & "];
             ConnMSSQL.Close()
 
             Return True
+            End Using
         Catch ex As Exception
             WriteLog("Error Delete DeleteCategoryMenuMSSQL.", 3, ex)
             Return False
