@@ -6,7 +6,7 @@ Module dataReaderExtensions
             If IsDBNull(reader.Item(fieldName)) Then Return String.Empty
             Return CType(reader.Item(fieldName), String)
         Catch ex As Exception
-            Return String.Empty
+            Throw
         End Try
     End Function
 
