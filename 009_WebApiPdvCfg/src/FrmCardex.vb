@@ -139,7 +139,7 @@ Public Class FrmCardex
             Case 0
                 ' Indexes 1, 3 and 5 are fecha, fechaWeb and fechaPdv, following the column order
                 ' of the GetRequests SELECT. Reordering that query means changing these numbers.
-                If e.ColumnIndex = 1 OrElse e.ColumnIndex = 3 OrElse e.ColumnIndex = 5 Then
+                If (e.ColumnIndex = 1 OrElse e.ColumnIndex = 3 OrElse e.ColumnIndex = 5) AndAlso e.Value IsNot Nothing AndAlso Not IsDBNull(e.Value) Then
                     Dim dt As DateTime = CDate(e.Value)
                     Select Case dt.Kind
                         ' SQLite datetime() returns text with no zone, so an Unspecified kind is
@@ -224,6 +224,7 @@ Public Class FrmCardex
                     Call DGVTokensFormat()
                 End Using
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
 
             End Try
         Catch ex As Exception
@@ -269,6 +270,7 @@ Public Class FrmCardex
                     Call DGVTokensFormat()
                 End Using
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
 
             End Try
         Catch ex As Exception
