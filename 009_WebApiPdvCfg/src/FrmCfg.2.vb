@@ -159,10 +159,10 @@ Partial Public Class FrmCfg
         Vars.mIntCfdiVer = CInt(CboCfdiVer.SelectedValue)
         Vars.mBolSaveUploadRepsFiles = ChkUploadRepsFiles.CheckState
         Vars.mBolPdvApiServerSignOn = ChkPdvApiServerSignOn.CheckState
-        ' The text is converted to Integer implicitly, so "30" stores 30 but a blank or
-        ' non-numeric box throws InvalidCastException. This line sits before the Try, so the
-        ' exception leaves SaveData with the earlier Vars already changed and nothing written.
-        Vars.mIntSQLTimeOut = TxbSQLTimeout.Text.Trim
+        ' The text is parsed as Integer, so "30" stores 30 while a blank or non-numeric box
+        ' keeps the previous value.
+        Dim intSQLTimeOut As Integer
+        If Integer.TryParse(TxbSQLTimeout.Text.Trim, intSQLTimeOut) Then Vars.mIntSQLTimeOut = intSQLTimeOut
         Vars.mBolSaveDailyStats = ChkDailyStats.CheckState
         Vars.mBolRfcOnlyErrorCode = ChkRfcErrorMsg.CheckState
 
