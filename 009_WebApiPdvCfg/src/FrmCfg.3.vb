@@ -176,7 +176,7 @@ Partial Public Class FrmCfg
                 TxbTask.Text = "No se encuentra tarea programada."
             End If
         Catch ex As Exception
-
+            TxbTask.Text = ex.Message
         End Try
     End Sub
 
@@ -546,6 +546,8 @@ Partial Public Class FrmCfg
                 WriteErrorLog("Error VerificaServicioFRC /api/test Exception. - " & ex.Message, False, Nothing)
                 MsgBox("Error en servicio Tomcat - " & ex.InnerException.Message)
                 tomcatURL = String.Empty
+            Finally
+                client.Dispose()
             End Try
 
         Catch ex As Exception
