@@ -157,6 +157,9 @@ Public Class FrmPdvData
     Private Async Sub FrmPdvData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' 0 selects the point-of-sale database and any other value the app database. Each app
         ' button sits at the same spot as a point-of-sale button, so only one set may be visible.
+        For Each btn As Control In {BtnPOS, BtnEmp, BtnPlu, BtnTpo, BtnUsuarios, BtnGiftcards, BtnRewards}
+            btn.Visible = False
+        Next
         If Me.intType = 0 Then
             ' Binding waits for the queries, so the grid is bound only after every table is
             ' filled. Because this handler is Async Sub, the form shows with an empty grid until
@@ -241,6 +244,7 @@ Public Class FrmPdvData
             Me.dtTpo = SubsFunc_Generic.Trim_Datatable(Me.dtTpo)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         Return Result
@@ -287,6 +291,7 @@ Public Class FrmPdvData
 
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         Return Result
