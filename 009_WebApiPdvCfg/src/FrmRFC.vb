@@ -174,8 +174,8 @@ Public Class FrmRFC
 
             ' Fill appends rows to a table, so fresh tables keep a repeated load from duplicating
             ' either catalog.
-            _dtRegimenFiscal = New DataTable
-            _dtUsoCfdi = New DataTable
+            Dim dtRegimenFiscal As New DataTable
+            Dim dtUsoCfdi As New DataTable
 
             ' The shared Vars.strSQLQuery is overwritten for each catalog; each adapter takes the
             ' text when it is built.
@@ -186,22 +186,23 @@ Public Class FrmRFC
                 Dim regimenAdapter As New SQLiteDataAdapter(Vars.strSQLQuery, sqLiteConnection)
                 ' Task.Run keeps the fill off the UI thread, and the Await finishes before the
                 ' Using disposes the connection.
-                Await Task.Run(New Func(Of Integer)(Function() regimenAdapter.Fill(_dtRegimenFiscal)))
+                Await Task.Run(New Func(Of Integer)(Function() regimenAdapter.Fill(dtRegimenFiscal)))
             End Using
 
             Vars.strSQLQuery = "SELECT * FROM c_UsoCFDI"
 
             Using sqLiteConnection As New SQLiteConnection(Vars.mStrSQLiteDataDBConnString)
                 Dim usoCfdiAdapter As New SQLiteDataAdapter(Vars.strSQLQuery, sqLiteConnection)
-                Await Task.Run(New Func(Of Integer)(Function() usoCfdiAdapter.Fill(_dtUsoCfdi)))
+                Await Task.Run(New Func(Of Integer)(Function() usoCfdiAdapter.Fill(dtUsoCfdi)))
             End Using
 
             ' The returned tables replace the fields, so later LoadRegimenFiscal and LoadUsoCFDI
             ' calls bind the trimmed tables.
-            _dtUsoCfdi = SubsFunc_Generic.Trim_Datatable(_dtUsoCfdi)
-            _dtRegimenFiscal = SubsFunc_Generic.Trim_Datatable(_dtRegimenFiscal)
+            _dtUsoCfdi = SubsFunc_Generic.Trim_Datatable(dtUsoCfdi)
+            _dtRegimenFiscal = SubsFunc_Generic.Trim_Datatable(dtRegimenFiscal)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
 
         End Try
