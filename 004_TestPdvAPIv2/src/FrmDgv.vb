@@ -296,7 +296,10 @@ Public Class FrmDgv
 
     Private Sub Button12_Click(sender As Object, e As EventArgs) Handles Button12.Click
         ' Both confirm paths raise FrmMain.Flag and reset the keypad, so the next pick defaults to
-        ' quantity 1. mStrPluAdd keeps what the last row click set.
+        ' quantity 1. Here mStrPluAdd is rebuilt from the selected row and the typed quantity.
+        If DGVData.SelectedRows.Count = 0 Then Exit Sub
+        DGVData_CellClick(DGVData, Nothing)
+        DGVData.ClearSelection()
         FrmMain.Flag = True
         strCant = String.Empty
         LblCant.Text = String.Empty
