@@ -407,7 +407,7 @@ Public Class FrmMain
                         ' Floor(12000 × 0.25) = 3000 cents, so the payment is 30.00 + 1 = 31.00
                         ' and 89.00 remains.
                         decPago = CDec(Math.Floor(CSng(decReserva * 100 - 1 + 1) * Rnd()) / 100) + 1
-                        decPagos(irPago) = decPago
+                        decPagos(irPago) = Math.Min(decPago, decReserva)
                         decReserva -= decPagos(irPago)
                     Next irPago
                     ' The last payment takes whatever remains, so the payments always add up to
@@ -557,7 +557,7 @@ Public Class FrmMain
     Public Function OrderPOST(orderData As String) As String
         Try
             GetValidationTokens()
-            Dim client = New HttpClient()
+            Using client = New HttpClient()
             client.BaseAddress = New Uri(mStrWebApiSvr + "/ordenar")
 
             client.DefaultRequestHeaders.Accept.Clear()
@@ -577,6 +577,7 @@ Public Class FrmMain
             Dim strRespuesta = If(response.IsSuccessStatusCode, result, result)
 
             Return strRespuesta
+            End Using
         Catch we As WebException
             Return we.Message
         End Try
@@ -685,7 +686,11 @@ Public Class FrmMain
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles BtnSend.Click
-        SendData()
+        Try
+            SendData()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Private Sub ChkIvaInc_CheckedChanged(sender As Object, e As EventArgs) Handles ChkIvaInc.CheckedChanged
@@ -818,9 +823,8 @@ Public Class FrmMain
 
             Dim tokenTime As DateTime = currentTime.Add(addTime)
 
-            ' The token counts as expired only when the current UTC time is more than 30 seconds
-            ' past its expiry.
-            If DateTime.UtcNow.AddSeconds(-30) > tokenTime Then
+            ' The token counts as expired from 30 seconds before its expiry time.
+            If DateTime.UtcNow.AddSeconds(30) > tokenTime Then
 
                 Dim tknRsp As TokenResponse = New TokenResponse
                 ' The refresh token is tried first; only if that fails does the code log in again
@@ -884,7 +888,7 @@ Public Class FrmMain
         Try
             GetValidationTokens()
             LstAddText("Leyendo TiposVta")
-            Dim client As New HttpClient()
+            Using client As New HttpClient()
             client.BaseAddress = New Uri(mStrWebApiSvr + "/gettpovta")
             With client
                 .DefaultRequestHeaders.Accept.Clear()
@@ -922,7 +926,10 @@ Public Class FrmMain
                 End If
             Catch ex As HttpRequestException
                 LstAddText(ex.InnerException.Message)
+            Catch ex As Exception
+                LstAddText(ex.Message)
             End Try
+            End Using
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
                 Using stream = ex.Response.GetResponseStream()
@@ -942,7 +949,7 @@ Public Class FrmMain
         Try
             GetValidationTokens()
             LstAddText("Leyendo PLUs")
-            Dim client As New HttpClient()
+            Using client As New HttpClient()
             client.BaseAddress = New Uri(mStrWebApiSvr + "/getplus")
             With client
                 .DefaultRequestHeaders.Accept.Clear()
@@ -990,7 +997,10 @@ Public Class FrmMain
                 End If
             Catch ex As HttpRequestException
                 LstAddText(ex.InnerException.Message)
+            Catch ex As Exception
+                LstAddText(ex.Message)
             End Try
+            End Using
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
                 Using stream = ex.Response.GetResponseStream()
@@ -1010,7 +1020,7 @@ Public Class FrmMain
         Try
             GetValidationTokens()
             LstAddText("Leyendo TablaIva")
-            Dim client As New HttpClient()
+            Using client As New HttpClient()
             client.BaseAddress = New Uri(mStrWebApiSvr + "/gettabiva")
             With client
                 .DefaultRequestHeaders.Accept.Clear()
@@ -1045,7 +1055,10 @@ Public Class FrmMain
                 End If
             Catch ex As HttpRequestException
                 LstAddText(ex.InnerException.Message)
+            Catch ex As Exception
+                LstAddText(ex.Message)
             End Try
+            End Using
         Catch ex As WebException
             If ex.Response IsNot Nothing AndAlso ex.Response.ContentLength <> 0 Then
                 Using stream = ex.Response.GetResponseStream()
