@@ -75,6 +75,11 @@ Public Class AuthorizeAttribute
 
     Public Overrides Sub OnAuthorization(ByVal actionContext As HttpActionContext)
 
+        If actionContext.ActionDescriptor.GetCustomAttributes(Of System.Web.Http.AllowAnonymousAttribute)().Any() OrElse
+           actionContext.ControllerContext.ControllerDescriptor.GetCustomAttributes(Of System.Web.Http.AllowAnonymousAttribute)().Any() Then
+            Return
+        End If
+
         'Validar que la solicitud es autorizada.
         If Not IsAuthorized(actionContext) Then
             HandleUnauthorizedRequest(actionContext)
