@@ -130,8 +130,8 @@ Namespace Controllers
 
             ' A non-numeric report gets a 400 with no body. This happens before token validation
             ' and before any logging. IsNumeric also accepts "1.5", which CInt rounds to 2. A
-            ' numeric value outside Integer range makes CInt throw.
-            If IsNumeric(report) Then
+            ' numeric value outside Integer range also gets the 400.
+            If IsNumeric(report) AndAlso Math.Round(CDbl(report)) >= Integer.MinValue AndAlso Math.Round(CDbl(report)) <= Integer.MaxValue Then
                 _report = CInt(report)
             Else
                 Dim _resperr As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)

@@ -287,7 +287,7 @@ Namespace Controllers
             ' A non-numeric report returns 400 here, before the session id exists, so nothing is
             ' validated or logged for it. Numeric input is converted with CInt, which rounds, so
             ' "2.5" asks for report 2.
-            If IsNumeric(reporte) Then
+            If IsNumeric(reporte) AndAlso Math.Round(CDbl(reporte)) >= Integer.MinValue AndAlso Math.Round(CDbl(reporte)) <= Integer.MaxValue Then
                 b_reporte = CInt(reporte)
             Else
                 Dim eventB As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)
