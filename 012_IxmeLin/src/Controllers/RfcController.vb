@@ -172,6 +172,7 @@ Namespace Controllers
         <HttpGet>
         <Global.IxmeLin.IxmeLin.SwaggerProduces("text/plain")>
         <OverrideAuthorization>
+        <Authorize(Roles:="admins")>
         Public Function GetAllTicketsTxt(Optional count As String = "100") As IHttpActionResult
 
             Dim mStrSessionId As String = Guid.NewGuid().ToString() 'Nueva sesion
