@@ -56,7 +56,7 @@ Namespace Controllers
                 _Response = Request.CreateResponse(HttpStatusCode.OK)
                 _Response.Content = New StringContent(mStrItem, System.Text.Encoding.UTF8, "application/json")
             End If
-            _Response.Headers.Location = New Uri(Request.RequestUri.ToString() & "/" & folio)
+            _Response.Headers.Location = Request.RequestUri
 
             Return ResponseMessage(_Response)
         End Function
