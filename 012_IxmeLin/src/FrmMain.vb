@@ -145,7 +145,7 @@ Public Class FrmMain
             ' port first.
             Dim myNetshCMD As String = "/c netsh http add sslcert ipport=0.0.0.0:" & basePort & " certhash=" & myCertThumbprint.ToUpper() & " appid={" & myGUID & "}"
 
-            Dim myCMDproc As Process = New Process()
+            Using myCMDproc As Process = New Process()
 
             myCMDproc.StartInfo.FileName = "cmd.exe"
             myCMDproc.StartInfo.Arguments = myNetshCMD
@@ -166,6 +166,7 @@ Public Class FrmMain
             myCMDproc.WaitForExit()
 
             MsgBox("Output:" + vbCrLf + Output + vbCrLf + "Error:" + vbCrLf + Errors)
+            End Using
 
         Catch ex As Exception
             MsgBox(ex.Message)
