@@ -26,7 +26,7 @@ Namespace IxmeLin
                 ' Path keys start with "/" and omit the query, e.g. "api/items?id={id}" is looked
                 ' up as "/api/items".
                 Dim relativePath As String = "/" & ApiDescriptionExtensions.RelativePathSansQueryString(apiDescription)
-                If selectedPaths.Any(Function(p) String.Equals(p.Key, relativePath)) Then
+                If selectedPaths.Any(Function(p) String.Equals(p.Key, relativePath)) AndAlso Not swaggerDoc.paths.ContainsKey(relativePath) Then
                     swaggerDoc.paths.Add(selectedPaths.FirstOrDefault(Function(p) String.Equals(p.Key, relativePath)))
                 End If
             Next
