@@ -125,17 +125,21 @@ UPDATE swagger SET lastaccess = @lastaccess, lastipaddr = @ipaddr WHERE lower(us
                         '  grap the Base64 string
                         Dim token As String = authToken.Split(" "c)(1)?.Trim
                         ' Base64 decode
-                        Dim tokenEncoded As String = Encoding.UTF8.GetString(Convert.FromBase64String(token))
+                        Dim tokenEncoded As String = String.Empty
+                        Try
+                            tokenEncoded = Encoding.UTF8.GetString(Convert.FromBase64String(token))
+                        Catch ex As FormatException
+                        End Try
                         ' .. and split at the first ":" 
                         Dim usernameAndPassword = tokenEncoded.Split(New Char() {":"c}, 2)
                         ' Splitting into at most two parts keeps any ":" inside the password:
                         ' "bob:a:b" gives name "bob" and pass "a:b".
                         Dim name As String = usernameAndPassword(0)
-                        Dim pass As String = usernameAndPassword(1)
+                        Dim pass As String = If(usernameAndPassword.Length > 1, usernameAndPassword(1), String.Empty)
                         ' Kept outside the If so the 401 log entry records the attempted username.
                         username = name
                         password = pass
-                        If IsAuthorized(name, pass) Then
+                        If usernameAndPassword.Length > 1 AndAlso IsAuthorized(name, pass) Then
                             '--add IxmeLin Log
                             '----------------------------------------------------------------------------
                             '[/swagger/api]((HTTP/1.1 202 - Accepted (), login in swagger from clientip)
