@@ -188,15 +188,17 @@ Public Class GiftCardsTests
         Assert.Equal("201", resp.Content.ReadAsStringAsync().Result)
     End Sub
 
-    ' The app's user, gift card and reward card are deleted from BDApp, named by Cfg\BDApp.cfg.
+    ' The app's user, gift card and reward card are deleted from BDApp, named by Cfg\BDApp.cfg;
+    ' a delete without a token is refused.
     <Fact>
     Public Sub AppData_DeleteUserAndCards()
         Dim cfg = mPathWEBAPI & "Cfg\BDApp.cfg"
         Directory.CreateDirectory(mPathWEBAPI & "Cfg")
         File.WriteAllText(cfg, s.SqlServer)
         Try
+            Assert.Equal(HttpStatusCode.Unauthorized, s.Send(HttpMethod.Delete, "appusr/app71@example.com").StatusCode)
             For Each route In {"appusr/app71@example.com", "appcer/710009", "apprec/710019"}
-                Dim resp = s.Send(HttpMethod.Delete, route)
+                Dim resp = s.Send(HttpMethod.Delete, route, token)
                 Assert.True(resp.StatusCode = HttpStatusCode.OK, route & ": " & resp.Content.ReadAsStringAsync().Result)
             Next
             Assert.Equal(0, CInt(s.Scalar("BDApp", "SELECT COUNT(*) FROM users WHERE email = 'app71@example.com'")))

@@ -14,6 +14,7 @@ Namespace Controllers
     <SwaggerResponse(HttpStatusCode.BadRequest, "Error en solicitud.")>
     <SwaggerResponse(HttpStatusCode.InternalServerError, "Error de aplicacion interno.")>
     <OverrideAuthorization>
+    <Authorize>
     <ApiExplorerSettings(IgnoreApi:=True)>
     Public Class BDAppController
         Inherits ApiController
