@@ -284,7 +284,7 @@ Namespace Controllers
             Dim strCuenta = Await (New CalraRen.BackendPdv).PostEmpleadosLog(serialized, 1, clientIp, nrdmSessionId, strRequestPath, strRequestMethod)
             Dim response As HttpResponseMessage
 
-            If strCuenta.Contains("El tablero solicitado no fue encontrado") Then
+            If strCuenta.Contains("no fue encontrado") Then
                 response = Request.CreateResponse(HttpStatusCode.NotFound)
                 response.Headers.Add("Connection", "close")
             Else
