@@ -300,14 +300,12 @@ Namespace Controllers
                 resp = Request.CreateResponse(HttpStatusCode.OK)
                 usrStr = JsonConvert.SerializeObject(New With {.message = "Se libera concurrencia exitosamente."}, Formatting.Indented)
             Else
+                ' A reply that matches none of the codes is returned as 404, as in login and logoff.
+                resp = Request.CreateResponse(HttpStatusCode.NotFound)
                 usrStr = JsonConvert.SerializeObject(New With {.message = "..."}, Formatting.Indented)
             End If
 
-            ' Every outcome, including the 500 branches and the unmatched case, is sent as 200 OK
-            ' because this line replaces the response chosen above. Only the message text tells
-            ' the caller what happened. The Else branch leaves resp unassigned and relies on this
-            ' line.
-            resp = Request.CreateResponse(HttpStatusCode.OK)
+            ' Each outcome is sent with the status chosen above, along with its message text.
             resp.Content = New StringContent(usrStr, Text.Encoding.UTF8, "application/json")
             Return Me.ResponseMessage(resp)
         End Function
