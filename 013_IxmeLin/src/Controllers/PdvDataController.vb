@@ -76,9 +76,9 @@ Public Class PdvDataController
         ' Route values are checked before the user is validated, so a malformed value gets a 400
         ' without any credential check. cliente is normalized to 6 digits, so "42" becomes
         ' "000042".
-        If IsNumeric(cliente) Then
-            Dim num As Integer = CInt(cliente)
-            cliente = num.ToString().PadLeft(6, "0")
+        Dim numCliente As Integer
+        If IsNumeric(cliente) AndAlso Integer.TryParse(cliente, numCliente) Then
+            cliente = numCliente.ToString().PadLeft(6, "0")
         Else
             WriteUploadActivityLog("SessionID: " & sessionId & " -- " & ipAddress & " -- " & "ERROR REQUEST POST uploadData --> client: " & cliente & " sucursal: " & sucursal & ".", 1)
             Dim responseError As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)
@@ -88,9 +88,9 @@ Public Class PdvDataController
 
         ' sucursal is normalized to 3 digits, so "7" becomes "007". The error log shows cliente
         ' already padded.
-        If IsNumeric(sucursal) Then
-            Dim num As Integer = CInt(sucursal)
-            sucursal = num.ToString().PadLeft(3, "0")
+        Dim numSucursal As Integer
+        If IsNumeric(sucursal) AndAlso Integer.TryParse(sucursal, numSucursal) AndAlso numSucursal >= 0 Then
+            sucursal = numSucursal.ToString().PadLeft(3, "0")
         Else
             WriteUploadActivityLog("SessionID: " & sessionId & " -- " & ipAddress & " -- " & "ERROR REQUEST POST uploadData --> sucursal: " & sucursal & " cliente: " & cliente & ".", 1)
             Dim responseError As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)
@@ -180,9 +180,9 @@ Public Class PdvDataController
             Return ResponseMessage(responseError)
         End If
 
-        If IsNumeric(cliente) Then
-            Dim num As Integer = CInt(cliente)
-            cliente = num.ToString().PadLeft(6, "0")
+        Dim numCliente As Integer
+        If IsNumeric(cliente) AndAlso Integer.TryParse(cliente, numCliente) Then
+            cliente = numCliente.ToString().PadLeft(6, "0")
         Else
             WriteUploadActivityLog("SessionID: " & sessionId & " -- " & ipAddress & " -- " & "ERROR REQUEST GET Data ==> client: " & cliente & " sucursal: " & sucursal & " fecha: " & fecha & ".", 1)
             Dim responseError As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)
@@ -190,9 +190,9 @@ Public Class PdvDataController
             Return ResponseMessage(responseError)
         End If
 
-        If IsNumeric(sucursal) Then
-            Dim num As Integer = CInt(sucursal)
-            sucursal = num.ToString().PadLeft(3, "0")
+        Dim numSucursal As Integer
+        If IsNumeric(sucursal) AndAlso Integer.TryParse(sucursal, numSucursal) AndAlso numSucursal >= 0 Then
+            sucursal = numSucursal.ToString().PadLeft(3, "0")
         Else
             WriteUploadActivityLog("SessionID: " & sessionId & " -- " & ipAddress & " -- " & "ERROR REQUEST GET Data ==> client: " & cliente & " sucursal: " & sucursal & " fecha: " & fecha & ".", 1)
             Dim responseError As HttpResponseMessage = Request.CreateResponse(HttpStatusCode.BadRequest)
