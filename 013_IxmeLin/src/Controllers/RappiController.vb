@@ -327,7 +327,7 @@ Namespace Controllers
 
 
             WebApi_VarsSubsFunc.WriteRappiLog("SessionID: " & _sessionid & " -- " & _ipaddr & " - Request POST webhook/new-order " & vbCrLf & "Request Body Content:" & vbCrLf & _bodystring & vbCrLf & "Request Headers:" & vbCrLf & _rpheaderslog)
-            WebApi_VarsSubsFunc.WriteActivityLog("SessionID: " & _sessionid & " -- " & _ipaddr & " -- User: rappi_webhook -- REQUEST POST webhook/new-order/" & value.order_detail.order_id & " .")
+            WebApi_VarsSubsFunc.WriteActivityLog("SessionID: " & _sessionid & " -- " & _ipaddr & " -- User: rappi_webhook -- REQUEST POST webhook/new-order/" & Convert.ToString(value?.order_detail?.order_id) & " .")
 
             'VALIDA QUE HAY SIGNATURE EN HEADER
             If Not _signaturecheck Then
@@ -350,7 +350,7 @@ Namespace Controllers
             _port.Content = New StringContent(_objjson, Encoding.UTF8, "application/json")
 
             _stopWatch.Stop()
-            WebApi_VarsSubsFunc.WriteActivityLog("IP ADDR: " & _ipaddr & " -- Controller POST webhook/new-order/" & value.order_detail.order_id & "  Time Elapsed: " & _
+            WebApi_VarsSubsFunc.WriteActivityLog("IP ADDR: " & _ipaddr & " -- Controller POST webhook/new-order/" & Convert.ToString(value?.order_detail?.order_id) & "  Time Elapsed: " & _
                         _stopWatch.ElapsedMilliseconds.ToString().PadLeft(8, "0"c) & " ms", 3)
             Return Me.ResponseMessage(_port)
         End Function
