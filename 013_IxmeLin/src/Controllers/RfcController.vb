@@ -313,6 +313,7 @@ Namespace Controllers
         ' GET rfcallticketstxt (GetAllTicketsTxt)
         <HttpGet()>
         <Route("rfcallticketstxt")>
+        <Authorize(Roles:="admins")>
         <SwaggerProduces("text/plain")>
         <ApiExplorerSettings(IgnoreApi:=True)>
         Public Async Function GetAllTicketsTxt(Optional count As String = "100") As Task(Of IHttpActionResult)
