@@ -49,9 +49,9 @@ Namespace Controllers
                 response.Content = New StringContent(Json, System.Text.Encoding.UTF8, "application/json")
             End If
 
-            ' Set on both outcomes. For /tickets/A12 this gives /tickets/A12/A12, and any query
-            ' string comes before the suffix.
-            response.Headers.Location = New Uri($"{Me.Request.RequestUri.ToString}/{folio}")
+            ' Set on both outcomes. For /tickets/A12 this gives /tickets/A12, without the query
+            ' string.
+            response.Headers.Location = New Uri(Me.Request.RequestUri.GetLeftPart(UriPartial.Path))
             Return ResponseMessage(response)
 
 
