@@ -38,7 +38,7 @@ Public Module HttpRequestMessageExtensions
             Return String.Concat(strScheme, "://", strHost, mStrBasePath)
         End If
         ' Use the scheme from the original client request.
-        Return String.Concat(strScheme, "://", strHost, mStrBasePath)
+        Return String.Concat(strScheme, "://", strHost, If(req.Headers.Contains("X-Forwarded-Port") AndAlso intPort > 0 AndAlso strHost.LastIndexOf(":") <= strHost.LastIndexOf("]"), ":" & intPort.ToString(), ""), mStrBasePath)
     End Function
 
 End Module
