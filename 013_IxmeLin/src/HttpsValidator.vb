@@ -16,9 +16,9 @@ Public Class HttpsValidator
                 Dim controllerFilters = actionContext.ControllerContext.ControllerDescriptor.GetFilters()
                 Dim actionFilters = actionContext.ActionDescriptor.GetFilters()
 
-                If (controllerFilters IsNot Nothing) AndAlso (controllerFilters.Select(Function(t) t.GetType() = GetType(HttpsValidator)).Any()) Then
+                If (controllerFilters IsNot Nothing) AndAlso (controllerFilters.Any(Function(t) t.GetType() = GetType(HttpsValidator))) Then
                     actionContext.Response = actionContext.Request.CreateResponse(HttpStatusCode.Forbidden, New With {.message = "HTTPS Required for this call."}, New MediaTypeHeaderValue("text/json"))
-                ElseIf (actionFilters IsNot Nothing) AndAlso (actionFilters.Select(Function(t) t.GetType() = GetType(HttpsValidator)).Any()) Then
+                ElseIf (actionFilters IsNot Nothing) AndAlso (actionFilters.Any(Function(t) t.GetType() = GetType(HttpsValidator))) Then
                     actionContext.Response = actionContext.Request.CreateResponse(HttpStatusCode.Forbidden, New With {.message = "HTTPS Required for this call."}, New MediaTypeHeaderValue("text/json"))
                 End If
 
