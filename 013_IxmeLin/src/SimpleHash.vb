@@ -67,10 +67,11 @@ Public Class SimpleHash
             saltBytes = New Byte(saltSize - 1) {}
 
             ' Initialize a random number generator.
-            Dim rng As RNGCryptoServiceProvider = New RNGCryptoServiceProvider()
+            Using rng As RNGCryptoServiceProvider = New RNGCryptoServiceProvider()
 
-            ' Fill the salt with cryptographically strong byte values.
-            rng.GetNonZeroBytes(saltBytes)
+                ' Fill the salt with cryptographically strong byte values.
+                rng.GetNonZeroBytes(saltBytes)
+            End Using
         End If
 
         ' Convert plain text into a byte array.
@@ -117,6 +118,7 @@ Public Class SimpleHash
 
         ' Compute hash value of our plain text with appended salt.
         Dim hashBytes() As Byte = hash.ComputeHash(plainTextWithSaltBytes)
+        hash.Clear()
 
         ' Create array which will hold hash and original salt bytes.
         Dim hashWithSaltBytes() As Byte =
