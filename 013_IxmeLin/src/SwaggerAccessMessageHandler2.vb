@@ -99,13 +99,17 @@ UPDATE swagger SET lastaccess = @lastaccess, lastipaddr = @ipaddr WHERE lower(us
             If strBasicAuth IsNot Nothing AndAlso strBasicAuth.StartsWith("Basic ") Then
                 Dim base64EncodedCredentials As String = strBasicAuth.Split(" ")(1)?.Trim()
                 ' The header carries "user:password" as UTF-8 text in Base64.
-                Dim decodedCredentials As String = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(base64EncodedCredentials))
-                Dim parts As String() = decodedCredentials.Split(":")
+                Dim decodedCredentials As String = String.Empty
+                Try
+                    decodedCredentials = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(base64EncodedCredentials))
+                Catch ex As FormatException
+                End Try
+                Dim parts As String() = decodedCredentials.Split(New Char() {":"c}, 2)
                 Dim username As String = parts(0)
-                Dim password As String = parts(1)
+                Dim password As String = If(parts.Length > 1, parts(1), Nothing)
                 strUsrId = username
                 ' Ahora puedes validar estas credenciales
-                If IsAuthorized(username, password) Then
+                If password IsNot Nothing AndAlso IsAuthorized(username, password) Then
                     ' Si las credenciales son válidas , permitir el acceso
                     Await AddSwaggerCardex(request.RequestUri.PathAndQuery.ToString, HttpStatusCode.Accepted, HttpStatusCode.Accepted.ToString, GetIpAddress().Trim(), strUsrId)
                     Return Await MyBase.SendAsync(request, cancellationToken)
