@@ -98,7 +98,7 @@ Public Class ShowInSwaggerAttributeFilter
             ' Keys are built as "/" plus the relative path without its query, for example
             ' "items/{id}" becomes "/items/{id}".
             Dim path = "/" + apiDescription.RelativePathSansQueryString()
-            If modifiedPathDict.Any(Function(p) p.Key = path) Then
+            If modifiedPathDict.Any(Function(p) p.Key = path) AndAlso Not swaggerDoc.paths.ContainsKey(path) Then
                 Dim pathItem = modifiedPathDict.FirstOrDefault(Function(p) p.Key = path)
                 swaggerDoc.paths.Add(pathItem)
             End If
