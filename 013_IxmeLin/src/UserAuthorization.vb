@@ -127,6 +127,8 @@ Module UserAuthorization
             End If
         Catch ex As Exception
             WriteActivityLog("User Error! - ValidateUser - " + ex.Message, 2, Nothing)
+            uservalidation.status = False
+            uservalidation.response = request.CreateResponse(HttpStatusCode.InternalServerError)
         End Try
         Return uservalidation
     End Function
@@ -186,6 +188,8 @@ Module UserAuthorization
             End If
         Catch ex As Exception
             WriteActivityLog("User Error! - ValidateUserMSSQL - " + ex.Message, 2, Nothing)
+            response.status = False
+            response.response = request.CreateResponse(HttpStatusCode.ServiceUnavailable)
         End Try
         Return response
     End Function
