@@ -30,7 +30,10 @@ Module WebApi_GetIpAddress
 
             Dim address As IPAddress = Nothing
 
-            System.Net.IPAddress.TryParse(ipAddres3, address)
+            ' An entry that is not a bare address (a port or a placeholder) falls back to the connecting host.
+            If Not System.Net.IPAddress.TryParse(ipAddres3.Trim(), address) Then
+                System.Net.IPAddress.TryParse(System.Web.HttpContext.Current.Request.UserHostAddress, address)
+            End If
 
             ' An IPv6 address is replaced by the first IPv4 address DNS gives for it. If there is
             ' none, First throws and the catch result applies.
