@@ -130,7 +130,7 @@ Public Class AuthorizeAttribute
     End Sub
 
 
-    Public Overrides Async Sub OnAuthorization(actionContext As WebHCntrls.HttpActionContext)
+    Public Overrides Sub OnAuthorization(actionContext As WebHCntrls.HttpActionContext)
         Dim clientKey As String = String.Empty
         Dim myAud As String = String.Empty
         Dim myusername As String = String.Empty
@@ -159,7 +159,7 @@ Public Class AuthorizeAttribute
 
                 clientKey = GetIpAddress()
                 localUrl = Request.RequestUri.PathAndQuery
-                Await AddCardexTokens(path, MethodVerb, 202, Net.HttpStatusCode.Accepted.ToString, clientKey.Trim, ApiKey, 3, True, ApiHeaderUsed)
+                AddCardexTokens(path, MethodVerb, 202, Net.HttpStatusCode.Accepted.ToString, clientKey.Trim, ApiKey, 3, True, ApiHeaderUsed).GetAwaiter().GetResult()
                 WriteActivityLog(clientKey & " -- " & mStrTokenUserName & " -- " & localUrl & " -- " & 202 & " -- " & Net.HttpStatusCode.Accepted.ToString, 9, Nothing)
             Else
                 HandleUnauthorizedRequestApiKey(actionContext)
@@ -199,7 +199,7 @@ Public Class AuthorizeAttribute
 
                 clientKey = GetIpAddress()
                 localUrl = Request.RequestUri.PathAndQuery
-                Await AddCardexTokens(path, MethodVerb, 202, Net.HttpStatusCode.Accepted.ToString, clientKey.Trim, myToken, 3, False, Nothing)
+                AddCardexTokens(path, MethodVerb, 202, Net.HttpStatusCode.Accepted.ToString, clientKey.Trim, myToken, 3, False, Nothing).GetAwaiter().GetResult()
                 WriteActivityLog(clientKey & " -- " & mStrTokenUserName & " -- " & localUrl & " -- " & 202 & " -- " & Net.HttpStatusCode.Accepted.ToString, 9, Nothing)
             End If
         End If
