@@ -210,7 +210,7 @@ Public Class RfcTests
         Assert.Equal("", r.Body("uuid").ToString())
     End Sub
 
-    ' A ticket code whose check digit does not match is not valid.
+    ' A ticket code whose check digit does not match, or that holds a letter, is not valid.
     <Fact>
     Public Sub Ticket_BadCheckDigit_IsNotValid()
         Dim code = TicketCode("000502")
@@ -218,9 +218,19 @@ Public Class RfcTests
         Dim r = Call_(HttpMethod.Get, "rfcticket/" & bad)
         Assert.Equal(HttpStatusCode.BadRequest, r.Code)
         Assert.StartsWith("Número de Ticket no", r.Body("msg").ToString())
+        For Each letter In {code.Substring(0, 12) & "X", code.Substring(0, 7) & "X" & code.Substring(8)}
+            Assert.Equal(HttpStatusCode.BadRequest, Call_(HttpMethod.Get, "rfcticket/" & letter).Code)
+        Next
         Dim ok = Call_(HttpMethod.Get, "rfcticket/" & code)
         Assert.Equal(HttpStatusCode.OK, ok.Code)
         Assert.Equal(104.28D, ok.Body("total").Value(Of Decimal))
+    End Sub
+
+    ' Every ticket as text is for admins only, as its JSON twin.
+    <Fact>
+    Public Sub AllTicketsTxt_ReadOnlyUser_IsRefused()
+        Dim resp = s.Send(HttpMethod.Get, "rfcallticketstxt", s.Token("lector"))
+        Assert.False(resp.IsSuccessStatusCode, resp.Content.ReadAsStringAsync().Result)
     End Sub
 
     ' usocfdi: the CFDI uses and tax regimes of the data store's catalogues.
