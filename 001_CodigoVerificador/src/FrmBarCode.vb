@@ -213,8 +213,6 @@ Public Class FrmBarCode
             End If
         End If
     End Sub
-    Dim dtBDWeb As New DataTable
-    Dim dtTickets As New DataTable
     Dim loadGen As Integer
     Async Sub leersql()
         Dim stwC As New Stopwatch
