@@ -42,8 +42,7 @@ Partial Module SubsFunc_Generic
 
                 mStrPdvSvrSQL = GeneralObject_Imports.pdvsqlserver
                 mStrPdvLic = GeneralObject_Imports.licencia
-                ' A value that cannot be decrypted throws and is handled by the outer Catch, which
-                ' returns False.
+                ' A value that cannot be decrypted comes back empty and takes the default below.
                 mStrApiServer = AesEncryption.Decrypt_CBC(GeneralObject_Imports.APISvrUrl)
                 mStrApiUser = AesEncryption.Decrypt_CBC(GeneralObject_Imports.APIUsername)
                 mStrApiPasswd = AesEncryption.Decrypt_CBC(GeneralObject_Imports.APIPassword)
