@@ -114,9 +114,11 @@ Partial Public Class Pdv_Reports
                     Return False
                 End If
             Else
-                ' The web service path only logs its failures and returns normally. Execution then
-                ' goes on to build indexes from whatever tables are currently set.
-                Await GetDatasetPdv(repNum)
+                If Not Await GetDatasetPdv(repNum) Then
+                    mDllMsg = "Error en DsPdv"
+                    mDllStatus = "500"
+                    Return False
+                End If
             End If
             ' Indexes are built after either data source has filled the tables, keyed on column 0.
             ' For report "99", only PdvPrm and PdvSuc are indexed.
@@ -171,9 +173,9 @@ Partial Public Class Pdv_Reports
 
     ''' <summary>
     ''' Gets a read token for "reports", then fetches /pdvdata/{repNum}. Token or HTTP failures are
-    ''' only logged and leave the tables unchanged.
+    ''' logged, leave the tables unchanged and return False.
     ''' </summary>
-    Private Async Function GetDatasetPdv(ByVal repNum As String) As Task
+    Private Async Function GetDatasetPdv(ByVal repNum As String) As Task(Of Boolean)
         Try
             Dim dataToken As New TokenResponse
             dataToken = Tokens.GetNewToken(mStrWebApiSvr & "/authenticate", "reports", mStrReportsPasswordRead, False, 0, "")
@@ -231,7 +233,20 @@ Partial Public Class Pdv_Reports
                     dtRep026 = dsDataT.Tables("Rep026")
                     dtRep027 = dsDataT.Tables("Rep027")
                     dtRep010 = dsDataT.Tables("Rep010")
+                    dtPdvTip = dsDataT.Tables("PdvTip")
+                    dtPdvIva = dsDataT.Tables("PdvIva")
+                    dtPdvLoc = dsDataT.Tables("PdvLoc")
+                    dtPdvDat = dsDataT.Tables("PdvDat")
+                    dtPdvSku = dsDataT.Tables("PdvSku")
+                    dtPdvTbc = dsDataT.Tables("PdvTbc")
+                    dtPdvTbt = dsDataT.Tables("PdvTbt")
+                    dtPluMonExt = dsDataT.Tables("PluMonExt")
+                    dtSuperCat = dsDataT.Tables("salesbysupercategory")
+                    dtCat = dsDataT.Tables("salesbycategory")
+                    dtSubCat = dsDataT.Tables("salesbysubcategory")
+                    dtVtaPos = dsDataT.Tables("salesbypos")
                 End If
+                Return True
             Else
                 WriteErrorLog("Error al leer DatasetPdv: " & CInt(msgGetDs.StatusCode) & " // " & msgGetDs.StatusCode.ToString, False, Nothing)
             End If
