@@ -914,6 +914,9 @@ Public Partial Module SubsFunc_Generic
     Public Function MakeMca() As DataTable
 
         Dim mca As New DataTable
+        ' The columns as report 17's MotCan subreport reads them.
+        mca.Columns.Add("aCve")
+        mca.Columns.Add("aDes")
 
         Dim lst As List(Of String) = New List(Of String)
         lst.Add("Comida fría")
