@@ -30,17 +30,13 @@ Public Module dataReaderExtensions
         End Try
     End Function
 
-    ''' <summary>
-    ''' Returns Integer, so CInt rounds any fraction to the nearest whole number, with halves going
-    ''' to the even one: 2.5 gives 2 and 3.5 gives 4.
-    ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
-    Public Function ReadNullAsZeroDecimal(ByVal reader As IDataReader, ByVal fieldName As String, Optional ByVal returnData As Integer = 0) As Integer
+    Public Function ReadNullAsZeroDecimal(ByVal reader As IDataReader, ByVal fieldName As String, Optional ByVal returnData As Decimal = 0) As Decimal
         Try
             If IsDBNull(reader.Item(fieldName)) Then
                 Return returnData
             Else
-                Return CInt(reader.Item(fieldName))
+                Return CDec(reader.Item(fieldName))
             End If
         Catch ex As Exception
             Return returnData

@@ -894,7 +894,7 @@ namespace Init
             }
         }
 
-        public static int ReadNullAsZeroDecimal(IDataReader reader, string fieldName, int returnData = 0)
+        public static decimal ReadNullAsZeroDecimal(IDataReader reader, string fieldName, decimal returnData = 0)
         {
 
             try
@@ -903,7 +903,7 @@ namespace Init
                 {
                     return returnData;
                 }
-                return Conversions.ToInteger(reader[fieldName]);
+                return Conversions.ToDecimal(reader[fieldName]);
 
             }
             catch (Exception ex)
