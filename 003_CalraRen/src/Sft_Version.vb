@@ -67,18 +67,19 @@ Public Class Sft_Version
                 Try
 
                     ' sys picks a zero-based line, so "0" is the first line; a non-numeric or
-                    ' out-of-range value throws into the inner Catch.
+                    ' out-of-range value throws into the inner Catch, which returns the failure
+                    ' answer.
                     strinfo = File.ReadAllLines(filename)(CInt(sys))
 
-                    ' Each line is "version,date,name,file"; with fewer fields, those read before
-                    ' the missing one keep their values and the rest stay empty.
+                    ' Each line is "version,date,name,file"; a line with fewer fields throws too.
                     CurrentVer = strinfo.Split(","c)(0)
                     strResp = strinfo.Split(","c)(1)
                     NameUpdate = strinfo.Split(","c)(2)
                     UpdateFile = strinfo.Split(","c)(3)
 
                 Catch ex As Exception
-
+                    SubsFunc_Generic.WriteErrorLog("GetVersion - " & ex.Message, False, Nothing)
+                    Return vresp
                 End Try
 
                 If ExistedFromBK Then
