@@ -128,7 +128,8 @@ Partial Public Class BackendPdv
                     End If
                 End If
 
-                WriteBackendLog(Vars.mStrGUID + " -- " + Vars.mIp + " -- " + Vars.mMethod + " -- " + Vars.mStrUri + " -- " + "Response: " + values, 0)
+                ' The log leaves out the employee's password.
+                WriteBackendLog(Vars.mStrGUID + " -- " + Vars.mIp + " -- " + Vars.mMethod + " -- " + Vars.mStrUri + " -- " + "Response: " + values.Replace("""contrasena"":" + JsonConvert.SerializeObject(rtn.contrasena), """contrasena"":null"), 0)
             Else
                 If tipo = 0 Then
                     values = JsonConvert.SerializeObject(New With {.timestamp = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), .message = "El empleado con número: " + empNumero + " no fue encontrado", .details = "uri=" + Vars.mStrUri + ";client=" + Vars.mIp.Trim(), .[error] = "Not Found"})
