@@ -10,7 +10,12 @@ Namespace Security
     Public Class AuthorizationHandler
         Inherits DelegatingHandler
 
-        Public Const APIKeyConfigured As String = "YOUR_API_KEY"
+        ' The key of the service's settings: API_KEY of Cfg\JWT_Parameters.json.
+        Public Shared ReadOnly Property APIKeyConfigured As String
+            Get
+                Return mStrApiKey
+            End Get
+        End Property
 
         Protected Overrides Async Function SendAsync(ByVal request As HttpRequestMessage, ByVal cancellationToken As Threading.CancellationToken) As Task(Of HttpResponseMessage)
 
