@@ -505,6 +505,15 @@ Partial Public Class Rfc_Facturar
         End Try
 
         Try
+            'Comprimiendo PDF y XML
+            Using zip = System.IO.Compression.ZipFile.Open(mPathDocsPdv & "Rfc\Docs\" & mArch & ".zip", System.IO.Compression.ZipArchiveMode.Create)
+                System.IO.Compression.ZipFileExtensions.CreateEntryFromFile(zip, mPathDocsPdv & "Rfc\Docs\" & mArch & ".pdf", mArch & ".pdf")
+                System.IO.Compression.ZipFileExtensions.CreateEntryFromFile(zip, mPathDocsPdv & "Rfc\Docs\" & mArch & ".xml", mArch & ".xml")
+            End Using
+        Catch
+        End Try
+
+        Try
             'Eliminando pdf
             If File.Exists(mPathDocsPdv & "Rfc\Docs\" & mArch & ".pdf") Then
                 File.Delete(mPathDocsPdv & "Rfc\Docs\" & mArch & ".pdf")
