@@ -52,6 +52,10 @@ Public Class AccountsTests
     Public Sub Empleado_LoginThenLogout()
         Dim login = JObject.Parse(Call_(HttpMethod.Post, "empleado/login", "{""num_empleado"":""9104"",""pos"":""2"",""ipTablet"":""127.0.0.1""}"))
         Assert.Equal(1, login("status").Value(Of Integer))
+        ' The backend log has the response without the waiter's password.
+        Dim log = IO.File.ReadAllText((CalraRen.Vars.mPathDocsPdv & "Logs/BackendPdv/Api_Debug_.log").Replace("\", "/").Replace("/", IO.Path.DirectorySeparatorChar))
+        Assert.Contains("MESERO CUATRO", log)
+        Assert.DoesNotContain("""contrasena"":""4444""", log)
         Assert.Equal("1", Pdv("SELECT PdvEmp_Sta FROM PdvEmp WHERE PdvEmp_Cve = '9104'").ToString().Trim())
         Dim logout = JObject.Parse(Call_(HttpMethod.Post, "empleado/logout", "{""num_empleado"":""9104""}"))
         Assert.Equal(0, logout("status").Value(Of Integer))
@@ -176,11 +180,13 @@ Public Class AccountsTests
     <Fact>
     Public Sub V2_Server()
         Dim token = s.TokenV2("9103", "3333", "91")
+        Pdv("UPDATE PdvEmp SET PdvEmp_EfeCaj = 150.75 WHERE PdvEmp_Cve = '9101'")
         Dim all = JArray.Parse(Call_(HttpMethod.Get, "v2/server", bearer:=token))
         Assert.Contains(all, Function(x) x("id").ToString() = "9101")
         Dim one = JArray.Parse(Call_(HttpMethod.Get, "v2/server/9101", bearer:=token))
         Assert.Equal("MESERO UNO", one(0)("nombre_largo").ToString())
         Assert.Equal(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("1111")), one(0)("password").ToString())
+        Assert.Equal(150.75D, one(0)("efectivo_caja").Value(Of Decimal))
         Assert.Equal(HttpStatusCode.NotFound, s.Send(HttpMethod.Get, "v2/server/9999", token).StatusCode)
     End Sub
 

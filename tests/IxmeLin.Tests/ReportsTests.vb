@@ -170,6 +170,9 @@ Public Class ReportsTests
         Dim pdf = Convert.FromBase64String(r01("pdfFile64").ToString())
         Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(pdf, 0, 4))
         Assert.Contains("BEBIDAS", Text.Encoding.ASCII.GetString(pdf))
+        ' 17 of a till without cancellation reasons prints the default ones.
+        Dim r17 = GetJson("reports/17/701?userid=gerente70&pdf=1")
+        Assert.Contains("Mal Servicio", Text.Encoding.ASCII.GetString(Convert.FromBase64String(r17("pdfFile64").ToString())))
     End Sub
 
     <Fact>
@@ -244,6 +247,8 @@ Public Class ReportsTests
             Dim v = GetJson("version/1")
             Assert.Equal("2.3.4", v("version").ToString())
             Assert.Equal("reps.zip", v("updateFile").ToString())
+            ' A line that the file does not have is a failure.
+            Assert.False(GetJson("version/5", HttpStatusCode.InternalServerError)("sucess").Value(Of Boolean))
         Finally
             Directory.Delete(dir, True)
         End Try
